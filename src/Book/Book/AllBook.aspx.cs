@@ -1,0 +1,30 @@
+using System;
+using System.Web;
+using System.Web.Security;
+using System.Web.UI;
+using System.Web.UI.HtmlControls;
+using System.Web.UI.WebControls;
+using System.Web.UI.WebControls.WebParts;
+
+using DayPilot.Web.Ui;
+using DayPilot.Web.Ui.Events;
+using System.Data.SqlClient;
+
+
+namespace Book.Book
+{
+    public partial class AllBook : System.Web.UI.Page
+    {
+        protected void Page_Load(object sender, EventArgs e)
+        {
+           
+            BookList1.uid = 0;
+
+          
+
+        }
+
+       
+
+    }
+}

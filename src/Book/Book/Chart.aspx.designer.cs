@@ -1,0 +1,7 @@
+namespace Book.Book
+{
+    public partial class Chart
+    {
+        protected global::Book.UserControls.area area1;
+    }
+}

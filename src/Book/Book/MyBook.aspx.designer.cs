@@ -1,0 +1,7 @@
+namespace Book.Book
+{
+    public partial class MyBook
+    {
+        protected global::Book.UserControls.BookList BookList1;
+    }
+}

@@ -1,0 +1,9 @@
+namespace Book.Book
+{
+    public partial class Pop_Room
+    {
+        protected global::System.Web.UI.HtmlControls.HtmlForm form1;
+        protected global::System.Web.UI.WebControls.DropDownList ddl_area;
+        protected global::System.Web.UI.WebControls.GridView gv_room;
+    }
+}

@@ -1,0 +1,46 @@
+using System;
+using System.Data;
+using System.Web;
+using System.Web.Security;
+using System.Web.UI;
+using System.Web.UI.WebControls;
+using System.Web.UI.WebControls.WebParts;
+using System.Web.UI.HtmlControls;
+using System.Web.Script.Serialization;
+using System.Text;
+
+namespace Book.Book
+{
+    public partial class json_users : System.Web.UI.Page
+    {
+        protected void Page_Load(object sender, EventArgs e)
+        {
+            DataSet ds = DBHelper.Instance.ExeDataSet(" select username,displayname,Department as deptname, 0 deptid,email,'' as pinyin from users_users   ");
+            Response.Write(DateTableToJson(ds.Tables[0]));
+        }
+        //DataTable转换成Json格式
+        public string DateTableToJson(DataTable tb)
+        {
+            StringBuilder JsonString = new StringBuilder();
+            JsonString.Append("{\"data\":[");
+            string jsonStr = "";
+            int i = 1;
+            int rows = tb.Rows.Count;
+            foreach (DataRow row in tb.Rows)
+            {
+                if (i == rows)
+                {
+                    jsonStr = "[\"" + row["username"] + "\",\"" + row["displayname"] + "\",\"" + row["email"] + "\",\"" + row["deptname"] + "\",\"" + row["deptid"] + "\",\"" + row["pinyin"] + "\"]";
+                }
+                else
+                {
+                    jsonStr = "[\"" + row["username"] + "\",\"" + row["displayname"] + "\",\"" + row["email"] + "\",\"" + row["deptname"] + "\",\"" + row["deptid"] + "\",\"" + row["pinyin"] + "\"],";
+                }
+                JsonString.Append(jsonStr);
+                i++;
+            }
+            JsonString.Append("]}");
+            return JsonString.ToString();
+        }
+    }
+}

@@ -1,0 +1,16 @@
+using System;
+
+using System.Web.UI;
+using Book.Model;
+using Book.BLL;
+ 
+namespace Book.Wap
+{
+    public partial class newbook : System.Web.UI.Page
+    {
+        protected void Page_Load(object sender, EventArgs e)
+        {
+
+        }
+    }
+}

@@ -1,0 +1,47 @@
+namespace Book.m
+{
+	using Book.BLL;
+	using System;
+	using System.CodeDom.Compiler;
+	using System.Data;
+	using System.Text;
+	using System.Web;
+	using System.Web.SessionState;
+	using System.Web.UI;
+	using System.Web.UI.HtmlControls;
+	using System.Web.UI.WebControls;
+
+	public class json_users : System.Web.UI.Page
+	{
+		protected void Page_Load(object sender, EventArgs e)
+		{
+			System.Data.DataSet dataSet = DBHelper.Instance.ExeDataSet(" select username, displayname,Department deptname from users_users  order by username asc  ");
+			base.Response.Write(this.DateTableToJson(dataSet.Tables[0]));
+		}
+
+		public string DateTableToJson(System.Data.DataTable tb)
+		{
+			System.Text.StringBuilder stringBuilder = new System.Text.StringBuilder();
+			stringBuilder.Append("{\"data\":[");
+			string str = "";
+			int num = 1;
+			int count = tb.Rows.Count;
+			foreach (System.Data.DataRow dataRow in tb.Rows)
+			{
+				bool flag = num == count;
+				if (flag)
+				{
+					str = "[\"" + ((dataRow["username"] == null) ? null : dataRow["username"].ToString()) + "\",\"" + ((dataRow["displayname"] == null) ? null : dataRow["displayname"].ToString()) + "\",\"" + ((dataRow["deptname"] == null) ? null : dataRow["deptname"].ToString()) + "\"]";
+				}
+				else
+				{
+					str = "[\"" + ((dataRow["username"] == null) ? null : dataRow["username"].ToString()) + "\",\"" + ((dataRow["displayname"] == null) ? null : dataRow["displayname"].ToString()) + "\",\"" + ((dataRow["deptname"] == null) ? null : dataRow["deptname"].ToString()) + "\"],";
+				}
+				stringBuilder.Append(str);
+				num++;
+			}
+			stringBuilder.Append("]}");
+			return stringBuilder.ToString();
+		}
+	}
+}

@@ -1,0 +1,21 @@
+using System;
+using System.Web;
+using System.Web.UI;
+using System.Web.UI.WebControls;
+using Book.Inc;
+
+namespace Book.m.menu
+{
+    public class _menuascx : System.Web.UI.UserControl
+    {
+        public int CurrentIndex;
+        protected void Page_Load(object sender, EventArgs e)
+        {
+        }
+        public string IsHover(int i)
+        {
+            if (i == CurrentIndex) return "ui-btn-active";
+            return "";
+        }
+    }
+}

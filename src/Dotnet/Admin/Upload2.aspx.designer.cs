@@ -1,0 +1,7 @@
+namespace Dotnet.Admin
+{
+    public partial class Upload2
+    {
+        protected global::System.Web.UI.HtmlControls.HtmlForm cropForm;
+    }
+}

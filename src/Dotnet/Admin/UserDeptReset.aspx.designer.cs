@@ -1,0 +1,8 @@
+namespace Dotnet.Admin
+{
+    public partial class UserDeptReset
+    {
+        protected global::System.Web.UI.HtmlControls.HtmlForm form1;
+        protected global::System.Web.UI.WebControls.Button Button2;
+    }
+}
