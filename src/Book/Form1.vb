@@ -53,15 +53,13 @@ Public Class Form1
             Next
 
             strLine = sr.ReadLine
-            Line = strLine.Split(","c)
-            ' An empty skill line still splits into one empty element, so one lookup is made for
-            ' it.
+            Line = strLine.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             For k = 0 To Line.Length - 1
                 s1.GainSkill.Add(BookCal.CCardSkill(Line(k)))
             Next k
 
             strLine = sr.ReadLine
-            Line = strLine.Split(","c)
+            Line = strLine.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             For k = 0 To Line.Length - 1
                 s1.OwnSkill.Add(BookCal.CCardSkill(Line(k)))
             Next k
