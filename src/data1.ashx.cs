@@ -42,7 +42,7 @@ public class api_data1: System.Web.UI.Page
 {
     protected void Page_Load(object sender, EventArgs e)
     {
-        DataTable dt = MOService.GetOutlookCalendarExt(int.Parse(Request["roomid"]),DateTime.Now.AddDays(-1),"room");
+        DataTable dt = Book.BLL.MOService.GetOutlookCalendarExt(int.Parse(Request["roomid"]),DateTime.Now.AddDays(-1),"room");
           
 
         List<object> list = new List<object>();

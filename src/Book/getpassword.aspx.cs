@@ -6,7 +6,6 @@ namespace Book
     using System.Web.UI;
     using System.Web.UI.HtmlControls;
     using System.Web.UI.WebControls;
-    using DotNet.Utilities;
 
     public class getpassword : System.Web.UI.Page
     {

@@ -5,7 +5,6 @@ using System.Web;
 using System.Net.Configuration;
 using System.Web.Configuration;
 using System.Security.Cryptography;
-using System.Web.Extensions;
 using System.Web.Script.Serialization;
 
 namespace _CalNS

@@ -4,7 +4,6 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 
 using Book;
-using DNHelper;
 
 namespace Book.Admin
 {

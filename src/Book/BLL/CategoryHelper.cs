@@ -48,6 +48,15 @@ namespace Book.BLL
             return GetCategory(areaid, "projector");
         }
 
+        /// <summary>
+        /// 获取所有区域中类型为cattype的资源
+        /// </summary>
+        public static System.Data.DataSet GetCategoryBycattype(string cattype)
+        {
+            return DBHelper.Instance.ExeDataSet("select * from book_categories where cattype=@cattype and isdelete=0 order by orderid asc",
+                new System.Data.SqlClient.SqlParameter[] { new System.Data.SqlClient.SqlParameter("@cattype", cattype) });
+        }
+
 
         /// <summary>
         /// 获取Pc的总数

@@ -125,7 +125,7 @@ namespace Book.Book
         {
             DataTable dt = new DataTable();
 
-            dt = MOService.GetOutlookCalendarExt(_roomid, _start.AddDays(-1), "room");
+            dt = global::Book.BLL.MOService.GetOutlookCalendarExt(_roomid, _start.AddDays(-1), "room");
             if (MOService.ValidDateIsOk(_start, _end,dt))
             {
                 return true;

@@ -33,9 +33,9 @@ namespace Book.Book
 
 
 
-                DataTable datanow = MOService.GetOutlookCalendarExt(id, start.AddDays(-1), type);
+                DataTable datanow = global::Book.BLL.MOService.GetOutlookCalendarExt(id, start.AddDays(-1), type);
 
-                if (!MOService.IsRoomFree(ostart, oend, start, end, datanow))
+                if (!global::Book.BLL.MOService.IsRoomFree(ostart, oend, start, end, datanow))
                 {
                     Response.Write("0");
 
@@ -48,7 +48,7 @@ namespace Book.Book
             }
             else
             {
-                DataTable data = MOService.GetOutlookCalendarExt(id, start.AddDays(-2), type);
+                DataTable data = global::Book.BLL.MOService.GetOutlookCalendarExt(id, start.AddDays(-2), type);
 
                 if (!MOService.ValidDateIsOk(start, end, data))
                 {

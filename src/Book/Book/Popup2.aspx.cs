@@ -1,4 +1,3 @@
-using Book.Inc;
 using MoverControl;
 using System;
 using System.Collections.Generic;

@@ -1,7 +1,6 @@
 using System;
 using System.Web.UI.WebControls;
 using System.Web.UI;
-using  Book.DBUtility;
 using System.Web.UI.HtmlControls;
 namespace Book.Book
 {

@@ -1,6 +1,5 @@
 using System;
 using System.Data.SqlClient;
-using Book.DBUtility;
 
 namespace Book.Book
 {

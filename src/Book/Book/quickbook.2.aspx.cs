@@ -9,7 +9,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using Book;
 using System.Data.SqlClient;
-using Book.DBUtility;
 
 using Book.BLL;
 using DayPilot.Web.Ui.Events;
@@ -105,7 +104,7 @@ namespace Book.Book
 
             DataTable dt = new DataTable();
 
-            dt = MOService.GetOutlookCalendarExt(roomid, Start.AddDays(-2), "room");
+            dt = global::Book.BLL.MOService.GetOutlookCalendarExt(roomid, Start.AddDays(-2), "room");
 
             if (MOService.ValidDateIsOk(Start, End, dt) == false)
             {

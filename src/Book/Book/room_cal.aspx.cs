@@ -92,7 +92,7 @@ order by book_categories.catname asc ";
                 btn_prev.CommandArgument = d1;
                 btn_next.CommandArgument = d2;
 
-                DataTable table = MOService.GetOutlookCalendarExt(int.Parse(ddl_room.SelectedItem.Value), d, 31, "room");
+                DataTable table = global::Book.BLL.MOService.GetOutlookCalendarExt(int.Parse(ddl_room.SelectedItem.Value), d, 31, "room");
 
                 
 

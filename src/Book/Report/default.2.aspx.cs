@@ -1,5 +1,4 @@
 using Book.BLL;
-using Book.Inc;
 using System;
 using System.Data;
 using System.Linq;

@@ -19,7 +19,7 @@ namespace Book.UserControls
             {
                 // Areas are bound only on first load; the list keeps its items and selection
                 // through view state afterwards.
-                DataSet ds = Book.BLL.CategoryHelper.GetArea();
+                DataSet ds = CategoryHelper.GetArea();
 
                 ddl_area.DataTextField = "areaname";
                 ddl_area.DataValueField = "id";

@@ -35,7 +35,7 @@ namespace Book.Wap
 
          
 
-            DataView datatable = new DataView(MOService.GetOutlookCalendarExt(iroomid, DateTime.Now.AddDays(-1), "room"));
+            DataView datatable = new DataView(global::Book.BLL.MOService.GetOutlookCalendarExt(iroomid, DateTime.Now.AddDays(-1), "room"));
             datatable.Sort = "begintime asc ";
             datatable.RowFilter = " begintime>='" + DateTime.Now.ToString() + "' and endtime<='" + DateTime.Today.AddDays(1) + "'";     //设置过滤条件
             DataTable datatable2 = datatable.ToTable();

@@ -15,7 +15,7 @@ namespace Book.Wap
 
             string bookid = "0";
             
-            DataView dv = new DataView(MOService.GetOutlookCalendarExt(int.Parse(roomid), DateTime.Now.AddDays(-1), "room"));
+            DataView dv = new DataView(global::Book.BLL.MOService.GetOutlookCalendarExt(int.Parse(roomid), DateTime.Now.AddDays(-1), "room"));
 
             dv.RowFilter = "begintime<='" + DateTime.Now.ToString() + "' and  endtime>='" + DateTime.Now.ToString() + "'";
             string str = "{";

@@ -1,7 +1,6 @@
 using System;
 
 using System.Web.UI;
-using Book.Model;
 using Book.BLL;
  
 namespace Book.Wap

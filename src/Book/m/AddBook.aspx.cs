@@ -1,6 +1,6 @@
 namespace Book.m
 {
-	using Book.BLL;
+	using global::Book.BLL;
 	using System;
 	using System.CodeDom.Compiler;
 	using System.Web;
@@ -53,22 +53,22 @@ namespace Book.m
 
 		protected void Page_Load(object sender, EventArgs e)
 		{
-			this.username = Book.UserHelper.GetUserName;
-			this.uid = Book.UserHelper.GetUserId;
+			this.username = UserHelper.GetUserName;
+			this.uid = UserHelper.GetUserId;
 			if (!base.Page.IsPostBack)
 			{
 				this.pc_count = CategoryHelper.GetTotalPc();
 				this.projector_count = CategoryHelper.GetTotalProjector();
 				this.txt_start.Text = DateTime.Now.ToString("yyyy-MM-dd");
-				Book.Helper.FillTimes(this.ddl_start);
-				Book.Helper.FillTimes(this.ddl_end);
+				Helper.FillTimes(this.ddl_start);
+				Helper.FillTimes(this.ddl_end);
 				AreaHelper.InitArea(this.ddl_area, this.uid);
-				System.Data.DataSet dataSet = Book.Helper.Readxml(Book.VarHelper.Other1Xmlpath);
+				System.Data.DataSet dataSet = Helper.Readxml(VarHelper.Other1Xmlpath);
 				this.cb_other1.DataSource = dataSet;
 				this.cb_other1.DataTextField = "name";
 				this.cb_other1.DataValueField = "value";
 				this.cb_other1.DataBind();
-				System.Data.DataSet dataSet2 = Book.Helper.Readxml(Book.VarHelper.Other2Xmlpath);
+				System.Data.DataSet dataSet2 = Helper.Readxml(VarHelper.Other2Xmlpath);
 				this.rbl_types.DataSource = dataSet2;
 				this.rbl_types.DataTextField = "name";
 				this.rbl_types.DataValueField = "value";
@@ -89,7 +89,7 @@ namespace Book.m
 
 		protected void btnsubmit_Click(object sender, EventArgs e)
 		{
-			string checkBoxListText = Book.Helper.GetCheckBoxListText(this.cb_other1);
+			string checkBoxListText = Helper.GetCheckBoxListText(this.cb_other1);
 			DateTime dateTime = DateTime.Now;
 			DateTime dateTime2 = DateTime.Now;
 			string text = this.ddl_area.SelectedItem.Value;
@@ -104,7 +104,7 @@ namespace Book.m
 			dateTime2 = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_end.SelectedValue);
 			if (dateTime >= dateTime2)
 			{
-				Book.Helper.Result(this, "开始时间必须小于结束时间");
+				Helper.Result(this, "开始时间必须小于结束时间");
 				return;
 			}
 			string strSQL = string.Concat(new string[]
@@ -132,19 +132,19 @@ namespace Book.m
 			{
 				text7 = dataSet.Tables[2].Rows[0]["catname"].ToString();
 			}
-			if (!MOService.isFree(dateTime, dateTime2, "room", text2))
+			if (!global::MOService.isFree(dateTime, dateTime2, "room", text2))
 			{
-				Book.Helper.Result(this, "会议室冲突");
+				Helper.Result(this, "会议室冲突");
 				return;
 			}
-			if (text4 != "0" && !MOService.isFree(dateTime, dateTime2, "pc", text4))
+			if (text4 != "0" && !global::MOService.isFree(dateTime, dateTime2, "pc", text4))
 			{
-				Book.Helper.Result(this, "笔记本冲突");
+				Helper.Result(this, "笔记本冲突");
 				return;
 			}
-			if (text6 != "0" && !MOService.isFree(dateTime, dateTime2, "projector", text6))
+			if (text6 != "0" && !global::MOService.isFree(dateTime, dateTime2, "projector", text6))
 			{
-				Book.Helper.Result(this, "投影仪冲突");
+				Helper.Result(this, "投影仪冲突");
 				return;
 			}
 			strSQL = " select displayname, Tel, Department, email from users_users where uid=" + this.uid.ToString() + " ; ";
@@ -159,9 +159,9 @@ namespace Book.m
 			string text12 = "";
 			string text13 = "";
 			string text14 = "";
-			text10 = Book.Helper.GetCheckBoxListValue(this.cb_other1);
-			text11 = Book.Helper.GetWebconfig("alwaysentto");
-			if (Book.Helper.GetWebconfig("issendmail") == "1" || Book.Helper.GetWebconfig("issendmeetingrequest") == "1")
+			text10 = Helper.GetCheckBoxListValue(this.cb_other1);
+			text11 = Helper.GetWebconfig("alwaysentto");
+			if (Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
 				if (text8.Contains(";"))
 				{
@@ -187,30 +187,30 @@ namespace Book.m
 					}
 				}
 			}
-			text13 = Book.Helper.FormatEmail(contactEmail + ";" + text12 + ";" + this.txt_notice.Text);
-			if (Book.Helper.GetWebconfig("issendmail") == "1")
+			text13 = Helper.FormatEmail(contactEmail + ";" + text12 + ";" + this.txt_notice.Text);
+			if (Helper.GetWebconfig("issendmail") == "1")
 			{
 				text14 = text13 + ";" + text11 + ";" + text10;
 			}
-			if (Book.Helper.GetWebconfig("issendmeetingrequest") == "1")
+			if (Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
 				text14 = text13;
 			}
 			string value = Guid.NewGuid().ToString();
-			object obj = Book.BLL.Booklisthelper.InsertBooklist(this.username, this.uid, DateTime.Now, DateTime.Parse(this.txt_start.Text), dateTime, dateTime2, contactName, department, tel, contactEmail, base.Request["total"], this.txt_title.Text, displayName, text2, text5, text4, text7, text6, checkBoxListText, base.Request["meetingtype"], text8, text9, this.txt_notice.Text, this.txt_specialrequire.Text, text13, 1, value, text);
+			object obj = Booklisthelper.InsertBooklist(this.username, this.uid, DateTime.Now, DateTime.Parse(this.txt_start.Text), dateTime, dateTime2, contactName, department, tel, contactEmail, base.Request["total"], this.txt_title.Text, displayName, text2, text5, text4, text7, text6, checkBoxListText, base.Request["meetingtype"], text8, text9, this.txt_notice.Text, this.txt_specialrequire.Text, text13, 1, value, text);
 			string body = "";
-			if (Book.Helper.GetWebconfig("issendmail") == "1" || Book.Helper.GetWebconfig("issendmeetingrequest") == "1")
+			if (Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
 				body = MailHelper.GetMailContent(int.Parse(obj.ToString()));
 			}
-			if (Book.Helper.IsSendmail && text14 != "")
+			if (Helper.IsSendmail && text14 != "")
 			{
 				string subject = "[New BookID:" + ((obj == null) ? null : obj.ToString()) + "]" + contactName + "添加了会议室 " + displayName;
-				Book.Helper.Sendmail(text14, subject, body);
+				Helper.Sendmail(text14, subject, body);
 			}
-			if (Book.Helper.GetWebconfig("issendmeetingrequest") == "1")
+			if (Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				string text16 = Book.Helper.ReadConfigValue(Book.Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
+				string text16 = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
 				try
 				{
 					string text17 = text12.Replace(this.hf_myemail.Value, "");
@@ -234,10 +234,10 @@ namespace Book.m
 					base.Response.Write(ex.ToString());
 				}
 				string subject2 = "[New BookID:" + ((obj == null) ? null : obj.ToString()) + "]" + contactName + "添加了会议室 " + displayName;
-				Book.Helper.Sendmail(text10 + ";" + text11, subject2, body);
+				Helper.Sendmail(text10 + ";" + text11, subject2, body);
 			}
 			base.Session["c"] = null;
-			Book.Helper.Result(this, "预定成功", "Mybook.aspx");
+			Helper.Result(this, "预定成功", "Mybook.aspx");
 		}
 	}
 }

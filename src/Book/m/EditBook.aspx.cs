@@ -1,6 +1,6 @@
 namespace Book.m
 {
-	using Book.BLL;
+	using global::Book.BLL;
 	using System;
 	using System.CodeDom.Compiler;
 	using System.Collections.Generic;
@@ -76,21 +76,21 @@ namespace Book.m
 		protected void Page_Load(object sender, EventArgs e)
 		{
 			this.id = int.Parse(base.Request.QueryString["id"]);
-			this.username = Book.UserHelper.GetUserName;
-			this.uid = Book.UserHelper.GetUserId;
+			this.username = UserHelper.GetUserName;
+			this.uid = UserHelper.GetUserId;
 			if (!this.Page.IsPostBack)
 			{				
 				this.pc_count = CategoryHelper.GetTotalPc();
 				this.projector_count = CategoryHelper.GetTotalProjector();				
 				this.txt_start.Text = DateTime.Now.ToString("yyyy-MM-dd");
-				Book.Helper.FillTimes(this.ddl_start);
-				Book.Helper.FillTimes(this.ddl_end);
-				DataSet dataSet = Book.Helper.Readxml(Book.VarHelper.Other1Xmlpath);
+				Helper.FillTimes(this.ddl_start);
+				Helper.FillTimes(this.ddl_end);
+				DataSet dataSet = Helper.Readxml(VarHelper.Other1Xmlpath);
 				this.cb_other1.DataSource = dataSet;
 				this.cb_other1.DataTextField = "name";
 				this.cb_other1.DataValueField = "value";
 				this.cb_other1.DataBind();
-				DataSet dataSet2 = Book.Helper.Readxml(Book.VarHelper.Other2Xmlpath);
+				DataSet dataSet2 = Helper.Readxml(VarHelper.Other2Xmlpath);
 				this.rbl_types.DataSource = dataSet2;
 				this.rbl_types.DataTextField = "name";
 				this.rbl_types.DataValueField = "value";
@@ -108,7 +108,7 @@ namespace Book.m
 				bool flag = int.Parse(dataRow["userid"].ToString()) != this.uid && !RoleHelper.IsAudit;
 				if (flag)
 				{
-					Book.Helper.Result(this, "无权编辑", "default.aspx");
+					Helper.Result(this, "无权编辑", "default.aspx");
 					return;
 				}
 				string value = dataRow["aid"].ToString();
@@ -171,7 +171,7 @@ namespace Book.m
 				{
 					this.rbl_types.SelectedIndex = 0;
 				}
-				Book.Helper.SetCheckBoxListText(dataRow["others1"].ToString(), this.cb_other1);
+				Helper.SetCheckBoxListText(dataRow["others1"].ToString(), this.cb_other1);
 				this.txt_notice.Text = dataRow["notice"].ToString();
 				this.txt_specialrequire.Text = dataRow["Specialrequire"].ToString();
 				this._hf_attend = dataRow["attend"].ToString();
@@ -197,10 +197,10 @@ namespace Book.m
 			int ownerId = int.Parse(currentInfo.Tables[0].Rows[0]["userid"].ToString());
 			if (ownerId != this.uid && !RoleHelper.IsAudit)
 			{
-				Book.Helper.Result(this, "无权编辑", "default.aspx");
+				Helper.Result(this, "无权编辑", "default.aspx");
 				return;
 			}
-			string checkBoxListText = Book.Helper.GetCheckBoxListText(this.cb_other1);
+			string checkBoxListText = Helper.GetCheckBoxListText(this.cb_other1);
 			DateTime dateTime = DateTime.Now;
 			DateTime dateTime2 = DateTime.Now;
 			string value = this.ddl_room.SelectedItem.Value;
@@ -216,7 +216,7 @@ namespace Book.m
 			dateTime2 = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_end.SelectedValue);
 			if (dateTime >= dateTime2)
 			{
-				Book.Helper.Result(this, "开始时间必须小于结束时间");
+				Helper.Result(this, "开始时间必须小于结束时间");
 				return;
 			}
 			string strSQL = string.Concat(new string[]
@@ -256,9 +256,9 @@ namespace Book.m
 			string text12 = "";
 			string text13 = "";
 			string text14 = "";
-			text10 = Book.Helper.GetCheckBoxListValue(this.cb_other1);
-			text11 = Book.Helper.GetWebconfig("alwaysentto");
-			bool flag4 = Book.Helper.GetWebconfig("issendmail") == "1" || Book.Helper.GetWebconfig("issendmeetingrequest") == "1";
+			text10 = Helper.GetCheckBoxListValue(this.cb_other1);
+			text11 = Helper.GetWebconfig("alwaysentto");
+			bool flag4 = Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1";
 			if (flag4)
 			{
 				bool flag5 = text4.Contains(";");
@@ -287,13 +287,13 @@ namespace Book.m
 					}
 				}
 			}
-			text13 = Book.Helper.FormatEmail(text6 + ";" + text12 + ";" + this.txt_notice.Text);
-			bool flag7 = Book.Helper.GetWebconfig("issendmail") == "1";
+			text13 = Helper.FormatEmail(text6 + ";" + text12 + ";" + this.txt_notice.Text);
+			bool flag7 = Helper.GetWebconfig("issendmail") == "1";
 			if (flag7)
 			{
 				text14 = text13 + ";" + text11 + ";" + text10;
 			}
-			bool flag8 = Book.Helper.GetWebconfig("issendmeetingrequest") == "1";
+			bool flag8 = Helper.GetWebconfig("issendmeetingrequest") == "1";
 			if (flag8)
 			{
 				text14 = text13;
@@ -310,24 +310,24 @@ namespace Book.m
 			}
 			string strGuid = Guid.NewGuid().ToString();
 			int num = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + this.id.ToString()).ToString()) + 5;
-			Book.BLL.Booklisthelper.UpdateBooklist(this.id, this.username, DateTime.Now, DateTime.Parse(this.txt_start.Text), dateTime, dateTime2, text7, text8, text9, text6, base.Request["total"], this.txt_title.Text, text, value, text2, value3, text3, value4, checkBoxListText, base.Request["meetingtype"], text4, text5, this.txt_notice.Text, this.txt_specialrequire.Text, text13, process, value2, num);
+			Booklisthelper.UpdateBooklist(this.id, this.username, DateTime.Now, DateTime.Parse(this.txt_start.Text), dateTime, dateTime2, text7, text8, text9, text6, base.Request["total"], this.txt_title.Text, text, value, text2, value3, text3, value4, checkBoxListText, base.Request["meetingtype"], text4, text5, this.txt_notice.Text, this.txt_specialrequire.Text, text13, process, value2, num);
 			string s = this.id.ToString();
 			string body = "";
-			bool flag10 = Book.Helper.GetWebconfig("issendmail") == "1" || Book.Helper.GetWebconfig("issendmeetingrequest") == "1";
+			bool flag10 = Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1";
 			if (flag10)
 			{
 				body = MailHelper.GetMailContent(int.Parse(s.ToString()));
 			}
-			bool flag11 = Book.Helper.IsSendmail && text14 != "";
+			bool flag11 = Helper.IsSendmail && text14 != "";
 			if (flag11)
 			{
 				string subject = "[Update BookID:" + this.id.ToString() + "]" + text7 + "更新了会议室 " + text;
-				Book.Helper.Sendmail(text14, subject, body);
+				Helper.Sendmail(text14, subject, body);
 			}
-			bool flag12 = Book.Helper.GetWebconfig("issendmeetingrequest") == "1";
+			bool flag12 = Helper.GetWebconfig("issendmeetingrequest") == "1";
 			if (flag12)
 			{
-				string text18 = Book.Helper.ReadConfigValue(Book.Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
+				string text18 = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
 				try
 				{
 					string text19 = text12.Replace(this.hf_myemail.Value, "");
@@ -353,10 +353,10 @@ namespace Book.m
 					base.Response.Write(ex.ToString());
 				}
 				string subject2 = "[Update BookID:" + this.id.ToString() + "]" + text7 + "更新了会议室 " + text;
-				Book.Helper.Sendmail(text10 + ";" + text11, subject2, body);
+				Helper.Sendmail(text10 + ";" + text11, subject2, body);
 			}
 			base.Session["c"] = null;
-			Book.Helper.Result(this, "预定成功", "Mybook.aspx");
+			Helper.Result(this, "预定成功", "Mybook.aspx");
 		}
 	}
 }

@@ -21,7 +21,7 @@ namespace Book.m
 
 		protected void Page_Load(object sender, EventArgs e)
 		{
-			this.uid = Book.UserHelper.GetUserId;
+			this.uid = UserHelper.GetUserId;
 			bool flag = !this.Page.IsPostBack;
 			if (flag)
 			{

@@ -35,8 +35,8 @@ namespace Book.m
             }
             // Loads one extra day on each side so the per-day filter in ValidDateIsOk sees every
             // booking that starts on the new start date.
-            dt = MOService.GetOutlookCalendarExt(int.Parse(roomid), start.AddDays(-1), end.AddDays(+1), "room");
-            if (MOService.IsRoomFree2(oStart, oEnd, start, end, dt, isRoomChange))
+            dt = global::Book.BLL.MOService.GetOutlookCalendarExt(int.Parse(roomid), start.AddDays(-1), end.AddDays(+1), "room");
+            if (global::Book.BLL.MOService.IsRoomFree2(oStart, oEnd, start, end, dt, isRoomChange))
             {
                 Response.Write("1");
             }

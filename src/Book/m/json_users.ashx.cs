@@ -1,6 +1,6 @@
 namespace Book.m
 {
-	using Book.BLL;
+	using global::Book.BLL;
 	using System;
 	using System.CodeDom.Compiler;
 	using System.Data;

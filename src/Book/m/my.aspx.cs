@@ -1,4 +1,3 @@
-using Book.Inc;
 using System;
 using System.Data;
 using System.Linq;

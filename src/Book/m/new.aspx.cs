@@ -7,9 +7,6 @@ using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using Book.BLL;
-using Book.Inc;
-using Book.Inc.Service;
-using Book.Model;
 
 namespace Book.m
 {
@@ -109,8 +106,6 @@ namespace Book.m
            , "0"
            , ""
            , "0"
-           , ""
-           , ""
            , ""
            , ""
            , ""

@@ -1,4 +1,3 @@
-using Book.Model;
 using System;
 using System.Web;
 using System.Web.UI;

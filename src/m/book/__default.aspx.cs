@@ -1,6 +1,4 @@
 using Book.BLL;
-using Book.Inc;
-using Book.Inc.Service;
 using Book.m.menu;
 using System;
 using System.Data;

@@ -7,7 +7,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using Book.BLL;
-using Book.Entity;
 using System.Net.Mail;
 
 namespace m.book
