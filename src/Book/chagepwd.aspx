@@ -1,0 +1,16 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="Worklog.chagepwd" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server">
+    <meta charset="utf-8" />
+    <title>修改密码</title>
+</head>
+<body>
+    <form id="form1" runat="server">
+        <h2>修改密码</h2>
+        <p>新密码：<asp:TextBox ID="pwd" runat="server" TextMode="Password"></asp:TextBox>
+            <asp:RequiredFieldValidator ID="RequiredFieldValidator3" runat="server" ControlToValidate="pwd" ErrorMessage="*"></asp:RequiredFieldValidator></p>
+        <p><asp:Button ID="btn_submit" runat="server" Text="修改" OnClick="btn_submit_Click" /></p>
+    </form>
+</body>
+</html>
