@@ -33,7 +33,7 @@ intro  ,
 
 (
 CASE others2
-WHEN '外部会议;' THEN '外部会议'
+WHEN '外部会议' THEN '外部会议'
 ELSE '内部会议' END) as prop 
 from book_booklist  where   datediff(day,begintime,getdate())=0 and   begintime>getdate()    and process<>'2' and process<>'4'  and roomid=" + roomid.ToString() + "   order by begintime asc   ").Tables[0];
 

@@ -58,8 +58,8 @@ namespace Book.Wap.ajax
             string con = @" select  id, rec, begintime, endtime, roomname,
                       intro AS title, userid, contactname  ";
           
-            strSql = con + " from book_booklist   where begintime>'" + dtstart + "' and    rec=''  union  ";
-            strSql = strSql + con + " from book_booklist   where  rec<>''  and begintime<'" + dtend.AddDays(1) + "'";
+            strSql = con + " from book_booklist   where begintime>'" + dtstart + "' and process<>2 and process<>4 and    rec=''  union  ";
+            strSql = strSql + con + " from book_booklist   where process<>2 and process<>4 and  rec<>''  and begintime<'" + dtend.AddDays(1) + "'";
 
             System.Data.SqlClient.SqlDataAdapter sda = new System.Data.SqlClient.SqlDataAdapter(strSql, Helper.GetCon("connectionstring"));
 

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" CodeBehind="GetAjaxBookList.ashx.cs" Class="Book.GetAjaxBookList" %>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" CodeBehind="GetAjaxCurrentBook.ashx.cs" Class="Book.GetAjaxCurrentBook" %>

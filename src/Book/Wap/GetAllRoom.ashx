@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" CodeBehind="GetAllRoom.ashx.cs" Class="Book.Wap.GetAllRoom" %>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" CodeBehind="GetNextBook.ashx.cs" Class="Book.Wap.GetNextBook" %>

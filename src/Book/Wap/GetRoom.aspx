@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="true" CodeBehind="GetRoom.aspx.cs" Inherits="Book.Wap.GetRoom" %>

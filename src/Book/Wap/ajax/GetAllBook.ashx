@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" CodeBehind="GetAllBook.ashx.cs" Class="Book.Wap.ajax.GetAllBook" %>
