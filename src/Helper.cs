@@ -330,11 +330,11 @@ public class Helper
     }
 
     /// <summary>
-    /// Drops the empty parts of a ';' list, so "1;2;;" becomes "1;2".
+    /// A ',' list of the non-empty parts of a ';' list, so "1;2;;" becomes "1,2".
     /// </summary>
     public static string FormatIds(string ids)
     {
-        return string.Join(";", ids.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
+        return string.Join(",", ids.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
     }
 
     static Random _rand = new Random();

@@ -62,11 +62,11 @@ namespace Book.Report
             hl_today2.Text = ds.Tables[3].Rows[0][0].ToString();
             hl_today3.Text = ds.Tables[4].Rows[0][0].ToString();
 
-            hl_yestoday.NavigateUrl = "default.aspx?dt=" + Server.UrlEncode(dt2.ToString("yyyy-MM-dd"));
-            hl_today.NavigateUrl = "default.aspx?dt=" + Server.UrlEncode(dt1.ToString("yyyy-MM-dd"));
-            hl_tomorroy.NavigateUrl = "default.aspx?dt=" + Server.UrlEncode(dt3.ToString("yyyy-MM-dd"));
-            hl_today2.NavigateUrl = "default.aspx?dt=" + Server.UrlEncode(dt4.ToString("yyyy-MM-dd"));
-            hl_today3.NavigateUrl = "default.aspx?dt=" + Server.UrlEncode(dt5.ToString("yyyy-MM-dd"));
+            hl_yestoday.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt2.ToString("yyyy-MM-dd"));
+            hl_today.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt1.ToString("yyyy-MM-dd"));
+            hl_tomorroy.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt3.ToString("yyyy-MM-dd"));
+            hl_today2.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt4.ToString("yyyy-MM-dd"));
+            hl_today3.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt5.ToString("yyyy-MM-dd"));
 
             hl_yestoday.Attributes.Add("data", dt2.ToString("yyyy-MM-dd"));
             hl_today.Attributes.Add("data", dt1.ToString("yyyy-MM-dd"));

@@ -47,7 +47,7 @@ namespace Book.UserControls
         }
         public void setCurrentMonth(int month)
         {
-            foreach (WebControl wc in ph_month.Controls)
+            foreach (Control wc in ph_month.Controls)
             {
                 if (wc is LinkButton)
                 {

@@ -1,0 +1,8 @@
+<%@ Page Language="C#" MasterPageFile="~/Report/Report.Master" AutoEventWireup="true" CodeBehind="UsingRating.aspx.cs" Inherits="Book.Report.UsingRating" %>
+<%@ Register Src="~/UserControls/Rpt.ascx" TagPrefix="uc" TagName="Rpt" %>
+<asp:Content ID="Content1" ContentPlaceHolderID="cont_form" runat="server">
+    <h3>会议室使用率</h3>
+    <uc:Rpt ID="Rpt1" runat="server" />
+    <table class="data" id="tb_data"></table>
+    <script>rpt('userate');</script>
+</asp:Content>

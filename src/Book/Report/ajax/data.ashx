@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" CodeBehind="data.ashx.cs" Class="Book.Report.ajax.data" %>
