@@ -290,11 +290,20 @@ public class Browser
             form[Name(form.Keys, f.Key)] = f.Value;
         }
         string b = Name(buttons.Keys, button);
-        if (!buttons.ContainsKey(b))
+        // a link or an AutoPostBack list posts its name as __EVENTTARGET through the page's script
+        List<string> targets = Regex.Matches(Body, "__doPostBack\\(\\\\?&#39;([^&\\\\]*)").Cast<Match>().Select(m => m.Groups[1].Value).ToList();
+        if (buttons.ContainsKey(b))
+        {
+            form[b] = buttons[b];
+        }
+        else if (targets.Contains(Name(targets, button)))
+        {
+            form["__EVENTTARGET"] = Name(targets, button);
+        }
+        else
         {
             throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
         }
-        form[b] = buttons[b];
         string action = WebUtility.HtmlDecode(Attr(Regex.Match(Body, "<form[^>]*>").Value, "action"));
         return Send(new Uri(new Uri(Url), action), string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
     }
