@@ -236,10 +236,14 @@ public class Helper
     }
 
     /// <summary>
-    /// Sends over SMTP, or over Exchange when isusenetsendmail is "0".
+    /// Sends over SMTP, or over Exchange when isusenetsendmail is "0"; nothing when to holds no address.
     /// </summary>
     public static void Sendmail(string to, string subject, string body)
     {
+        if (FormatEmail(to).Replace(";", "") == "")
+        {
+            return;
+        }
         if (GetWebconfig("isusenetsendmail") == "0")
         {
             SendmailViaEWS(to, subject, body);

@@ -253,7 +253,8 @@ public class Browser
     }
 
     /// <summary>
-    /// GETs the page, then posts its form back as a browser does when the button is clicked: every
+    /// GETs the page, then posts its form back as a browser does when the button is clicked (or the
+    /// control that posts back by itself, named as button, is changed): every
     /// field with its current value, overridden by fields (matched by name, or by the end of a
     /// name inside a master page, "…$name").
     /// </summary>
@@ -290,11 +291,18 @@ public class Browser
             form[Name(form.Keys, f.Key)] = f.Value;
         }
         string b = Name(buttons.Keys, button);
-        if (!buttons.ContainsKey(b))
+        if (buttons.ContainsKey(b))
+        {
+            form[b] = buttons[b];
+        }
+        else if (form.ContainsKey(Name(form.Keys, button)))
+        {
+            form["__EVENTTARGET"] = Name(form.Keys, button);  // a control that posts back by itself
+        }
+        else
         {
             throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
         }
-        form[b] = buttons[b];
         string action = WebUtility.HtmlDecode(Attr(Regex.Match(Body, "<form[^>]*>").Value, "action"));
         return Send(new Uri(new Uri(Url), action), string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
     }

@@ -118,7 +118,6 @@ namespace Book.Book
             string attendlisttext = "";
             string numbers = "1";
 
-            DateTime dt1 = DateTime.Parse(this.txt_startdate.Text);
 
 
             DateTime dtstart;
@@ -300,6 +299,11 @@ namespace Book.Book
 
             #region 添加会议室，将返回最新的ID
             object returnid = BLL.Booklisthelper.InsertBooklist(displayName, Convert.ToInt32(uid), DateTime.Now, DateTime.Parse(txt_startdate.Text), dtstart, dtend, txt_contactname.Text, txt_contactdept.Text, txt_contacttel.Text, txt_contactemail.Text, numbers, txt_intro.Text, roomname, roomid, pcname, pcid, projectorname, projectorid, otherocr, other2ocr, attendlistvalue, attendlisttext, notice, specialrequire, attendmailto4mail, Convert.ToInt32(process), guid, aidstrlist);
+            if (!string.IsNullOrEmpty(Request["rec"]))
+            {
+                //重复规则（AddBookOccur）里的$$是新预定的ID
+                DBHelper.Instance.ExeNonquery(" update book_booklist set rec=@rec, txt=@txt where id=" + returnid, new SqlParameter[] { new SqlParameter("@rec", Request["rec"].Replace("$$", returnid.ToString())), new SqlParameter("@txt", Request["tip"] ?? "") });
+            }
             #endregion
 
             #region 生成邮件内容
@@ -326,7 +330,7 @@ namespace Book.Book
                 string tmid = ((object)Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail")).ToString();
                 try
                 {
-                    string attendtos = attendmailto4ics.Replace(hf_myemail.Value, "");
+                    string attendtos = hf_myemail.Value == "" ? attendmailto4ics : attendmailto4ics.Replace(hf_myemail.Value, "");
                     if (attendtos.Contains("@"))
                     {
                         MailHelper.SendMeetingRequest(dtstart, dtend, roomname, txt_intro.Text, txt_specialrequire.Text.Replace("\r\n", " "), attendtos.Replace(";", ",").Split(','), guid, false, displayName, hf_myemail.Value, false, 0);

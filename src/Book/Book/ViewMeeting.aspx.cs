@@ -16,7 +16,7 @@ namespace Book.Book
 
         protected void Page_Load(object sender, EventArgs e)
         {
-            string todept = (Server.UrlDecode(Request.QueryString["dept"]) ?? "").Replace("'", "''");
+            string todept = (Request.QueryString["dept"] ?? "").Replace("'", "''");
             string dt = (Server.UrlDecode(Request.QueryString["dt"]) ?? "").Replace("'", "''");
 
             string sql = @" select contactname,intro,contactdept,numbers, DATEDIFF(HOUR,begintime,endtime) as during from book_booklist where process<>2 and process<>4 and contactdept='" + todept + "' and DATEDIFF(d,begintime,'"+dt+"')=0 ";

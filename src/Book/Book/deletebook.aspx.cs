@@ -50,7 +50,7 @@ namespace Book.Book
                 ViewState["contactname"] = drv["contactname"].ToString();
                 if (int.Parse(drv["userid"].ToString()) != uid && !RoleHelper.IsAudit)
                 {
-                    Response.Redirect("deny.aspx", true);
+                    Response.Redirect("../deny.aspx", true);
                 }
             }
         }
@@ -88,7 +88,7 @@ namespace Book.Book
             {
                 try
                 {
-                    to = Helper.FormatEmail(to + ";" + alwaysentto);
+                    to = Helper.FormatEmail(to + ";" + (Helper.GetWebconfig("issendmeetingrequest") == "1" ? "" : alwaysentto));
                     Helper.Sendmail(to, Subject, mailBody);
                 }
                 catch
@@ -102,7 +102,7 @@ namespace Book.Book
                 {
                     try
                     {
-                        string msgto2 = Helper.FormatEmail(ViewState["cc"].ToString()).Replace(hf_myemail.Value, "");
+                        string msgto2 = hf_myemail.Value == "" ? Helper.FormatEmail(ViewState["cc"].ToString()) : Helper.FormatEmail(ViewState["cc"].ToString()).Replace(hf_myemail.Value, "");
                         if (msgto2.Contains("@"))
                         {
                             MailHelper.SendMeetingRequest(DateTime.Parse(ViewState["begintime"].ToString()), DateTime.Parse(ViewState["endtime"].ToString()), ViewState["roomname"].ToString(), "[Cancel]" + ViewState["intro"].ToString(), "", msgto2.Replace(";", ",").Split(','), ViewState["guid"].ToString(), true, username, hf_myemail.Value, false, seq);

@@ -286,7 +286,7 @@ namespace Book.Book
                 try
                 {
                     string admin = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
-                    string msgto2 = to.Replace(hf_myemail.Value, "");
+                    string msgto2 = hf_myemail.Value == "" ? to : to.Replace(hf_myemail.Value, "");
                     if (msgto2.Contains("@"))
                     {
                         MailHelper.SendMeetingRequest(datetimestart, datetimeend, roomname, txt_intro.Text, txt_specialrequire.Text.Replace("\r\n", " "), msgto2.Replace(";", ",").Split(','), guid, false, displayname, hf_myemail.Value, false, seq);

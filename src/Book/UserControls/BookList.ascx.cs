@@ -106,11 +106,11 @@ namespace Book.UserControls
             // next first load.
             if (cb_autohide.Checked)
             {
-                Response.Redirect("mybook.aspx?autohide=1");
+                Response.Redirect(Request.FilePath + "?autohide=1");
             }
             else
             {
-                Response.Redirect("Mybook.aspx?autohide=0");
+                Response.Redirect(Request.FilePath + "?autohide=0");
             }
         }
     }
