@@ -317,7 +317,7 @@ public class BookingTests
         Assert.Contains("editbook.aspx?id=" + Last(room), mine);
         Assert.DoesNotContain("旧会13", b.Get("book/mybook.aspx?autohide=1"));
 
-        other.PostBack("book/AllBook.aspx", F("ctl00$cont_form$BookList1$cb_autohide", "on"), "cb_autohide");
+        other.PostBack("book/AllBook.aspx", F("ctl00$cont_form$BookList1$cb_autohide", "on", "__EVENTTARGET", "ctl00$cont_form$BookList1$cb_autohide"), null);
         Assert.EndsWith("/AllBook.aspx?autohide=1", other.Url);
         Assert.Contains("新会13", other.Body);
         Assert.DoesNotContain("旧会13", other.Body);

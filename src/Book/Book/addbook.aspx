@@ -2,7 +2,7 @@
 <%@ Import Namespace="Book.BLL" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cont_form" runat="server">
     <script>
-        // The pop-ups (pickers, repeat rule) open in the frame below and call back into this page.
+        // The pickers open in their own window and fill this form; the repeat rule opens in the frame below.
         var layer = {
             open: function (url) { var f = document.getElementById('pop'); f.src = url; f.style.display = 'block'; },
             getFrameIndex: function () { return 0; },
@@ -13,9 +13,7 @@
         function slot() {
             return 'dt=' + $f('<%= txt_startdate.ClientID %>').value + '&starttime=' + $f('<%= ddl_starttime.ClientID %>').value + '&endtime=' + $f('<%= ddl_endtime.ClientID %>').value;
         }
-        function SetRoom(id, name, aid) { $f('hf_roomid').value = id; $f('hf_roomname').value = name; $f('hf_aid').value = aid || ''; $f('<%= txt_room.ClientID %>').value = name; layer.close(); }
-        function SetPc(id, name) { $f('hf_pcid').value = id; $f('<%= txt_pc.ClientID %>').value = name; layer.close(); }
-        function SetProjector(id, name) { $f('hf_projectorid').value = id; $f('<%= txt_projector.ClientID %>').value = name; layer.close(); }
+        function openPicker(url) { window.open(url, 'picker', 'width=760,height=460,scrollbars=yes'); }
         // One user from Popup2: uid$username$displayname$dept$tel$email$staffcode
         function SetOpValue(v) {
             var u = v.split('$');
@@ -47,10 +45,10 @@
         <tr><td>时间</td><td><asp:DropDownList ID="ddl_starttime" runat="server"></asp:DropDownList> - <asp:DropDownList ID="ddl_endtime" runat="server"></asp:DropDownList>
             <% if (BookHelper.canRpt(uid) == "1") { %> <a href="javascript:void(0)" onclick="layer.open('AddBookOccur.aspx')">重复</a> <span id="rec_text"><%: Request["tip"] %></span><% } %></td></tr>
         <tr><td>会议类型</td><td><asp:CheckBoxList ID="cb_other2" runat="server" RepeatDirection="Horizontal"></asp:CheckBoxList></td></tr>
-        <tr><td>会议室</td><td><asp:TextBox ID="txt_room" runat="server"></asp:TextBox> <a href="javascript:void(0)" onclick="layer.open('Pop_Room.aspx?' + slot() + '&roomid=' + $f('hf_roomid').value)">选择</a></td></tr>
-        <tr style="<%= pc_count == "0" && !IsPostBack ? "display:none" : "" %>"><td>笔记本</td><td><asp:TextBox ID="txt_pc" runat="server"></asp:TextBox> <a href="javascript:void(0)" onclick="layer.open('Pop_Pc.aspx?' + slot())">选择</a></td></tr>
-        <tr style="<%= projector_count == "0" && !IsPostBack ? "display:none" : "" %>"><td>投影仪</td><td><asp:TextBox ID="txt_projector" runat="server"></asp:TextBox> <a href="javascript:void(0)" onclick="layer.open('Pop_Projector.aspx?' + slot())">选择</a></td></tr>
-        <tr><td>参会人员</td><td><span id="attend_text"><%: Request["hf_attend_text"] %></span> <a href="javascript:void(0)" onclick="layer.open('Popup2.aspx')">添加</a> <a href="javascript:void(0)" onclick="clearAttend()">清空</a></td></tr>
+        <tr><td>会议室</td><td><asp:TextBox ID="txt_room" runat="server"></asp:TextBox> <a href="javascript:void(0)" onclick="openPicker('Pop_Room.aspx?' + slot() + ($f('hf_roomid').value ? '&roomid=' + $f('hf_roomid').value : ''))">选择</a></td></tr>
+        <tr style="<%= pc_count == "0" && !IsPostBack ? "display:none" : "" %>"><td>笔记本</td><td><asp:TextBox ID="txt_pc" runat="server"></asp:TextBox> <a href="javascript:void(0)" onclick="openPicker('Pop_Pc.aspx?' + slot())">选择</a></td></tr>
+        <tr style="<%= projector_count == "0" && !IsPostBack ? "display:none" : "" %>"><td>投影仪</td><td><asp:TextBox ID="txt_projector" runat="server"></asp:TextBox> <a href="javascript:void(0)" onclick="openPicker('Pop_Projector.aspx?' + slot())">选择</a></td></tr>
+        <tr><td>参会人员</td><td><span id="attend_text"><%: Request["hf_attend_text"] %></span> <a href="javascript:void(0)" onclick="openPicker('Popup2.aspx?t=open')">添加</a> <a href="javascript:void(0)" onclick="clearAttend()">清空</a></td></tr>
         <tr><td>服务</td><td><asp:CheckBoxList ID="cb_other1" runat="server" RepeatDirection="Horizontal"></asp:CheckBoxList></td></tr>
         <tr><td>特殊要求</td><td><asp:TextBox ID="txt_specialrequire" runat="server" TextMode="MultiLine" Width="400"></asp:TextBox></td></tr>
         <tr><td>通知邮件</td><td><asp:TextBox ID="txt_notice" runat="server" Width="400"></asp:TextBox></td></tr>
