@@ -255,11 +255,15 @@ public class Browser
     /// <summary>
     /// GETs the page, then posts its form back as a browser does when the button is clicked: every
     /// field with its current value, overridden by fields (matched by name, or by the end of a
-    /// name inside a master page, "…$name").
+    /// name inside a master page, "…$name"). A null url posts back the page already open; a null
+    /// button posts the form as a script's __doPostBack does (its fields among the given ones).
     /// </summary>
     public string PostBack(string url, IDictionary<string, string> fields, string button)
     {
-        Get(url);
+        if (url != null)
+        {
+            Get(url);
+        }
         Dictionary<string, string> form = new Dictionary<string, string>();
         Dictionary<string, string> buttons = new Dictionary<string, string>();
         foreach (Match m in Regex.Matches(Body, "<input[^>]*>"))
@@ -289,12 +293,15 @@ public class Browser
         {
             form[Name(form.Keys, f.Key)] = f.Value;
         }
-        string b = Name(buttons.Keys, button);
-        if (!buttons.ContainsKey(b))
+        if (button != null)
         {
-            throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
+            string b = Name(buttons.Keys, button);
+            if (!buttons.ContainsKey(b))
+            {
+                throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
+            }
+            form[b] = buttons[b];
         }
-        form[b] = buttons[b];
         string action = WebUtility.HtmlDecode(Attr(Regex.Match(Body, "<form[^>]*>").Value, "action"));
         return Send(new Uri(new Uri(Url), action), string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
     }

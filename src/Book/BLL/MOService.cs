@@ -212,10 +212,10 @@ namespace Book.BLL
                      contactemail, contactdept, contacttel ,others2 ";
             // Single bookings need only to begin after dtstart; there is no upper bound, and the
             // expander is given dtend to limit them.
-            _sql = p + " from book_booklist   where begintime>'" + dtstart.ToString() + "'" + " and roomid=" + catid + " and  rec=''  union  ";
+            _sql = p + " from book_booklist   where begintime>'" + dtstart.ToString() + "'" + " and roomid=" + catid + " and process<>2 and process<>4 and  rec=''  union  ";
 
             // Recurring rows are fetched if they begin before dtend plus one day.
-            _sql = _sql + p + " from book_booklist   where   roomid=" + catid + " and  rec<>''  and begintime<'" + dtend.AddDays(1).ToString() + "'";
+            _sql = _sql + p + " from book_booklist   where   roomid=" + catid + " and process<>2 and process<>4 and  rec<>''  and begintime<'" + dtend.AddDays(1).ToString() + "'";
 
             SqlDataAdapter sda = new SqlDataAdapter(_sql, Helper.GetCon("connectionstring"));
             sda.Fill(dt);

@@ -43,7 +43,7 @@ select book_booklist.id,
          book_booklist.intro+'['+book_booklist.contactdept +' '+ contactname+' '+book_booklist.contacttel+',ID'+Convert(nvarchar(20),book_booklist.id)+']' as title 
          from book_booklist  
           where begintime>@start and begintime<@end and
-            process<>2 and process<>4  and   mgr+attend like '%'+@name+';%'";
+            process<>2 and process<>4  and   ';'+mgr+attend like '%;'+@name+';%'";
             DataTable table = new DataTable();
             System.Data.SqlClient.SqlDataAdapter mySqlDataAdapter = new System.Data.SqlClient.SqlDataAdapter(strinit, Helper.GetCon("connectionstring"));
             mySqlDataAdapter.SelectCommand.Parameters.AddWithValue("@start", start);
@@ -74,6 +74,7 @@ select book_booklist.id,
             if (string.IsNullOrEmpty(TextBox1.Value))
             {
                 dpl_day.StartDate = System.DateTime.Now;
+                TextBox1.Value = DateTime.Now.ToString("yyyy-MM-dd");
             }
             else
             {

@@ -36,7 +36,7 @@ namespace Book.Book
             //获取当前会议状态
             string sql = " select begintime,endtime,contactname,intro,roomid from book_booklist    where  begintime<getdate() and endtime>=getdate() and  process in (1,3,5) ";
             sql += " ; ";
-            sql += " select  top 1  begintime,endtime,contactname,intro,roomid from book_booklist    where   begintime>GETDATE()  and  DATEDIFF(d,endtime,GETDATE())=0    and   process in (1,3,5)      order by begintime asc  ";
+            sql += " select  begintime,endtime,contactname,intro,roomid from book_booklist    where   begintime>GETDATE()  and  DATEDIFF(d,endtime,GETDATE())=0    and   process in (1,3,5)      order by begintime asc  ";
 
             currMeeting = DBHelper.Instance.ExeDataSet(sql);
             gv_room.DataSource = GetRoomData();

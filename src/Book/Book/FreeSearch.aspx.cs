@@ -31,7 +31,7 @@ namespace Book.Book
         
         public string prev2 = "";
 
-        protected void Page_PreRender(object sender, EventArgs e)
+        protected void Page_Load(object sender, EventArgs e)
         {
             DataTable dt = Helper.ReadConfigXml("~/app_data/RoomProperty.xml");
 
@@ -42,6 +42,10 @@ namespace Book.Book
             numhead = Helper.ReadConfigValue(dt, "num").ToString();
             prev1 = Helper.ReadConfigValue(dt, "prev1").ToString();
             prev2 = Helper.ReadConfigValue(dt, "prev2").ToString();
+        }
+
+        protected void Page_PreRender(object sender, EventArgs e)
+        {
 
 
            

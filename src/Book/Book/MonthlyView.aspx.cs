@@ -130,7 +130,7 @@ order by book_categories.catname asc ";
             string month=wd.Substring(5,2);
             string day=wd.Substring(8,2);
 
-            Response.Redirect("monthview.aspx?dt=" + Server.UrlEncode( year+"-"+month+"-"+day));
+            Response.Redirect("MonthlyView.aspx?dt=" + Server.UrlEncode( year+"-"+month+"-"+day));
         }
 
         protected void btn_next_Click(object sender, EventArgs e)
@@ -142,7 +142,7 @@ order by book_categories.catname asc ";
             string month = wd.Substring(5, 2);
             string day = wd.Substring(8, 2);
 
-            Response.Redirect("monthview.aspx?dt=" + Server.UrlEncode(year + "-" + month + "-" + day));
+            Response.Redirect("MonthlyView.aspx?dt=" + Server.UrlEncode(year + "-" + month + "-" + day));
         }
 
         protected void ddl_room_SelectedIndexChanged(object sender, EventArgs e)
@@ -158,7 +158,7 @@ order by book_categories.catname asc ";
 
 
 
-            Response.Redirect("monthview.aspx?roomid=" + ddl_room.SelectedValue + "&dt=" + dt);
+            Response.Redirect("MonthlyView.aspx?roomid=" + ddl_room.SelectedValue + "&dt=" + dt);
         }
 
     }

@@ -128,7 +128,7 @@ order by book_categories.catname asc ";
             string month=wd.Substring(5,2);
             string day=wd.Substring(8,2);
 
-            Response.Redirect("MonthlyView.aspx?dt=" + Server.UrlEncode( year+"-"+month+"-"+day));
+            Response.Redirect("room_cal.aspx?dt=" + Server.UrlEncode( year+"-"+month+"-"+day));
         }
 
         protected void btn_next_Click(object sender, EventArgs e)
@@ -140,7 +140,7 @@ order by book_categories.catname asc ";
             string month = wd.Substring(5, 2);
             string day = wd.Substring(8, 2);
 
-            Response.Redirect("MonthlyView.aspx?dt=" + Server.UrlEncode(year + "-" + month + "-" + day));
+            Response.Redirect("room_cal.aspx?dt=" + Server.UrlEncode(year + "-" + month + "-" + day));
         }
 
         protected void ddl_room_SelectedIndexChanged(object sender, EventArgs e)
@@ -156,7 +156,7 @@ order by book_categories.catname asc ";
 
 
 
-            Response.Redirect("MonthlyView.aspx?roomid=" + ddl_room.SelectedValue + "&dt=" + dt);
+            Response.Redirect("room_cal.aspx?roomid=" + ddl_room.SelectedValue + "&dt=" + dt);
         }
 
     }

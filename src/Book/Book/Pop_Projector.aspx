@@ -1,0 +1,33 @@
+<%@ Page Language="C#" AutoEventWireup="true" CodeBehind="Pop_Projector.aspx.cs" Inherits="Book.Book.Pop_Projector" %>
+<!DOCTYPE html>
+<html>
+<head>
+    <meta charset="utf-8" />
+    <title>选择投影仪</title>
+    <script>
+        // Hands the chosen item back to the booking form that opened this picker (a window or a frame):
+        // its fields are found by name, also inside a master page ("…$name").
+        function pick(values) {
+            var o = window.opener || window.parent, d = o.document;
+            for (var n in values) {
+                var e = d.querySelector('[name="' + n + '"],[name$="$' + n + '"]');
+                if (e) { e.value = values[n]; }
+            }
+            if (window.opener) { window.close(); }
+            return false;
+        }
+    </script>
+</head>
+<body>
+    <form id="form1" runat="server">
+        <p><%= _start.ToString("yyyy-MM-dd HH:mm") %> - <%= _end.ToString("HH:mm") %>
+            区域：<asp:DropDownList ID="ddl_area" runat="server" AutoPostBack="true" OnSelectedIndexChanged="ddl_area_SelectedIndexChanged"></asp:DropDownList></p>
+        <asp:GridView ID="gv_pc" runat="server" AutoGenerateColumns="false" EmptyDataText="没有投影仪">
+            <Columns>
+                <asp:TemplateField HeaderText="投影仪"><ItemTemplate><a href="#" onclick='return pick({ hf_projectorid: "<%# Eval("id") %>", txt_projector: "<%# HttpUtility.JavaScriptStringEncode(Eval("catname").ToString()) %>" });'><%# HttpUtility.HtmlEncode(Eval("catname")) %></a></ItemTemplate></asp:TemplateField>
+                <asp:TemplateField HeaderText="状态"><ItemTemplate><%# isFree(Eval("id")) %></ItemTemplate></asp:TemplateField>
+            </Columns>
+        </asp:GridView>
+    </form>
+</body>
+</html>

@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="true" CodeBehind="SaveRoomLayer.aspx.cs" Inherits="Book.Book.SaveRoomLayer" %>

@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="true" CodeBehind="json_dept.aspx.cs" Inherits="Book.Book.json_dept" %>

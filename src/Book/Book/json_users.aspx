@@ -1,0 +1,1 @@
+<%@ Page Language="C#" AutoEventWireup="true" CodeBehind="json_users.aspx.cs" Inherits="Book.Book.json_users" %>
