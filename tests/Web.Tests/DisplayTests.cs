@@ -34,7 +34,7 @@ public class DisplayTests
 
     DateTime Later(double part)
     {
-        return now.AddSeconds((midnight - now).TotalSeconds * part);
+        return now.AddSeconds(Math.Floor((midnight - now).TotalSeconds * part));
     }
 
     /// <summary>
