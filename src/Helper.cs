@@ -240,6 +240,11 @@ public class Helper
     /// </summary>
     public static void Sendmail(string to, string subject, string body)
     {
+        // Callers pass lists that may hold no address at all: nothing to send then.
+        if (FormatEmail(to).Trim(';') == "")
+        {
+            return;
+        }
         if (GetWebconfig("isusenetsendmail") == "0")
         {
             SendmailViaEWS(to, subject, body);

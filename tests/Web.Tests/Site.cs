@@ -290,11 +290,14 @@ public class Browser
             form[Name(form.Keys, f.Key)] = f.Value;
         }
         string b = Name(buttons.Keys, button);
-        if (!buttons.ContainsKey(b))
+        if (button != null && !buttons.ContainsKey(b))  // null: a postback that a control's script raises
         {
             throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
         }
-        form[b] = buttons[b];
+        if (button != null)
+        {
+            form[b] = buttons[b];
+        }
         string action = WebUtility.HtmlDecode(Attr(Regex.Match(Body, "<form[^>]*>").Value, "action"));
         return Send(new Uri(new Uri(Url), action), string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
     }

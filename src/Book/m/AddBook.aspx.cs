@@ -151,6 +151,7 @@ namespace Book.m
 			dataSet = DBHelper.Instance.ExeDataSet(strSQL);
 			System.Data.DataRow dataRow2 = dataSet.Tables[0].Rows[0];
 			string contactEmail = dataRow2["email"].ToString();
+			this.hf_myemail.Value = contactEmail;
 			string contactName = dataRow2["displayname"].ToString();
 			string department = dataRow2["Department"].ToString();
 			string tel = dataRow2["Tel"].ToString();

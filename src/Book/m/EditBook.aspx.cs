@@ -308,7 +308,7 @@ namespace Book.m
 			{
 				process = 5;
 			}
-			string strGuid = Guid.NewGuid().ToString();
+			string strGuid = this.hf_guid.Value;
 			int num = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + this.id.ToString()).ToString()) + 5;
 			Booklisthelper.UpdateBooklist(this.id, this.username, DateTime.Now, DateTime.Parse(this.txt_start.Text), dateTime, dateTime2, text7, text8, text9, text6, base.Request["total"], this.txt_title.Text, text, value, text2, value3, text3, value4, checkBoxListText, base.Request["meetingtype"], text4, text5, this.txt_notice.Text, this.txt_specialrequire.Text, text13, process, value2, num);
 			string s = this.id.ToString();

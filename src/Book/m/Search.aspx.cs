@@ -76,7 +76,7 @@ namespace Book.m
                     txt_key.Text = txt_key.Text.Substring(0, 19);
                 }
           
-            ss = ss + " and roomname+intro like '%" + txt_key.Text.Replace("'", "''") + " %' ";
+            ss = ss + " and roomname+intro like '%" + txt_key.Text.Replace("'", "''") + "%' ";
             }
 
 

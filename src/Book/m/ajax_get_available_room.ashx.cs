@@ -14,7 +14,7 @@ namespace Book.m
 	using System.Web.UI.HtmlControls;
 	using System.Web.UI.WebControls;
 
-	public class ajax_get_available_room : System.Web.UI.Page
+	public class ajax_get_available_room : System.Web.UI.Page, IRequiresSessionState
 	{
 		public class RoomInfo
 		{
@@ -39,7 +39,7 @@ namespace Book.m
 			sb.AppendLine("set @start='" + bookdatestart.ToString() + "'");
 			sb.AppendLine("set @end='" + bookdateend.ToString() + "'");
 			sb.AppendLine("select begintime,endtime ,roomid ,roomname, pcid,pcname, projectorid, projectorname from book_booklist where aid=" + int.Parse(aid).ToString() + " and   ");
-			sb.AppendLine(" (not (@end<=begintime or @start>=endtime) ) and (process=1 or process=5) ");
+			sb.AppendLine(" (not (@end<=begintime or @start>=endtime) ) and (process=1 or process=3 or process=5) ");
 			DataTable table = DBHelper.Instance.ExeDataSet(sb.ToString()).Tables[0];
 			ArrayList arrayList = new ArrayList();
 			foreach (KeyValuePair<string, string> kv in room)

@@ -111,14 +111,15 @@ namespace Book.m
            , ""
            , ""
            , ""
-           , ""
+           , txt_sr.Text
            , ""
            , 1
            , Guid.NewGuid().ToString()
            , dr2["areaid"].ToString()
            );
 
-            Helper.Result(this, "预定成功", "_mybook.aspx");
+            Session["c"] = null;
+            Helper.Result(this, "预定成功", "my.aspx");
 
         }
     }

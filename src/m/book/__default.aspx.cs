@@ -27,9 +27,9 @@ namespace m.book
 select COUNT(*) c, date
 from 
 (
-select  CONVERT(nvarchar(100), begintime, 23) as date from book_booklist where userid=" + loginId + @" and endtime>GETDATE() and process<>2 and process<>4 
-union all
-select   CONVERT(nvarchar(100), begintime, 23) as date  from book_booklist where ';'+attend  like '%;" + _loginname + @";%' and endtime>GETDATE() and process<>2 and process<>4   
+select id, CONVERT(nvarchar(100), begintime, 23) as date from book_booklist where userid=" + loginId + @" and endtime>GETDATE() and process<>2 and process<>4 
+union
+select id, CONVERT(nvarchar(100), begintime, 23) as date  from book_booklist where ';'+attend  like '%;" + _loginname + @";%' and endtime>GETDATE() and process<>2 and process<>4   
 ) B group by date ; 
 
 

@@ -76,6 +76,7 @@ namespace m.book
             }
 
             Booklisthelper.DeleteBooklist(id,process, mydisplayname);
+            Session["c"] = null;
        
 
             //审核者取消,发给被审核者
