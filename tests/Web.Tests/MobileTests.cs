@@ -124,7 +124,7 @@ public class MobileTests
         Assert.Contains("今天的会", b.Body);
         Assert.DoesNotContain("取消的会", b.Body);
         string box = "ctl00$ContentPlaceHolder1$cb_hiddlepast";
-        b.PostBack("m/Mybook.aspx", F(box, "on", "__EVENTTARGET", box), null);
+        b.PostBack("m/Mybook.aspx", F(box, "on"), "cb_hiddlepast");
         Assert.Equal(10, Regex.Matches(b.Body, "<li>").Count);
         Assert.DoesNotContain("过去的会", b.Body);
 

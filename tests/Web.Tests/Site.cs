@@ -255,11 +255,15 @@ public class Browser
     /// <summary>
     /// GETs the page, then posts its form back as a browser does when the button is clicked: every
     /// field with its current value, overridden by fields (matched by name, or by the end of a
-    /// name inside a master page, "…$name").
+    /// name inside a master page, "…$name"). A null url posts back the page already open; a null
+    /// button posts the form as a script's __doPostBack does (its fields among the given ones).
     /// </summary>
     public string PostBack(string url, IDictionary<string, string> fields, string button)
     {
-        Get(url);
+        if (url != null)
+        {
+            Get(url);
+        }
         Dictionary<string, string> form = new Dictionary<string, string>();
         Dictionary<string, string> buttons = new Dictionary<string, string>();
         foreach (Match m in Regex.Matches(Body, "<input[^>]*>"))
@@ -289,14 +293,23 @@ public class Browser
         {
             form[Name(form.Keys, f.Key)] = f.Value;
         }
-        string b = Name(buttons.Keys, button);
-        if (button != null && !buttons.ContainsKey(b))  // null: a postback that a control's script raises
-        {
-            throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
-        }
         if (button != null)
         {
-            form[b] = buttons[b];
+            string b = Name(buttons.Keys, button);
+            // a link or an AutoPostBack list posts its name as __EVENTTARGET through the page's script
+            List<string> targets = Regex.Matches(Body, "__doPostBack\\(\\\\?&#39;([^&\\\\]*)").Cast<Match>().Select(m => m.Groups[1].Value).ToList();
+            if (buttons.ContainsKey(b))
+            {
+                form[b] = buttons[b];
+            }
+            else if (targets.Contains(Name(targets, button)))
+            {
+                form["__EVENTTARGET"] = Name(targets, button);
+            }
+            else
+            {
+                throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
+            }
         }
         string action = WebUtility.HtmlDecode(Attr(Regex.Match(Body, "<form[^>]*>").Value, "action"));
         return Send(new Uri(new Uri(Url), action), string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
