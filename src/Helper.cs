@@ -236,12 +236,11 @@ public class Helper
     }
 
     /// <summary>
-    /// Sends over SMTP, or over Exchange when isusenetsendmail is "0".
+    /// Sends over SMTP, or over Exchange when isusenetsendmail is "0"; nothing when to holds no address.
     /// </summary>
     public static void Sendmail(string to, string subject, string body)
     {
-        // Callers pass lists that may hold no address at all: nothing to send then.
-        if (FormatEmail(to).Trim(';') == "")
+        if (FormatEmail(to).Replace(";", "") == "")
         {
             return;
         }
@@ -335,11 +334,11 @@ public class Helper
     }
 
     /// <summary>
-    /// Drops the empty parts of a ';' list, so "1;2;;" becomes "1;2".
+    /// A ',' list of the non-empty parts of a ';' list, so "1;2;;" becomes "1,2".
     /// </summary>
     public static string FormatIds(string ids)
     {
-        return string.Join(";", ids.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
+        return string.Join(",", ids.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
     }
 
     static Random _rand = new Random();
