@@ -1,8 +1,11 @@
 #!/usr/bin/env bash
-# Starts the booking web application on 127.0.0.1: the SQL Server stand-in, the mail sink,
-# fastcgi-mono-server4 with the site root and nginx in front of it. Ctrl-C stops them all.
+# Starts the booking web application on 127.0.0.1: the SQL Server stand-in, the mail sink, the
+# directory (slapd), the DingTalk and WeCom stand-in, fastcgi-mono-server4 with the site root and
+# nginx in front of it. Ctrl-C stops them all.
 # Build first (dotnet build Book.sln). Settings by environment: SITE (site root), RUN (data and
-# logs), PORT (web), FCGI_PORT, DB_PORT, SMTP_PORT (as set in the site's app_data/email.xml).
+# logs), PORT (web), FCGI_PORT, DB_PORT, SMTP_PORT (as set in the site's app_data/email.xml),
+# LDAP_PORT (the directory, as web.config's ldappath says) and API_PORT (the DingTalk and WeCom
+# stand-in, as app_data/dd_config.xml and qywx_config.xml say).
 set -euo pipefail
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 SITE=${SITE:-$ROOT/src/Book}
@@ -11,11 +14,19 @@ PORT=${PORT:-8080}
 FCGI_PORT=${FCGI_PORT:-9000}
 DB_PORT=${DB_PORT:-14330}
 SMTP_PORT=${SMTP_PORT:-8025}
+LDAP_PORT=${LDAP_PORT:-3389}
+API_PORT=${API_PORT:-18090}
 mkdir -p "$RUN/db"
 trap 'kill $(jobs -p) 2>/dev/null' EXIT INT TERM
 
 dotnet "$ROOT/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" "$DB_PORT" "$RUN/db" > "$RUN/sqlserver.log" 2>&1 &
 /usr/bin/python3 -u -m aiosmtpd -n -l "127.0.0.1:$SMTP_PORT" > "$RUN/mail.log" 2>&1 &
+# the directory, loaded afresh from the LDIF at each start
+rm -rf "$RUN/ldap" && mkdir -p "$RUN/ldap/data"
+sed -e "s|@RUN@|$RUN|g" "$ROOT/stubs/ldap/slapd.conf" > "$RUN/ldap/slapd.conf"
+slapadd -q -f "$RUN/ldap/slapd.conf" -l "$ROOT/stubs/ldap/directory.ldif"
+slapd -d 0 -f "$RUN/ldap/slapd.conf" -h "ldap://127.0.0.1:$LDAP_PORT/" > "$RUN/slapd.log" 2>&1 &
+/usr/bin/python3 -u "$ROOT/stubs/OpenApi/openapi.py" "$API_PORT" > "$RUN/openapi.log" 2>&1 &
 fastcgi-mono-server4 "/applications=/:$SITE/" "/socket=tcp:127.0.0.1:$FCGI_PORT" > "$RUN/fastcgi.log" 2>&1 &
 sed -e "s|@RUN@|$RUN|g" -e "s|@SITE@|$SITE|g" -e "s|@PORT@|$PORT|g" -e "s|@FCGI_PORT@|$FCGI_PORT|g" \
   "$ROOT/host/nginx.conf" > "$RUN/nginx.conf"

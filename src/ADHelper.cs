@@ -18,7 +18,7 @@ public class ADHelper
         {
             return false;
         }
-        SearchResultCollection results = Search("(|(sAMAccountName=" + Escape(AccountName(account)) + ")(uid=" + Escape(AccountName(account)) + "))");
+        List<SearchResult> results = Search("(|(sAMAccountName=" + Escape(AccountName(account)) + ")(uid=" + Escape(AccountName(account)) + "))");
         if (results.Count == 0)
         {
             return false;
@@ -73,11 +73,23 @@ public class ADHelper
         return account.Substring(account.LastIndexOf('\\') + 1);
     }
 
-    static SearchResultCollection Search(string filter)
+    /// <summary>
+    /// The entries of the filter; the connections are closed at once, as Mono's LDAP reader thread
+    /// left open brings the whole web server down when the application restarts.
+    /// </summary>
+    static List<SearchResult> Search(string filter)
     {
-        DirectorySearcher searcher = new DirectorySearcher(new DirectoryEntry(Helper.GetWebconfig("ldappath")), filter);
-        searcher.SearchScope = SearchScope.Subtree;
-        return searcher.FindAll();
+        using (DirectoryEntry root = new DirectoryEntry(Helper.GetWebconfig("ldappath")))
+        using (DirectorySearcher searcher = new DirectorySearcher(root, filter))
+        {
+            searcher.SearchScope = SearchScope.Subtree;
+            List<SearchResult> list = new List<SearchResult>();
+            foreach (SearchResult r in searcher.FindAll())
+            {
+                list.Add(r);
+            }
+            return list;
+        }
     }
 
     static string Prop(SearchResult r, string name, string name2)

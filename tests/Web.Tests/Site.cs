@@ -48,6 +48,10 @@ public class Site : IDisposable
         Url = "http://127.0.0.1:" + ports[0] + "/";
         Edit("web.config", s => s.Replace("127.0.0.1,14330", "127.0.0.1," + dbPort));
         Edit("app_data/email.xml", s => Regex.Replace(s, "<value>8025</value>", "<value>" + ports[3] + "</value>"));
+        int ldapPort = FreePort(), apiPort = FreePort();
+        Edit("web.config", s => s.Replace("127.0.0.1:3389", "127.0.0.1:" + ldapPort));
+        Edit("app_data/dd_config.xml", s => s.Replace("127.0.0.1:18090", "127.0.0.1:" + apiPort).Replace("http://127.0.0.1:8080/", Url));
+        Edit("app_data/qywx_config.xml", s => s.Replace("127.0.0.1:18090", "127.0.0.1:" + apiPort));
 
         ProcessStartInfo psi = new ProcessStartInfo("setsid", "bash \"" + Path.Combine(repo, "host", "start.sh") + "\"");
         psi.UseShellExecute = false;
@@ -58,6 +62,8 @@ public class Site : IDisposable
         psi.EnvironmentVariables["FCGI_PORT"] = ports[1].ToString();
         psi.EnvironmentVariables["DB_PORT"] = dbPort.ToString();
         psi.EnvironmentVariables["SMTP_PORT"] = ports[3].ToString();
+        psi.EnvironmentVariables["LDAP_PORT"] = ldapPort.ToString();
+        psi.EnvironmentVariables["API_PORT"] = apiPort.ToString();
         host = Process.Start(psi);
         try
         {
@@ -184,6 +190,14 @@ public class Site : IDisposable
             Thread.Sleep(500);
         }
         return null;
+    }
+
+    /// <summary>
+    /// A log of the run folder, e.g. openapi.log (the WeCom messages the stand-in received).
+    /// </summary>
+    public string Log(string name)
+    {
+        return File.ReadAllText(Path.Combine(run, name));
     }
 
     /// <summary>
