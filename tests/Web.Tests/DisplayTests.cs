@@ -12,7 +12,7 @@ public class DisplayTests
 {
     readonly Site site;
     // times of today around now: a meeting in progress, one to come later today, one tomorrow
-    readonly DateTime now = DateTime.Now.AddTicks(-(DateTime.Now.Ticks % TimeSpan.TicksPerSecond));
+    readonly DateTime now = new DateTime(DateTime.Now.Ticks / TimeSpan.TicksPerSecond * TimeSpan.TicksPerSecond);
     readonly DateTime midnight = DateTime.Today.AddDays(1);
 
     public DisplayTests(Site site)
