@@ -2,7 +2,8 @@
 # Starts the booking web application on 127.0.0.1: the SQL Server stand-in, the mail sink,
 # fastcgi-mono-server4 with the site root and nginx in front of it. Ctrl-C stops them all.
 # Build first (dotnet build Book.sln). Settings by environment: SITE (site root), RUN (data and
-# logs), PORT (web), FCGI_PORT, DB_PORT, SMTP_PORT (as set in the site's app_data/email.xml).
+# logs), PORT (web), FCGI_PORT, DB_PORT, SMTP_PORT and EWS_PORT (as set in the site's
+# app_data/email.xml).
 set -euo pipefail
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 SITE=${SITE:-$ROOT/src/Book}
@@ -11,11 +12,13 @@ PORT=${PORT:-8080}
 FCGI_PORT=${FCGI_PORT:-9000}
 DB_PORT=${DB_PORT:-14330}
 SMTP_PORT=${SMTP_PORT:-8025}
+EWS_PORT=${EWS_PORT:-18091}
 mkdir -p "$RUN/db"
 trap 'kill $(jobs -p) 2>/dev/null' EXIT INT TERM
 
 dotnet "$ROOT/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" "$DB_PORT" "$RUN/db" > "$RUN/sqlserver.log" 2>&1 &
 /usr/bin/python3 -u -m aiosmtpd -n -l "127.0.0.1:$SMTP_PORT" > "$RUN/mail.log" 2>&1 &
+/usr/bin/python3 -u "$ROOT/stubs/Ews/ews.py" "$EWS_PORT" > "$RUN/ews.log" 2>&1 &
 fastcgi-mono-server4 "/applications=/:$SITE/" "/socket=tcp:127.0.0.1:$FCGI_PORT" > "$RUN/fastcgi.log" 2>&1 &
 sed -e "s|@RUN@|$RUN|g" -e "s|@SITE@|$SITE|g" -e "s|@PORT@|$PORT|g" -e "s|@FCGI_PORT@|$FCGI_PORT|g" \
   "$ROOT/host/nginx.conf" > "$RUN/nginx.conf"

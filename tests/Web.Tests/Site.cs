@@ -43,11 +43,11 @@ public class Site : IDisposable
         Copy(Path.Combine(repo, "src", "Book"), Folder);
         File.Delete(Path.Combine(Folder, "Install", "lock.txt"));
 
-        int[] ports = Enumerable.Range(0, 4).Select(i => FreePort()).ToArray();
+        int[] ports = Enumerable.Range(0, 5).Select(i => FreePort()).ToArray();
         dbPort = ports[2];
         Url = "http://127.0.0.1:" + ports[0] + "/";
         Edit("web.config", s => s.Replace("127.0.0.1,14330", "127.0.0.1," + dbPort));
-        Edit("app_data/email.xml", s => Regex.Replace(s, "<value>8025</value>", "<value>" + ports[3] + "</value>"));
+        Edit("app_data/email.xml", s => Regex.Replace(s, "<value>8025</value>", "<value>" + ports[3] + "</value>").Replace("127.0.0.1:18091", "127.0.0.1:" + ports[4]));
 
         ProcessStartInfo psi = new ProcessStartInfo("setsid", "bash \"" + Path.Combine(repo, "host", "start.sh") + "\"");
         psi.UseShellExecute = false;
@@ -58,6 +58,7 @@ public class Site : IDisposable
         psi.EnvironmentVariables["FCGI_PORT"] = ports[1].ToString();
         psi.EnvironmentVariables["DB_PORT"] = dbPort.ToString();
         psi.EnvironmentVariables["SMTP_PORT"] = ports[3].ToString();
+        psi.EnvironmentVariables["EWS_PORT"] = ports[4].ToString();
         host = Process.Start(psi);
         try
         {
@@ -187,6 +188,14 @@ public class Site : IDisposable
     }
 
     /// <summary>
+    /// A log of the run folder, such as ews.log (the mails the Exchange stand-in took).
+    /// </summary>
+    public string Log(string name)
+    {
+        return File.ReadAllText(Path.Combine(run, name));
+    }
+
+    /// <summary>
     /// A browser that has registered a new user through Register.aspx and so is signed in.
     /// </summary>
     public Browser Register(string username, string password, string email)
@@ -290,11 +299,19 @@ public class Browser
             form[Name(form.Keys, f.Key)] = f.Value;
         }
         string b = Name(buttons.Keys, button);
-        if (!buttons.ContainsKey(b))
+        Match link = Regex.Match(Body, "__doPostBack\\(&#39;([\\w$]*" + button + ")&#39;");
+        if (buttons.ContainsKey(b))
+        {
+            form[b] = buttons[b];
+        }
+        else if (link.Success)
+        {
+            form["__EVENTTARGET"] = link.Groups[1].Value;  // a link button posts the form from its script
+        }
+        else
         {
             throw new Exception("no button " + button + " on " + Url + " (" + Status + "): " + Body);
         }
-        form[b] = buttons[b];
         string action = WebUtility.HtmlDecode(Attr(Regex.Match(Body, "<form[^>]*>").Value, "action"));
         return Send(new Uri(new Uri(Url), action), string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
     }

@@ -1,6 +1,8 @@
 -- Tables of the meeting-room booking application. Install/Default.aspx runs this file
--- against an existing database, one GO-separated batch at a time.
+-- against an existing database, one GO-separated batch at a time; Admin/DB_Tool.aspx runs it
+-- again, and then it makes only the tables and default rows that are missing.
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='book_category_area' AND type='U')
 CREATE TABLE book_category_area (
     id int IDENTITY(1,1) PRIMARY KEY,
     areaname nvarchar(100) NOT NULL DEFAULT '',
@@ -11,6 +13,7 @@ CREATE TABLE book_category_area (
 GO
 
 -- rooms, PCs and projectors (cattype 'room', 'pc', 'projector'); the has*/prev* flags are 0 or 1
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='book_categories' AND type='U')
 CREATE TABLE book_categories (
     id int IDENTITY(1,1) PRIMARY KEY,
     catname nvarchar(100) NOT NULL DEFAULT '',
@@ -31,6 +34,7 @@ GO
 
 -- process: 1 booked, 2 cancelled by the user, 3 changed by the user, 4 cancelled by an
 -- administrator, 5 changed by an administrator; rec is '' for a single booking
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='book_booklist' AND type='U')
 CREATE TABLE book_booklist (
     id int IDENTITY(1,1) PRIMARY KEY,
     username nvarchar(100) NULL,
@@ -71,6 +75,7 @@ CREATE TABLE book_booklist (
 )
 GO
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='book_schedular' AND type='U')
 CREATE TABLE book_schedular (
     id int IDENTITY(1,1) PRIMARY KEY,
     uid int NOT NULL,
@@ -81,6 +86,7 @@ CREATE TABLE book_schedular (
 )
 GO
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='book_roomlayer' AND type='U')
 CREATE TABLE book_roomlayer (
     aid int NOT NULL,
     json nvarchar(max) NULL
@@ -88,6 +94,7 @@ CREATE TABLE book_roomlayer (
 GO
 
 -- isenable 0 disables the account; issec, ismgr and isstaff are 0 or 1
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='users_users' AND type='U')
 CREATE TABLE users_users (
     uid int IDENTITY(1,1) PRIMARY KEY,
     username nvarchar(100) NOT NULL,
@@ -115,12 +122,14 @@ CREATE TABLE users_users (
 )
 GO
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='users_usersinroles' AND type='U')
 CREATE TABLE users_usersinroles (
     uid int NOT NULL,
     rolename nvarchar(50) NOT NULL
 )
 GO
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='users_dept' AND type='U')
 CREATE TABLE users_dept (
     id int IDENTITY(1,1) PRIMARY KEY,
     catname nvarchar(100) NOT NULL DEFAULT '',
@@ -129,6 +138,7 @@ CREATE TABLE users_dept (
 GO
 
 -- display holds the six-digit password reset code
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='users_getpwd' AND type='U')
 CREATE TABLE users_getpwd (
     uid int NOT NULL,
     display int NOT NULL,
@@ -136,6 +146,7 @@ CREATE TABLE users_getpwd (
 )
 GO
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='dd_dept' AND type='U')
 CREATE TABLE dd_dept (
     deptid int NOT NULL,
     deptname nvarchar(200) NOT NULL DEFAULT '',
@@ -144,6 +155,7 @@ CREATE TABLE dd_dept (
 )
 GO
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='qywx_dept' AND type='U')
 CREATE TABLE qywx_dept (
     deptid int NOT NULL,
     deptname nvarchar(200) NOT NULL DEFAULT '',
@@ -152,6 +164,7 @@ CREATE TABLE qywx_dept (
 )
 GO
 
+IF NOT EXISTS (SELECT * FROM sysobjects WHERE name='locations' AND type='U')
 CREATE TABLE locations (
     id int IDENTITY(1,1) PRIMARY KEY,
     lat nvarchar(50) NULL,
@@ -164,9 +177,12 @@ CREATE TABLE locations (
 GO
 
 -- No page adds rooms or resources: one default area with three rooms, a PC and a projector.
+IF NOT EXISTS (SELECT * FROM book_category_area)
 INSERT INTO book_category_area (areaname, areavalue, orderid, isdefault) VALUES (N'默认区域', N'默认区域', 1, 1)
 GO
 
+IF NOT EXISTS (SELECT * FROM book_categories)
+BEGIN
 INSERT INTO book_categories (catname, cattype, areaid, orderid, num, hasprojector, haspc, hastc, hasvtc, prev1, prev2)
 VALUES (N'会议室A', 'room', 1, 1, 10, 1, 1, 0, 0, 1, 0)
 INSERT INTO book_categories (catname, cattype, areaid, orderid, num, hasprojector, haspc, hastc, hasvtc, prev1, prev2)
@@ -174,4 +190,5 @@ VALUES (N'会议室B', 'room', 1, 2, 20, 1, 1, 1, 1, 1, 1)
 INSERT INTO book_categories (catname, cattype, areaid, orderid, num) VALUES (N'会议室C', 'room', 1, 3, 6)
 INSERT INTO book_categories (catname, cattype, areaid, orderid) VALUES (N'笔记本电脑', 'pc', 1, 4)
 INSERT INTO book_categories (catname, cattype, areaid, orderid) VALUES (N'投影仪', 'projector', 1, 5)
+END
 GO

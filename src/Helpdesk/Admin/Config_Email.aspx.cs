@@ -52,7 +52,7 @@ namespace Helpdesk.Admin
 
         protected void Page_Load(object sender, EventArgs e)
         {
-            if (Helper.GetWebconfig("isusenetsendmail") != "1")
+            if (Helper.GetWebconfig("isusenetsendmail") == "0")
             {
                 base.Response.Redirect("Config_Email_EWS.aspx");
             }
