@@ -16,6 +16,7 @@ public class AdmBase : System.Web.UI.Page
         if (!RoleHelper.IsAdmin)
         {
             Response.StatusCode = 403;
+            Response.ContentType = "text/html; charset=utf-8";
             Response.Write("没有权限");
             Response.End();
         }

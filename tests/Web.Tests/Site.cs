@@ -43,15 +43,14 @@ public class Site : IDisposable
         Copy(Path.Combine(repo, "src", "Book"), Folder);
         File.Delete(Path.Combine(Folder, "Install", "lock.txt"));
 
-        int[] ports = Enumerable.Range(0, 4).Select(i => FreePort()).ToArray();
+        int[] ports = Enumerable.Range(0, 7).Select(i => FreePort()).ToArray();
         dbPort = ports[2];
         Url = "http://127.0.0.1:" + ports[0] + "/";
         Edit("web.config", s => s.Replace("127.0.0.1,14330", "127.0.0.1," + dbPort));
-        Edit("app_data/email.xml", s => Regex.Replace(s, "<value>8025</value>", "<value>" + ports[3] + "</value>"));
-        int ldapPort = FreePort(), apiPort = FreePort();
-        Edit("web.config", s => s.Replace("127.0.0.1:3389", "127.0.0.1:" + ldapPort));
-        Edit("app_data/dd_config.xml", s => s.Replace("127.0.0.1:18090", "127.0.0.1:" + apiPort).Replace("http://127.0.0.1:8080/", Url));
-        Edit("app_data/qywx_config.xml", s => s.Replace("127.0.0.1:18090", "127.0.0.1:" + apiPort));
+        Edit("app_data/email.xml", s => Regex.Replace(s, "<value>8025</value>", "<value>" + ports[3] + "</value>").Replace("127.0.0.1:18091", "127.0.0.1:" + ports[4]));
+        Edit("web.config", s => s.Replace("127.0.0.1:3389", "127.0.0.1:" + ports[5]));
+        Edit("app_data/dd_config.xml", s => s.Replace("127.0.0.1:18090", "127.0.0.1:" + ports[6]).Replace("http://127.0.0.1:8080/", Url));
+        Edit("app_data/qywx_config.xml", s => s.Replace("127.0.0.1:18090", "127.0.0.1:" + ports[6]));
 
         ProcessStartInfo psi = new ProcessStartInfo("setsid", "bash \"" + Path.Combine(repo, "host", "start.sh") + "\"");
         psi.UseShellExecute = false;
@@ -62,8 +61,9 @@ public class Site : IDisposable
         psi.EnvironmentVariables["FCGI_PORT"] = ports[1].ToString();
         psi.EnvironmentVariables["DB_PORT"] = dbPort.ToString();
         psi.EnvironmentVariables["SMTP_PORT"] = ports[3].ToString();
-        psi.EnvironmentVariables["LDAP_PORT"] = ldapPort.ToString();
-        psi.EnvironmentVariables["API_PORT"] = apiPort.ToString();
+        psi.EnvironmentVariables["LDAP_PORT"] = ports[5].ToString();
+        psi.EnvironmentVariables["API_PORT"] = ports[6].ToString();
+        psi.EnvironmentVariables["EWS_PORT"] = ports[4].ToString();
         host = Process.Start(psi);
         try
         {
@@ -193,7 +193,8 @@ public class Site : IDisposable
     }
 
     /// <summary>
-    /// A log of the run folder, e.g. openapi.log (the WeCom messages the stand-in received).
+    /// A log of the run folder, e.g. openapi.log (the WeCom messages the stand-in received) or
+    /// ews.log (the mails the Exchange stand-in took).
     /// </summary>
     public string Log(string name)
     {
