@@ -2,6 +2,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Site;
 
 /// <summary>
 /// Issue 5: install, the site root and the booking home, and the account jobs.
@@ -14,16 +15,6 @@ public class AccountTests
     public AccountTests(Site site)
     {
         this.site = site;
-    }
-
-    static Dictionary<string, string> F(params string[] kv)
-    {
-        Dictionary<string, string> d = new Dictionary<string, string>();
-        for (int i = 0; i < kv.Length; i += 2)
-        {
-            d[kv[i]] = kv[i + 1];
-        }
-        return d;
     }
 
     [Fact]

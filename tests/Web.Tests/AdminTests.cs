@@ -8,6 +8,7 @@ using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
 using Xunit;
+using static Site;
 
 /// <summary>
 /// Issue 9: the administration pages, the mail settings and the database tools.
@@ -20,16 +21,6 @@ public class AdminTests
     public AdminTests(Site site)
     {
         this.site = site;
-    }
-
-    static Dictionary<string, string> F(params string[] kv)
-    {
-        Dictionary<string, string> d = new Dictionary<string, string>();
-        for (int i = 0; i < kv.Length; i += 2)
-        {
-            d[kv[i]] = kv[i + 1];
-        }
-        return d;
     }
 
     Browser Admin(string name)

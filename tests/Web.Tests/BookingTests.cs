@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Site;
 
 /// <summary>
 /// Issue 6, part 1: booking, recurrence, quick booking, editing, cancelling and the booking lists.
@@ -15,16 +16,6 @@ public class BookingTests
     public BookingTests(Site site)
     {
         this.site = site;
-    }
-
-    static Dictionary<string, string> F(params string[] kv)
-    {
-        Dictionary<string, string> d = new Dictionary<string, string>();
-        for (int i = 0; i < kv.Length; i += 2)
-        {
-            d[kv[i]] = kv[i + 1];
-        }
-        return d;
     }
 
     /// <summary>

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Text.RegularExpressions;
 using System.Threading;
 using Xunit;
+using static Site;
 
 /// <summary>
 /// Issue 6, part 2: calendars, free-room search, pickers, floor plan and room calendar JSON.
@@ -16,16 +17,6 @@ public class CalendarTests
     public CalendarTests(Site site)
     {
         this.site = site;
-    }
-
-    static Dictionary<string, string> F(params string[] kv)
-    {
-        Dictionary<string, string> d = new Dictionary<string, string>();
-        for (int i = 0; i < kv.Length; i += 2)
-        {
-            d[kv[i]] = kv[i + 1];
-        }
-        return d;
     }
 
     int Id(string sql, params object[] values)

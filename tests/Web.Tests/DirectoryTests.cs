@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Site;
 
 /// <summary>
 /// Issue 10: sign-in through the directory (slapd) and DingTalk, the DingTalk and WeCom department
@@ -17,16 +18,6 @@ public class DirectoryTests
     public DirectoryTests(Site site)
     {
         this.site = site;
-    }
-
-    static Dictionary<string, string> F(params string[] kv)
-    {
-        Dictionary<string, string> d = new Dictionary<string, string>();
-        for (int i = 0; i < kv.Length; i += 2)
-        {
-            d[kv[i]] = kv[i + 1];
-        }
-        return d;
     }
 
     static string[] Users(string body)

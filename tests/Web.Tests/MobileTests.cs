@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Site;
 
 /// <summary>
 /// Issue 7, part 1: the mobile site under m/ and m/book/.
@@ -17,16 +18,6 @@ public class MobileTests
     public MobileTests(Site site)
     {
         this.site = site;
-    }
-
-    static Dictionary<string, string> F(params string[] kv)
-    {
-        Dictionary<string, string> d = new Dictionary<string, string>();
-        for (int i = 0; i < kv.Length; i += 2)
-        {
-            d[kv[i]] = kv[i + 1];
-        }
-        return d;
     }
 
     static string Day(DateTime d)

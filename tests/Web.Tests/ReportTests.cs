@@ -5,6 +5,7 @@ using System.Linq;
 using System.Text.RegularExpressions;
 using MiniExcelLibs;
 using Xunit;
+using static Site;
 
 /// <summary>
 /// Issue 8: the reports of Book/Report and the export to .xlsx.
@@ -18,16 +19,6 @@ public class ReportTests
     public ReportTests(Site site)
     {
         this.site = site;
-    }
-
-    static Dictionary<string, string> F(params string[] kv)
-    {
-        Dictionary<string, string> d = new Dictionary<string, string>();
-        for (int i = 0; i < kv.Length; i += 2)
-        {
-            d[kv[i]] = kv[i + 1];
-        }
-        return d;
     }
 
     /// <summary>

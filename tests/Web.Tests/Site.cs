@@ -149,6 +149,19 @@ public class Site : IDisposable
     }
 
     /// <summary>
+    /// Form fields from name, value pairs.
+    /// </summary>
+    public static Dictionary<string, string> F(params string[] kv)
+    {
+        Dictionary<string, string> d = new Dictionary<string, string>();
+        for (int i = 0; i < kv.Length; i += 2)
+        {
+            d[kv[i]] = kv[i + 1];
+        }
+        return d;
+    }
+
+    /// <summary>
     /// Rows of a query on the site's database; @p0, @p1, ... are the values.
     /// </summary>
     public DataTable Query(string sql, params object[] values)
