@@ -29,7 +29,12 @@ slapadd -q -f "$RUN/ldap/slapd.conf" -l "$ROOT/stubs/ldap/directory.ldif"
 slapd -d 0 -f "$RUN/ldap/slapd.conf" -h "ldap://127.0.0.1:$LDAP_PORT/" > "$RUN/slapd.log" 2>&1 &
 /usr/bin/python3 -u "$ROOT/stubs/OpenApi/openapi.py" "$API_PORT" > "$RUN/openapi.log" 2>&1 &
 /usr/bin/python3 -u "$ROOT/stubs/Ews/ews.py" "$EWS_PORT" > "$RUN/ews.log" 2>&1 &
-fastcgi-mono-server4 "/applications=/:$SITE/" "/socket=tcp:127.0.0.1:$FCGI_PORT" > "$RUN/fastcgi.log" 2>&1 &
+# Debian's fastcgi-mono-server4, run from a copy with a config that keeps an exception on a
+# library's own thread (Mono's LDAP reader, as its connection closes) from ending the server
+cp /usr/lib/mono/4.5/fastcgi-mono-server4.exe "$RUN/"
+echo '<configuration><runtime><legacyUnhandledExceptionPolicy enabled="1"/></runtime></configuration>' \
+  > "$RUN/fastcgi-mono-server4.exe.config"
+mono "$RUN/fastcgi-mono-server4.exe" "/applications=/:$SITE/" "/socket=tcp:127.0.0.1:$FCGI_PORT" > "$RUN/fastcgi.log" 2>&1 &
 sed -e "s|@RUN@|$RUN|g" -e "s|@SITE@|$SITE|g" -e "s|@PORT@|$PORT|g" -e "s|@FCGI_PORT@|$FCGI_PORT|g" \
   "$ROOT/host/nginx.conf" > "$RUN/nginx.conf"
 nginx -c "$RUN/nginx.conf" &

@@ -53,6 +53,14 @@ public class DirectoryTests
             site.Login("lisi", "pass2");
             Assert.Equal("李四|市场部", string.Join("|", site.Query("select displayname, department from users_users where username='lisi'").Rows[0].ItemArray));
             Assert.Equal(1, site.Query("select uid from users_users where username='lisi'").Rows.Count);
+
+            // the user pickers search the directory
+            b.Get("book/Popup2.aspx?t=open");
+            b.PostBack(null, F("txtAD", "li"), "Search");
+            Assert.Contains("李四 lisi（市场部）", b.Body);
+            b.PostBack("book/Searchusers.aspx", F("txt_search", "zhang"), "btn_search");
+            Assert.Contains("return add(\"zhangsan@example.org\");", b.Body);
+            Assert.DoesNotContain("lisi@example.org", b.Body);
         }
         finally
         {

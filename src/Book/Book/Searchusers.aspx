@@ -24,7 +24,7 @@
     <form id="Form1" runat="server">
         <asp:HiddenField ID="hf_autoshow" runat="server" Value="1" />
         <p><asp:TextBox ID="txt_search" runat="server"></asp:TextBox> <asp:Button ID="btn_search" runat="server" Text="搜索" OnClick="btn_search_Click" /></p>
-        <asp:Panel ID="pnl_notad" runat="server">
+        <asp:Panel ID="pnl_notad" runat="server" Visible="false">
             <table border="1" cellpadding="3">
                 <tr><th>姓名</th><th>用户名</th><th>部门</th><th>邮件</th></tr>
                 <asp:Repeater ID="rpt_notad" runat="server">
@@ -35,8 +35,16 @@
                 </asp:Repeater>
             </table>
         </asp:Panel>
-        <asp:Panel ID="pnl_ad" runat="server" Visible="false">
-            <asp:Repeater ID="rpt_ad" runat="server"></asp:Repeater>
+        <asp:Panel ID="pnl_ad" runat="server">
+            <table border="1" cellpadding="3">
+                <tr><th>姓名</th><th>用户名</th><th>部门</th><th>邮件</th></tr>
+                <asp:Repeater ID="rpt_ad" runat="server">
+                    <ItemTemplate>
+                        <tr><td><a href="#" onclick='return add("<%# HttpUtility.JavaScriptStringEncode(((ADUserInfo)Container.DataItem).Email) %>");'><%# HttpUtility.HtmlEncode(((ADUserInfo)Container.DataItem).DisplayName) %></a></td>
+                            <td><%# HttpUtility.HtmlEncode(((ADUserInfo)Container.DataItem).Username) %></td><td><%# HttpUtility.HtmlEncode(((ADUserInfo)Container.DataItem).Department) %></td><td><%# HttpUtility.HtmlEncode(((ADUserInfo)Container.DataItem).Email) %></td></tr>
+                    </ItemTemplate>
+                </asp:Repeater>
+            </table>
         </asp:Panel>
         <p><asp:TextBox ID="txt_emails" runat="server" Width="400px"></asp:TextBox> <input type="button" value="确定" onclick="done();" /></p>
     </form>

@@ -44,6 +44,11 @@ namespace Book.Book
                 this.rpt_notad.DataSource = ds;
                 this.rpt_notad.DataBind();
             }
+            else
+            {
+                this.rpt_ad.DataSource = ADHelper.SearchAdUsers(this.txt_search.Text);
+                this.rpt_ad.DataBind();
+            }
         }
  
 
