@@ -184,25 +184,25 @@ public class Helper
 
     public static string GetCheckBoxListText(CheckBoxList c)
     {
-        string s = "";
-        foreach (ListItem li in c.Items)
-        {
-            if (li.Selected)
-            {
-                s += li.Text + ";";
-            }
-        }
-        return s;
+        return JoinSelected(c, li => li.Text);
     }
 
     public static string GetCheckBoxListValue(CheckBoxList c)
+    {
+        return JoinSelected(c, li => li.Value);
+    }
+
+    /// <summary>
+    /// part of each ticked item, each followed by ';'.
+    /// </summary>
+    static string JoinSelected(CheckBoxList c, Func<ListItem, string> part)
     {
         string s = "";
         foreach (ListItem li in c.Items)
         {
             if (li.Selected)
             {
-                s += li.Value + ";";
+                s += part(li) + ";";
             }
         }
         return s;

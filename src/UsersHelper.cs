@@ -32,9 +32,7 @@ public class UsersHelper
     {
         string username = ADHelper.AccountName(account);
         ADUserInfo info = ADHelper.SearchAdUsers(username).Find(u => u.Username.ToLower() == username.ToLower());
-        SqlParameter[] p = new SqlParameter[] { new SqlParameter("@username", username) };
-        DataTable dt = DBHelper.Instance.ExeDataSet("select * from users_users where username=@username", p).Tables[0];
-        if (dt.Rows.Count == 0)
+        if (UserByName(username) == null)
         {
             DBHelper.Instance.ExeNonquery("insert into users_users(username) values(@username)", new SqlParameter[] { new SqlParameter("@username", username) });
         }
@@ -44,12 +42,22 @@ public class UsersHelper
                 new SqlParameter[] { new SqlParameter("@username", username), new SqlParameter("@displayname", info.DisplayName), new SqlParameter("@email", info.Email),
                     new SqlParameter("@department", info.Department), new SqlParameter("@tel", info.Tel), new SqlParameter("@staffcode", info.Staffcode) });
         }
-        dt = DBHelper.Instance.ExeDataSet("select * from users_users where username=@username", new SqlParameter[] { new SqlParameter("@username", username) }).Tables[0];
-        if (dt.Rows[0]["isenable"].ToString() == "0")
+        DataRow dr = UserByName(username);
+        if (dr["isenable"].ToString() == "0")
         {
             return 0;
         }
-        return SignIn(dt.Rows[0]);
+        return SignIn(dr);
+    }
+
+    /// <summary>
+    /// The users_users row of username, null when there is none.
+    /// </summary>
+    static DataRow UserByName(string username)
+    {
+        DataTable dt = DBHelper.Instance.ExeDataSet("select * from users_users where username=@username",
+            new SqlParameter[] { new SqlParameter("@username", username) }).Tables[0];
+        return dt.Rows.Count == 0 ? null : dt.Rows[0];
     }
 
     /// <summary>
@@ -102,8 +110,7 @@ public class UsersHelper
     public static int Register(string username, string password, string displayname, string office, string fax, string tel, string email,
         string department, string avtor, string sex, string title, string staffcode, string intro, string mobile, string other)
     {
-        SqlParameter[] p = new SqlParameter[] { new SqlParameter("@username", username) };
-        if (Convert.ToInt32(DBHelper.Instance.ExeScalar("select count(*) from users_users where username=@username", p)) > 0)
+        if (UserByName(username) != null)
         {
             return 0;
         }
@@ -113,8 +120,7 @@ values(@username, @password, @displayname, @office, @fax, @tel, @email, @departm
                 new SqlParameter("@office", office), new SqlParameter("@fax", fax), new SqlParameter("@tel", tel), new SqlParameter("@email", email),
                 new SqlParameter("@department", department), new SqlParameter("@avtor", avtor), new SqlParameter("@sex", sex), new SqlParameter("@title", title),
                 new SqlParameter("@staffcode", staffcode), new SqlParameter("@intro", intro), new SqlParameter("@mobile", mobile) });
-        DataTable dt = DBHelper.Instance.ExeDataSet("select * from users_users where username=@username", new SqlParameter[] { new SqlParameter("@username", username) }).Tables[0];
-        return SignIn(dt.Rows[0]);
+        return SignIn(UserByName(username));
     }
 
     /// <summary>

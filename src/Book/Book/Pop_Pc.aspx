@@ -4,19 +4,7 @@
 <head>
     <meta charset="utf-8" />
     <title>选择电脑</title>
-    <script>
-        // Hands the chosen item back to the booking form that opened this picker (a window or a frame):
-        // its fields are found by name, also inside a master page ("…$name").
-        function pick(values) {
-            var o = window.opener || window.parent, d = o.document;
-            for (var n in values) {
-                var e = d.querySelector('[name="' + n + '"],[name$="$' + n + '"]');
-                if (e) { e.value = values[n]; }
-            }
-            if (window.opener) { window.close(); }
-            return false;
-        }
-    </script>
+    <script src="pickers.js"></script>
 </head>
 <body>
     <form id="form1" runat="server">

@@ -1,30 +1,18 @@
 <%@ Page Language="C#" MasterPageFile="~/Book/Book.master" AutoEventWireup="true" CodeBehind="AddBook.aspx.cs" Inherits="Book.Book.AddBook" %>
 <%@ Import Namespace="Book.BLL" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="cont_form" runat="server">
+    <script src="pickers.js"></script>
     <script>
-        // The pickers open in their own window and fill this form; the repeat rule opens in the frame below.
+        // The repeat rule opens in the frame below.
         var layer = {
             open: function (url) { var f = document.getElementById('pop'); f.src = url; f.style.display = 'block'; },
             getFrameIndex: function () { return 0; },
             close: function () { var f = document.getElementById('pop'); f.style.display = 'none'; f.src = 'about:blank'; },
             closeAll: function () { layer.close(); }
         };
-        function $f(id) { return document.getElementById(id); }
         function slot() {
             return 'dt=' + $f('<%= txt_startdate.ClientID %>').value + '&starttime=' + $f('<%= ddl_starttime.ClientID %>').value + '&endtime=' + $f('<%= ddl_endtime.ClientID %>').value;
         }
-        function openPicker(url) { window.open(url, 'picker', 'width=760,height=460,scrollbars=yes'); }
-        // One user from Popup2: uid$username$displayname$dept$tel$email$staffcode
-        function SetOpValue(v) {
-            var u = v.split('$');
-            if ((';' + $f('hf_attend').value).indexOf(';' + u[1] + ';') < 0) {
-                $f('hf_attend').value += u[1] + ';';
-                $f('hf_attend_text').value += u[2] + ';';
-                $f('hf_numbers').value = $f('hf_attend').value.split(';').length - 1;
-            }
-            $f('attend_text').innerHTML = $f('hf_attend_text').value;
-        }
-        function clearAttend() { $f('hf_attend').value = ''; $f('hf_attend_text').value = ''; $f('hf_numbers').value = '1'; $f('attend_text').innerHTML = ''; }
         function setRule(rule, tip) { $f('rec').value = rule; $f('tip').value = tip; $f('rec_text').innerHTML = tip; }
     </script>
     <asp:HiddenField ID="hf_myemail" runat="server" />
