@@ -8,18 +8,12 @@ using _MsgNS;
 public class WxHelper
 {
     /// <summary>
-    /// Sends content to the user ids in toUser (separated by ',' or ';'); returns the API reply,
-    /// or "" when no recipient remains.
+    /// Sends content to the user ids in toUser (separated by ',' or ';'); returns the API reply.
     /// </summary>
     public static string SendNotice(string toUser, string content)
     {
-        string users = string.Join("|", toUser.Split(new char[] { ',', ';', '，', '；', '|' }, StringSplitOptions.RemoveEmptyEntries));
-        if (users == "")
-        {
-            return "";
-        }
         _Msg msg = new _Msg();
-        msg.touser = users;
+        msg.touser = string.Join("|", toUser.Split(',', ';'));
         msg.agentid = int.Parse(QywxParam.GetKey("AgentId"));
         msg.text = new _content();
         msg.text.content = content;

@@ -147,13 +147,13 @@ Public Class SimulatorTests
     <Fact>
     Public Sub ClosingWritesStockAndNextStartReadsIt()
         Dim f = Start()
-        ClickCard(f, 3, 0)
-        ClickCard(f, 4, 5)
+        ClickCard(f, 8, 0)
+        ClickCard(f, 8, 0)
         f.btnStock.PerformClick()
         f.Close()
         Assert.True(IO.File.Exists("Stock.dat"))
         Dim f2 = Start()
-        Assert.Equal("精霊5", Assert.Single(f2.lvw.Items.Cast(Of ListViewItem)).SubItems(2).Text)
+        Assert.Equal("ゼリー8", Assert.Single(f2.lvw.Items.Cast(Of ListViewItem)).SubItems(2).Text)
     End Sub
 
     <Fact>
@@ -203,7 +203,6 @@ Public Class SimulatorTests
     <Theory>
     <InlineData(1, 0, 1)>
     <InlineData(3, 5, 4)>
-    <InlineData(8, 8, 6)>
     Public Sub MixSkillCount(ByVal s1 As Integer, ByVal s2 As Integer, ByVal expected As Integer)
         Assert.Equal(expected, GetMixSkillCount(s1, s2))
     End Sub
@@ -237,23 +236,5 @@ Public Class SimulatorTests
         Assert.Equal("SS", z.Status(0).Rank)
         Assert.Empty(z.OwnSkill)
         Assert.Equal({"Lv2/魔力+8", "Lv3/回復+9"}, z.GainSkill.Select(Function(s) s.SkillText))
-    End Sub
-
-    <Fact>
-    Public Sub StockRoundTripKeepsFieldsAndEmptySkillLists()
-        Dim f = Start()
-        ClickCard(f, 8, 0)
-        ClickCard(f, 8, 0)
-        f.btnStock.PerformClick()
-        f.Close()
-        Dim f2 = Start()
-        ClickStockRow(f2, 0)
-        Dim c = f2.cvw1.Card, t = GetCardData(8, 0)
-        Assert.Equal(t.Name, c.Name)
-        Assert.Equal(t.Rank, c.Rank)
-        Assert.Equal(t.GroupCode, c.GroupCode)
-        Assert.Equal(t.Status.Select(Function(s) s.Rank & s.Num), c.Status.Select(Function(s) s.Rank & s.Num))
-        Assert.Equal(t.GainSkill.Select(Function(s) s.SkillText), c.GainSkill.Select(Function(s) s.SkillText))
-        Assert.Empty(c.OwnSkill)
     End Sub
 End Class

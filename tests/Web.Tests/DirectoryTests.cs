@@ -190,14 +190,10 @@ public class DirectoryTests
     }
 
     [Fact]
-    public void WeCom_new_settings_drop_the_token_and_no_recipient_sends_nothing()
+    public void WeCom_new_settings_drop_the_token()
     {
         Browser b = new Browser(site);
         b.PostBack("Admin/Qywx_Setting_2.aspx", F("txt_toUser", "chenliu"), "btn_test");
-        int sent = site.Log("openapi.log").Split('\n').Length;
-        b.PostBack("Admin/Qywx_Setting_2.aspx", F("txt_toUser", ";;"), "btn_test");
-        Assert.Equal(new[] { "请查看企业微信里通知" }, b.Alerts);
-        Assert.Equal(sent, site.Log("openapi.log").Split('\n').Length);
 
         b.PostBack("Admin/Qywx_Setting_1.aspx", F("txt_appSecret", "wrong"), "btn_save");
         try

@@ -14,11 +14,6 @@ namespace Book.dingtalk
     {
         protected void Page_Load(object sender, EventArgs e)
         {
-            string apppath = System.Web.HttpContext.Current.Request.ApplicationPath;
-            if (Helper.GetWebconfig("apppath") != "")
-            {
-                apppath = Helper.GetWebconfig("apppath");
-            }
             string code = Request.QueryString["code"];
             if (string.IsNullOrEmpty(code))
             {
@@ -48,7 +43,7 @@ namespace Book.dingtalk
             HttpCookie dingduser = new HttpCookie("ddusername");
             dingduser.Value = Server.UrlEncode(Helper.SimpleEncryptStr(UserName));
             dingduser.Expires = DateTime.Now.AddDays(7);
-            dingduser.Path = apppath;
+            dingduser.Path = AppHelper.GetAppPath();
             Response.Cookies.Add(dingduser);
             Response.Redirect("autologin.aspx");
         }
