@@ -13,8 +13,9 @@ namespace DayPilot.Web.Ui
 {
     /// <summary>
     /// Shows the events of DataSource from StartDate for Days days and keeps them across postbacks.
-    /// Postback arguments: "delete", "edit", "move" and "resize" raise those events; any other text,
-    /// as "command" or "command|yyyy-MM-dd", raises Command with Data start (that date or StartDate) and end.
+    /// Event editing, deleting, moving and resizing are not enabled, so their events are never raised.
+    /// A postback argument, as "command" or "command|yyyy-MM-dd", raises Command with Data start (that
+    /// date or StartDate) and end.
     /// </summary>
     public class DayPilotCalendar : WebControl, IPostBackEventHandler
     {
@@ -110,10 +111,7 @@ namespace DayPilot.Web.Ui
                     w.Write(string.Format("<div style=\"background:{0};border:1px solid {1};border-left:4px solid {2};margin:2px\">",
                         HttpUtility.HtmlAttributeEncode((string)ev[3]), HttpUtility.HtmlAttributeEncode((string)ev[4]), HttpUtility.HtmlAttributeEncode((string)ev[5])));
                     string text = ((DateTime)ev[0]).ToString("HH:mm") + "-" + ((DateTime)ev[1]).ToString("HH:mm") + " " + HttpUtility.HtmlEncode((string)ev[2]);
-                    w.Write(EventEdit == null ? text : Link("edit", text));
-                    if (EventDelete != null)
-                        w.Write(" " + Link("delete", "&times;"));
-                    w.Write("</div>");
+                    w.Write(text + "</div>");
                 }
                 w.Write("</td>");
             }
@@ -128,18 +126,9 @@ namespace DayPilot.Web.Ui
         public void RaisePostBackEvent(string eventArgument)
         {
             string[] a = eventArgument.Split('|');
-            switch (a[0])
-            {
-                case "delete": if (EventDelete != null) EventDelete(this, new EventDeleteEventArgs()); break;
-                case "edit": if (EventEdit != null) EventEdit(this, new EventEditEventArgs()); break;
-                case "move": if (EventMove != null) EventMove(this, new EventMoveEventArgs()); break;
-                case "resize": if (EventResize != null) EventResize(this, new EventResizeEventArgs()); break;
-                default:
-                    DateTime start = a.Length > 1 ? DateTime.ParseExact(a[1], "yyyy-MM-dd", CultureInfo.InvariantCulture) : StartDate;
-                    if (Command != null)
-                        Command(this, new Events.CommandEventArgs(a[0], start, start.AddDays(Days)));
-                    break;
-            }
+            DateTime start = a.Length > 1 ? DateTime.ParseExact(a[1], "yyyy-MM-dd", CultureInfo.InvariantCulture) : StartDate;
+            if (Command != null)
+                Command(this, new Events.CommandEventArgs(a[0], start, start.AddDays(Days)));
         }
     }
 

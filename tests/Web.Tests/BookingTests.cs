@@ -146,7 +146,7 @@ public class BookingTests
     }
 
     [Fact]
-    public void AddBookOccur_hands_the_rule_to_the_booking_form_which_stores_it_for_Recurring()
+    public void AddBookOccur_hands_the_rule_or_an_empty_one_to_the_booking_form_which_stores_it_for_Recurring()
     {
         string room = Resource("预定室5");
         site.Register("bk5", "pw", "bk5@example.com");
@@ -158,6 +158,8 @@ public class BookingTests
         b.PostBack("book/AddBookOccur.aspx", F("Recurrence", "{\"repeat\":\"weekly\",\"interval\":1,\"days\":[1],\"count\":4}", "tip", "每周 一 次数 4"), "ButtonSave");
         Match rule = Regex.Match(b.Body, "parent\\.setRule\\('([^']*)','([^']*)'\\); var index = parent\\.layer\\.getFrameIndex");
         Assert.Equal("FREQ=WEEKLY;INTERVAL=1;DAYS=1;COUNT=4|每周 一 次数 4", rule.Groups[1].Value + "|" + rule.Groups[2].Value);
+        b.PostBack("book/AddBookOccur.aspx", F("tip", "每周 一 次数 4"), "ButtonDel");
+        Assert.Contains("parent.setRule('',''); var index = parent.layer.getFrameIndex", b.Body);
 
         Book(b, room, "2031-03-03", "09:00", "10:00", "rec", rule.Groups[1].Value, "tip", rule.Groups[2].Value);
         Assert.Equal("FREQ=WEEKLY;INTERVAL=1;DAYS=1;COUNT=4|每周 一 次数 4", Row(Last(room), "rec, txt"));
@@ -229,7 +231,7 @@ public class BookingTests
     }
 
     [Fact]
-    public void Editbook_lets_the_owner_or_an_auditor_edit_excludes_the_booking_itself_from_the_clash_check_and_denies_others()
+    public void Editbook_lets_the_owner_or_an_auditor_edit_refuses_a_bad_date_excludes_the_booking_itself_from_the_clash_check_and_denies_others()
     {
         string room = Resource("预定室10");
         Browser owner = site.Register("bk10", "pw", "bk10@example.com");
@@ -243,6 +245,8 @@ public class BookingTests
         Assert.Equal("2031-03-07 10:00|3|5|" + room, Row(id, "begintime, process, seq, roomid"));
         owner.PostBack("book/editbook.aspx?id=" + id, F("ddl_starttime", "09:30"), "btn_add");
         Assert.Equal(new[] { "会议室冲突" }, owner.Alerts);
+        owner.PostBack("book/editbook.aspx?id=" + id, F("txt_startdate", "2100-13-45"), "btn_add");
+        Assert.Equal(new[] { "日期错误" }, owner.Alerts);
 
         Browser other = site.Register("bk10b", "pw", "bk10b@example.com");
         other.Get("book/editbook.aspx?id=" + id);

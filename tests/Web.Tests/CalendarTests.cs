@@ -92,8 +92,8 @@ public class CalendarTests
         Book(a[1], Tomorrow.AddHours(15), 60, "Cancelled", "userid", uid, "process", 2);
 
         b.Get("book/Calendar_My.aspx");
-        Assert.Matches("background:#3399CC[^>]*><a [^>]*>09:00-10:00 MineInternal<", b.Body);
-        Assert.Matches("background:#FF99CC[^>]*><a [^>]*>11:00-12:00 Invited<", b.Body);
+        Assert.Matches("background:#3399CC[^>]*>09:00-10:00 MineInternal<", b.Body);
+        Assert.Matches("background:#FF99CC[^>]*>11:00-12:00 Invited<", b.Body);
         Assert.DoesNotContain("Others", b.Body);
         Assert.DoesNotContain("Cancelled", b.Body);
 
@@ -279,18 +279,20 @@ public class CalendarTests
     }
 
     [Fact]
-    public void User_pickers_find_users_and_hand_back_the_chosen_one()
+    public void User_pickers_find_users_and_hand_back_every_chosen_one()
     {
         site.Query("insert into users_dept(catname, orderid) values(@p0, 99)", "PickDept");
+        site.Register("pick2", "pw", "pick2@example.com");
         Browser b = site.Register("pick1", "pw", "pick1@example.com");
-        int uid = Id("select uid from users_users where username='pick1'");
+        int uid = Id("select uid from users_users where username='pick1'"), uid2 = Id("select uid from users_users where username='pick2'");
 
         b.Get("book/Popup2.aspx?t=open");
-        b.PostBack(null, F("txtAD", "pick1"), "Search");
-        Assert.Matches("name=\"BhMover1\\$left\"><option value=\"0\">pick1 Dpick1（）</option></select>", b.Body);
+        b.PostBack(null, F("txtAD", "pick"), "Search");
+        Assert.Matches("name=\"BhMover1\\$left\"><option value=\"0\">pick1 Dpick1（）</option><option value=\"1\">pick2 Dpick2（）</option></select>", b.Body);
+        b.PostBack(null, F("BhMover1$left", "0", "BhMover1$move", ">"), null);
         b.PostBack(null, F("BhMover1$left", "0", "BhMover1$move", ">"), null);
         b.PostBack(null, F(), "Close");
-        Assert.Contains("window.opener.SetOpValue('" + uid + "$pick1$pick1 D$$$pick1@example.com$'); window.close();", b.Body);
+        Assert.Contains("window.opener.SetOpValue('" + uid + "$pick1$pick1 D$$$pick1@example.com$;" + uid2 + "$pick2$pick2 D$$$pick2@example.com$;'); window.close();", b.Body);
 
         b.PostBack("book/Searchusers.aspx", F("txt_search", "pick1"), "btn_search");
         Assert.Contains("return add(\"pick1@example.com\");'>pick1 D</a>", b.Body);

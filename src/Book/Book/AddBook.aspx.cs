@@ -302,7 +302,7 @@ namespace Book.Book
             if (!string.IsNullOrEmpty(Request["rec"]))
             {
                 //重复规则（AddBookOccur）里的$$是新预定的ID
-                DBHelper.Instance.ExeNonquery(" update book_booklist set rec=@rec, txt=@txt where id=" + returnid, new SqlParameter[] { new SqlParameter("@rec", Request["rec"].Replace("$$", returnid.ToString())), new SqlParameter("@txt", Request["tip"] ?? "") });
+                DBHelper.Instance.ExeNonquery(" update book_booklist set rec=@rec, txt=@txt where id=@id", new SqlParameter[] { new SqlParameter("@id", Convert.ToInt32(returnid)), new SqlParameter("@rec", Request["rec"].Replace("$$", returnid.ToString())), new SqlParameter("@txt", Request["tip"] ?? "") });
             }
             #endregion
 

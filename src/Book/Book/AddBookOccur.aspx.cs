@@ -51,7 +51,18 @@ namespace Book.Book
             e1.eventend = Convert.ToDateTime("2012-1-1 9:00:00");
             e1.recurrence = DayPilot.Web.Ui.Recurrence.RecurrenceRule.FromJson("$$", e1.eventstart, Recurrence.Value).Encode();
             string repository = e1.recurrence == null ? "" : e1.recurrence;
+            SetRule(sender, repository, tip);
+        }
 
+        //删除全部：交给预定表单一个空规则
+        protected void DelSave_Click(object sender, EventArgs e)
+        {
+            SetRule(sender, "", "");
+        }
+
+        //把规则交给预定表单并关闭窗口
+        private void SetRule(object sender, string repository, string tip)
+        {
             string scripts = "<script>parent.setRule('" + repository + "','" + tip.Trim() + "'); var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
             if ((sender as Button).CommandArgument.ToString() == "mobile")
             {
@@ -60,13 +71,6 @@ namespace Book.Book
           
             
             this.Page.RegisterClientScriptBlock("close", scripts);
-            
-
-        }
-
-        protected void DelSave_Click(object sender, EventArgs e)
-        {
-           
         }
 
         }

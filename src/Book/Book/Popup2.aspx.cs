@@ -40,7 +40,7 @@ namespace Book.Book
             string values = "";
             foreach (ListItem item in BhMover1.RightItems)
             {
-                values = item.Value;
+                values += item.Value + ";";
             }
 
             string returnvalue = "";

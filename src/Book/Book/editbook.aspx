@@ -29,7 +29,7 @@
         <tr><td>参会人员</td><td><span id="attend_text"><%: IsPostBack ? Request["hf_attend_text"] : _hf_attend_text %></span> <a href="javascript:void(0)" onclick="openPicker('Popup2.aspx?t=open')">添加</a> <a href="javascript:void(0)" onclick="clearAttend()">清空</a></td></tr>
         <tr><td>服务</td><td><asp:CheckBoxList ID="cb_other1" runat="server" RepeatDirection="Horizontal"></asp:CheckBoxList></td></tr>
         <tr><td>特殊要求</td><td><asp:TextBox ID="txt_specialrequire" runat="server" TextMode="MultiLine" Width="400"></asp:TextBox></td></tr>
-        <tr><td>通知邮件</td><td><asp:TextBox ID="txt_notice" runat="server" Width="400"></asp:TextBox></td></tr>
+        <tr><td>通知邮件</td><td><asp:TextBox ID="txt_notice" runat="server" Width="400"></asp:TextBox> <a href="javascript:void(0)" onclick="openPicker('Searchusers.aspx')">选择</a></td></tr>
         <tr><td>联系人</td><td><asp:TextBox ID="txt_contactname" runat="server"></asp:TextBox>
             <asp:RequiredFieldValidator ID="RequiredFieldValidator1" runat="server" ControlToValidate="txt_contactname" ErrorMessage="*"></asp:RequiredFieldValidator></td></tr>
         <tr><td>部门</td><td><asp:TextBox ID="txt_contactdept" runat="server"></asp:TextBox>

@@ -148,8 +148,6 @@ namespace Book.Book
                 process = 5;
                 displayname = this.displayname;
             }
-            DateTime date = DateTime.Parse(txt_startdate.Text);
-
             //时间冲突判断
             try
             {

@@ -15,14 +15,16 @@ function pick(values) {
 // In a booking form: the pickers open in their own window and fill the form.
 function $f(id) { return document.getElementById(id); }
 function openPicker(url) { window.open(url, 'picker', 'width=760,height=460,scrollbars=yes'); }
-// One user from Popup2: uid$username$displayname$dept$tel$email$staffcode
+// The users chosen in Popup2, each uid$username$displayname$dept$tel$email$staffcode followed by ';'
 function SetOpValue(v) {
-    var u = v.split('$');
-    if ((';' + $f('hf_attend').value).indexOf(';' + u[1] + ';') < 0) {
-        $f('hf_attend').value += u[1] + ';';
-        $f('hf_attend_text').value += u[2] + ';';
-        $f('hf_numbers').value = $f('hf_attend').value.split(';').length - 1;
-    }
+    v.split(';').forEach(function (one) {
+        var u = one.split('$');
+        if (u.length > 1 && (';' + $f('hf_attend').value).indexOf(';' + u[1] + ';') < 0) {
+            $f('hf_attend').value += u[1] + ';';
+            $f('hf_attend_text').value += u[2] + ';';
+            $f('hf_numbers').value = $f('hf_attend').value.split(';').length - 1;
+        }
+    });
     $f('attend_text').innerHTML = $f('hf_attend_text').value;
 }
 function clearAttend() { $f('hf_attend').value = ''; $f('hf_attend_text').value = ''; $f('hf_numbers').value = '1'; $f('attend_text').innerHTML = ''; }
