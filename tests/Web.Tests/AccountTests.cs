@@ -18,8 +18,10 @@ public class AccountTests
     }
 
     [Fact]
-    public void Install_wrote_the_settings_and_refuses_empty_fields_and_a_second_run()
+    public void Install_wrote_the_settings_led_to_login_and_refuses_empty_fields_and_a_second_run()
     {
+        Assert.Equal(200, site.Installer.Status);
+        Assert.EndsWith("/login.aspx", site.Installer.Url);
         string config = File.ReadAllText(Path.Combine(site.Folder, "web.config"));
         Assert.Contains("database=book;", config);
         Assert.Contains("<add key=\"apppath\" value=\"/\" />", config);

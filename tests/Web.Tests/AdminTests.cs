@@ -117,10 +117,10 @@ public class AdminTests
         Browser b = Admin("adm9smtp");
         Assert.Contains("value=\"" + Xml("port") + "\"", b.Get("Admin/Config_Email.aspx"));
         string organizer = Xml("organizer"), friendly = Xml("friendlyname");
-        // Mono may lose the answer of a request that rewrites web.config: the state is checked instead.
         b.PostBack("Admin/Config_Email.aspx", F("txt_organizer", "组织者九", "txt_pwd", "pw9", "cb_issendmail", "on"), "save");
         try
         {
+            Assert.Equal(new[] { "操作成功" }, b.Alerts);
             Assert.Equal("组织者九|pw9|" + friendly, Xml("organizer") + "|" + Xml("password") + "|" + Xml("friendlyname"));
             Assert.Equal("1|1", Config("issendmail") + "|" + Config("isusenetsendmail"));
             Until(b, "Admin/Config_Email.aspx", x => x.Body.Contains("checked"));
@@ -246,6 +246,8 @@ public class AdminTests
         Assert.Contains(">" + version + "</span>", b.Get("Admin/Default.aspx"));
         string company = Config("companyname");
         b.PostBack("Admin/Default.aspx", F("txt_companyname", "公司九"), "btn_companyname");
+        b.Get("book/");
+        Assert.Equal(200, b.Status);
         Until(b, "Admin/Default.aspx", x => x.Body.Contains("value=\"公司九\""));
         Assert.Contains("value=\"公司九\"", b.Body);
         b.PostBack("Admin/Default.aspx", F("txt_companyname", company), "btn_companyname");

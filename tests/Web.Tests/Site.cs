@@ -26,6 +26,7 @@ public class Site : IDisposable
 {
     public readonly string Folder;   // the copy of src/Book
     public readonly string Url;      // http://127.0.0.1:port/
+    public readonly Browser Installer;  // the browser that installed the site, on the page the install led to
     readonly string run;
     readonly int dbPort;
     readonly Process host;
@@ -58,7 +59,6 @@ public class Site : IDisposable
         psi.EnvironmentVariables["SITE"] = Folder;
         psi.EnvironmentVariables["RUN"] = run;
         psi.EnvironmentVariables["PORT"] = ports[0].ToString();
-        psi.EnvironmentVariables["FCGI_PORT"] = ports[1].ToString();
         psi.EnvironmentVariables["DB_PORT"] = dbPort.ToString();
         psi.EnvironmentVariables["SMTP_PORT"] = ports[3].ToString();
         psi.EnvironmentVariables["LDAP_PORT"] = ports[5].ToString();
@@ -68,13 +68,13 @@ public class Site : IDisposable
         try
         {
             WaitUntilUp();
-            string body = new Browser(this).PostBack("Install/Default.aspx",
+            Installer = new Browser(this);
+            string body = Installer.PostBack("Install/Default.aspx",
                 new Dictionary<string, string> { { "svr", "127.0.0.1," + dbPort }, { "db", "book" }, { "uid", "sa" }, { "pwd", "sa" } }, "Button1");
             if (!File.Exists(Path.Combine(Folder, "Install", "lock.txt")))
             {
                 throw new Exception("install failed: " + body);
             }
-            WaitUntilUp();
         }
         catch
         {
