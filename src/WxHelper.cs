@@ -1,4 +1,3 @@
-using System;
 using System.Web.Script.Serialization;
 using _MsgNS;
 
