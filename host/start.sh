@@ -66,7 +66,7 @@ inotifywait -mq -e close_write,moved_to,delete --format '%w%f' "$SITE" "$SITE/bi
   retire "$old" &
   spare
 done &
-sed -e "s|@RUN@|$RUN|g" -e "s|@SITE@|$SITE|g" -e "s|@PORT@|$PORT|g" \
+sed -e "s|@RUN@|$RUN|g" -e "s|@SITE@|$SITE|g" -e "s|@PORT@|$PORT|g" -e "s|@USER@|$(id -un) $(id -gn)|" \
   "$ROOT/host/nginx.conf" > "$RUN/nginx.conf"
 nginx -c "$RUN/nginx.conf" &
 echo "Booking site: http://127.0.0.1:$PORT/ (first time: http://127.0.0.1:$PORT/Install/Default.aspx, server 127.0.0.1,$DB_PORT)"

@@ -41,6 +41,8 @@ public class Site : IDisposable
         string temp = Path.Combine(Path.GetTempPath(), "booksite-" + Guid.NewGuid().ToString("N"));
         Folder = Path.Combine(temp, "site");
         run = Path.Combine(temp, "run");
+        Directory.CreateDirectory(temp);
+        Process.Start("chmod", "700 " + temp).WaitForExit();  // only its owner may enter, as a checkout in a home folder
         Copy(Path.Combine(repo, "src", "Book"), Folder);
         File.Delete(Path.Combine(Folder, "Install", "lock.txt"));
 
