@@ -1,13 +1,16 @@
 using System;
 using System.Collections.Generic;
-using System.DirectoryServices;
 using System.Text;
+using Novell.Directory.Ldap;
 
 /// <summary>
 /// Users of the directory at the LDAP address of the ldappath setting (Active Directory or any LDAP server).
 /// </summary>
 public class ADHelper
 {
+    static readonly object sync = new object();
+    static LdapConnection connection;
+
     /// <summary>
     /// True when the password binds as the account ("DOMAIN\user" or "user").
     /// </summary>
@@ -18,24 +21,22 @@ public class ADHelper
         {
             return false;
         }
-        List<SearchResult> results = Search("(|(sAMAccountName=" + Escape(AccountName(account)) + ")(uid=" + Escape(AccountName(account)) + "))");
+        List<LdapEntry> results = Search("(|(sAMAccountName=" + Escape(AccountName(account)) + ")(uid=" + Escape(AccountName(account)) + "))");
         if (results.Count == 0)
         {
             return false;
         }
-        string path = results[0].Path;
-        try
+        lock (sync)
         {
-            using (DirectoryEntry de = new DirectoryEntry(Helper.GetWebconfig("ldappath"), path.Substring(path.IndexOf('/', 7) + 1), pwd, AuthenticationTypes.None))
+            try
             {
-                // Reading the name binds with the credentials.
-                string name = de.Name;
+                Connection().Bind(results[0].DN, pwd);
+                return true;
             }
-            return true;
-        }
-        catch
-        {
-            return false;
+            catch (LdapException)
+            {
+                return false;
+            }
         }
     }
 
@@ -51,7 +52,7 @@ public class ADHelper
             filter = "(&" + filter + "(|(sAMAccountName=*" + s + "*)(uid=*" + s + "*)(cn=*" + s + "*)(displayName=*" + s + "*)))";
         }
         List<ADUserInfo> list = new List<ADUserInfo>();
-        foreach (SearchResult r in Search(filter))
+        foreach (LdapEntry r in Search(filter))
         {
             ADUserInfo info = new ADUserInfo();
             info.Username = info.Uid = Prop(r, "sAMAccountName", "uid");
@@ -74,31 +75,51 @@ public class ADHelper
     }
 
     /// <summary>
-    /// The entries of the filter; the connections are closed at once, as Mono's LDAP reader thread
-    /// left open brings the whole web server down when the application restarts.
+    /// The entries of the filter, searched anonymously on the one connection that the application
+    /// keeps open: disconnecting aborts Mono's LDAP reader thread, which can bring the whole web server down.
     /// </summary>
-    static List<SearchResult> Search(string filter)
+    static List<LdapEntry> Search(string filter)
     {
-        using (DirectoryEntry root = new DirectoryEntry(Helper.GetWebconfig("ldappath")))
-        using (DirectorySearcher searcher = new DirectorySearcher(root, filter))
+        lock (sync)
         {
-            searcher.SearchScope = SearchScope.Subtree;
-            List<SearchResult> list = new List<SearchResult>();
-            foreach (SearchResult r in searcher.FindAll())
+            LdapConnection conn = Connection();
+            conn.Bind(null, null);
+            LdapSearchResults results = conn.Search(Uri.UnescapeDataString(new Uri(Helper.GetWebconfig("ldappath")).AbsolutePath.Substring(1)), LdapConnection.SCOPE_SUB, filter, null, false);
+            List<LdapEntry> list = new List<LdapEntry>();
+            while (results.hasMore())
             {
-                list.Add(r);
+                try
+                {
+                    list.Add(results.next());
+                }
+                catch (LdapReferralException)
+                {
+                    // A reference to another directory, as Active Directory sends from the domain's root.
+                }
             }
             return list;
         }
     }
 
-    static string Prop(SearchResult r, string name, string name2)
+    static LdapConnection Connection()
+    {
+        if (connection == null || !connection.Connected)
+        {
+            Uri uri = new Uri(Helper.GetWebconfig("ldappath"));
+            connection = new LdapConnection();
+            connection.Connect(uri.Host, uri.Port);
+        }
+        return connection;
+    }
+
+    static string Prop(LdapEntry r, string name, string name2)
     {
         foreach (string n in new string[] { name, name2 })
         {
-            if (r.Properties.Contains(n) && r.Properties[n].Count > 0)
+            LdapAttribute a = r.getAttribute(n);
+            if (a != null && a.StringValue != null)
             {
-                return r.Properties[n][0].ToString();
+                return a.StringValue;
             }
         }
         return "";
