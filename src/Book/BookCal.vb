@@ -23,54 +23,57 @@ Module BookCal
         Dim sLine As String
         Dim str() As String
         Dim i As Integer, j As Integer
-        ' Row 0 stays empty so ranks 1 to 8 index CardList directly, and every call replaces the
-        ' whole table.
-        ReDim CardList(MAX_RANK, MAX_GROUP)
-        '1行目はヘッダー行
-        For i = 1 To 8
-            ' Each rank block starts with four lines that are not read.
-            sr.ReadLine()
-            sr.ReadLine()
-            sr.ReadLine()
-            sr.ReadLine()
-            For j = MIN_GROUP To MAX_GROUP
-                Dim c As New CardData
-                c.Rank = i
-                ' A card line holds the name, the group name, seven status numbers in fields 2 to
-                ' 8 and the first skill in field 9.
-                str = sr.ReadLine().Split(ControlChars.Tab)
-                c.Name = str(0)
-                c.GroupName = str(1)
-                For K As Integer = 0 To STATE_COUNT - 1
-                    c.Status(K).Num = CInt(str(K + 2))
-                Next
-                c.AddSkill(CCardSkill(str(9)))
-                ' Up to nine more skill lines follow. A line with more than one tab field is the
-                ' last skill line, and its first field is still added.
-                For K As Integer = 0 To MAX_SKILL
+        Try
+            ' Row 0 stays empty so ranks 1 to 8 index CardList directly, and every call replaces the
+            ' whole table.
+            ReDim CardList(MAX_RANK, MAX_GROUP)
+            '1行目はヘッダー行
+            For i = 1 To 8
+                ' Each rank block starts with four lines that are not read.
+                sr.ReadLine()
+                sr.ReadLine()
+                sr.ReadLine()
+                sr.ReadLine()
+                For j = MIN_GROUP To MAX_GROUP
+                    Dim c As New CardData
+                    c.Rank = i
+                    ' A card line holds the name, the group name, seven status numbers in fields 2 to
+                    ' 8 and the first skill in field 9.
                     str = sr.ReadLine().Split(ControlChars.Tab)
-                    c.AddSkill(CCardSkill(str(0)))
-                    If str.Length > 1 Then Exit For
-                Next
-                '行揃えも兼ねてる
-                sLine = sr.ReadLine()
-                ' Lines are skipped until one starts with a status letter, and SS matches by its
-                ' S. That line holds the seven status ranks.
-                While GetStateCode(sLine.Substring(0, 1)) < 0
+                    c.Name = str(0)
+                    c.GroupName = str(1)
+                    For K As Integer = 0 To STATE_COUNT - 1
+                        c.Status(K).Num = CInt(str(K + 2))
+                    Next
+                    c.AddSkill(CCardSkill(str(9)))
+                    ' Up to nine more skill lines follow. A line with more than one tab field is the
+                    ' last skill line, and its first field is still added.
+                    For K As Integer = 0 To MAX_SKILL
+                        str = sr.ReadLine().Split(ControlChars.Tab)
+                        c.AddSkill(CCardSkill(str(0)))
+                        If str.Length > 1 Then Exit For
+                    Next
+                    '行揃えも兼ねてる
                     sLine = sr.ReadLine()
-                End While
-                str = sLine.Split(ControlChars.Tab)
-                For K As Integer = 0 To STATE_COUNT - 1
-                    c.Status(K).Rank = str(K)
+                    ' Lines are skipped until one starts with a status letter, and SS matches by its
+                    ' S. That line holds the seven status ranks.
+                    While GetStateCode(sLine.Substring(0, 1)) < 0
+                        sLine = sr.ReadLine()
+                    End While
+                    str = sLine.Split(ControlChars.Tab)
+                    For K As Integer = 0 To STATE_COUNT - 1
+                        c.Status(K).Rank = str(K)
+                    Next
+                    CardList(i, j) = c
                 Next
-                CardList(i, j) = c
+                'この空行は読み捨て
+                sr.ReadLine()
             Next
-            'この空行は読み捨て
-            sr.ReadLine()
-        Next
 
-        sr.Close()
-        sr.Dispose()
+        Finally
+            sr.Close()
+            sr.Dispose()
+        End Try
     End Sub
 
     Public Function GetCardData(ByVal rank As Integer, ByVal group As Integer) As CardData

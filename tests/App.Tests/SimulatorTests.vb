@@ -149,11 +149,17 @@ Public Class SimulatorTests
         Dim f = Start()
         ClickCard(f, 8, 0)
         ClickCard(f, 8, 0)
+        Assert.Empty(f.cvwMix.Card.OwnSkill)
+        Dim gain = f.cvwMix.Card.GainSkill.Select(Function(s) s.SkillText).ToArray()
         f.btnStock.PerformClick()
         f.Close()
         Assert.True(IO.File.Exists("Stock.dat"))
         Dim f2 = Start()
         Assert.Equal("ゼリー8", Assert.Single(f2.lvw.Items.Cast(Of ListViewItem)).SubItems(2).Text)
+        ' An empty skill list comes back empty.
+        ClickStockRow(f2, 0)
+        Assert.Empty(f2.cvw1.Card.OwnSkill)
+        Assert.Equal(gain, f2.cvw1.Card.GainSkill.Select(Function(s) s.SkillText))
     End Sub
 
     <Fact>
