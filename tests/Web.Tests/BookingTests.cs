@@ -121,10 +121,10 @@ public class BookingTests
         site.Edit("web.config", s => Regex.Replace(s, "(key=\"(issendmail|issendmeetingrequest)\" value=\")0", "${1}1"));
         try
         {
-            Book(b, room, "2031-03-05", "09:00", "10:00", "hf_attend", "att4;", "hf_attend_text", "att4 D;", "txt_notice", "note4@example.com");
+            Book(b, room, "2031-03-05", "09:00", "10:00", "hf_attend", "att4;", "hf_attend_text", "att4 D;", "txt_notice", "note4@example.com;e4@example.com");
             Assert.Equal(new[] { "申请成功" }, b.Alerts);
             string id = Last(room);
-            Assert.Contains("att4@example.com;note4@example.com;", Row(id, "cc"));
+            Assert.Contains("att4@example.com;note4@example.com;e4@example.com;", Row(id, "cc"));
             string request = site.Mail("att4@example.com");
             Assert.Contains("method=REQUEST", request);
             Assert.Contains("SEQUENCE:0", request);

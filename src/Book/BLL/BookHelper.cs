@@ -156,7 +156,7 @@ namespace Book.BLL
             int length = emails.Length;
             for (int i = 0; i < length; i++)
             {
-                if (emails[i].Contains("@") && emails[i].Contains(".") && !result.ToLower().Contains((emails[i] + ";").ToLower()))
+                if (emails[i].Contains("@") && emails[i].Contains(".") && !(";" + result).ToLower().Contains((";" + emails[i] + ";").ToLower()))
                 {
                     result += emails[i] + ";";
                 }

@@ -11,7 +11,7 @@ namespace Book.BLL
         public static System.Data.DataSet GetArea()
         {
             string cachekey = "area";
-            sql = "select id, areaname from book_category_area order by orderid asc";
+            string sql = "select id, areaname from book_category_area order by orderid asc";
             return Helper.GetCache(cachekey, sql) as System.Data.DataSet;
         }
 
@@ -27,7 +27,7 @@ namespace Book.BLL
         {
             string cachekey = "area_" + areaid.ToString() + "_" + type;
 
-            sql = "select * from book_categories where areaid=" + areaid.ToString() + " and cattype='"+type+"' and isdelete=0 order by orderid asc ";
+            string sql = "select * from book_categories where areaid=" + areaid.ToString() + " and cattype='"+type+"' and isdelete=0 order by orderid asc ";
 
             return Helper.GetCache(cachekey,sql) as System.Data.DataSet;
         }
@@ -66,7 +66,7 @@ namespace Book.BLL
         {
             string cachekey = "totalpc";
             string sql = @"select COUNT(*) from book_categories inner join book_category_area on
-book_categories.areaid=book_category_area.id where cattype='pc' ";
+book_categories.areaid=book_category_area.id where cattype='pc' and book_categories.isdelete=0 ";
             return (Helper.GetCache(cachekey, sql) as System.Data.DataSet).Tables[0].Rows[0][0].ToString() ;
         }
 
@@ -79,7 +79,7 @@ book_categories.areaid=book_category_area.id where cattype='pc' ";
         {
             string cachekey = "totalprojector";
             string sql = @"select COUNT(*) from book_categories inner join book_category_area on
-book_categories.areaid=book_category_area.id where cattype='projector' ";
+book_categories.areaid=book_category_area.id where cattype='projector' and book_categories.isdelete=0 ";
             return (Helper.GetCache(cachekey, sql) as System.Data.DataSet).Tables[0].Rows[0][0].ToString();
         }
 
@@ -140,7 +140,7 @@ book_categories.areaid=book_category_area.id where cattype='projector' ";
         /// <returns></returns>
         public static int GetAidByUid(int uid)
         {
-            sql = @"select aid from  book_category_area inner join users_users on book_category_area.id=users_users.aid where uid=" + uid.ToString();
+            string sql = @"select aid from  book_category_area inner join users_users on book_category_area.id=users_users.aid where uid=" + uid.ToString();
             Object o = DBHelper.Instance.ExeScalar(sql);
             if ((o == null) || (o == DBNull.Value))
             {

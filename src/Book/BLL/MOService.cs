@@ -56,10 +56,15 @@ namespace Book.BLL
         }
         /// <summary>
         /// Checks a move from [oStart, oEnd) to [nStart, nEnd) in the same room; only the part of
-        /// the new slot outside the old one is tested against other bookings.
+        /// the new slot outside the old one is tested against other bookings. A room change tests
+        /// the whole new slot, since none of it is held in the target room.
         /// </summary>
         public static bool IsRoomFree(DateTime oStart, DateTime oEnd, DateTime nStart, DateTime nEnd, DataTable datatable, bool isRoomChange)
         {
+            if (isRoomChange)
+            {
+                return ValidDateIsOk(nStart, nEnd, datatable);
+            }
             //三、时间段全在已有时间段之前，增加
             if (nEnd <= oStart)
             {
@@ -160,8 +165,8 @@ namespace Book.BLL
         {
             // The window is from dt minus 1 day to dt plus 9 days; with dt = now minus 1, that is
             // now minus 2 to now plus 8.
-            string strDateFrom = dt.AddDays(-1).ToString();
-            string strDateTo = dt.AddDays(9).ToString();
+            string strDateFrom = dt.AddDays(-1).ToString("s");
+            string strDateTo = dt.AddDays(9).ToString("s");
             string _sql = "";
             string p = "";
             string q = "";
@@ -212,10 +217,10 @@ namespace Book.BLL
                      contactemail, contactdept, contacttel ,others2 ";
             // Single bookings need only to begin after dtstart; there is no upper bound, and the
             // expander is given dtend to limit them.
-            _sql = p + " from book_booklist   where begintime>'" + dtstart.ToString() + "'" + " and roomid=" + catid + " and process<>2 and process<>4 and  rec=''  union  ";
+            _sql = p + " from book_booklist   where begintime>'" + dtstart.ToString("s") + "'" + " and roomid=" + catid + " and process<>2 and process<>4 and  rec=''  union  ";
 
             // Recurring rows are fetched if they begin before dtend plus one day.
-            _sql = _sql + p + " from book_booklist   where   roomid=" + catid + " and process<>2 and process<>4 and  rec<>''  and begintime<'" + dtend.AddDays(1).ToString() + "'";
+            _sql = _sql + p + " from book_booklist   where   roomid=" + catid + " and process<>2 and process<>4 and  rec<>''  and begintime<'" + dtend.AddDays(1).ToString("s") + "'";
 
             SqlDataAdapter sda = new SqlDataAdapter(_sql, Helper.GetCon("connectionstring"));
             sda.Fill(dt);
@@ -289,7 +294,11 @@ namespace Book.BLL
                 NetworkCredential credentials = new NetworkCredential(userName, password);
                 smtpClient.UseDefaultCredentials = false;
                 smtpClient.Credentials = credentials;
-                smtpClient.Send(message);
+                using (message)
+                using (smtpClient)
+                {
+                    smtpClient.Send(message);
+                }
 
             }
         }

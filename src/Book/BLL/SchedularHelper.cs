@@ -13,8 +13,8 @@ namespace Book.BLL
     {
 
         /// <summary>
-        /// These fields are static, so they are shared by every request and user; concurrent calls
-        /// can overwrite each other's key and _sql.
+        /// These fields are static, so they are shared by every request and user; the methods
+        /// only read key and build their statements in their own _sql.
         /// </summary>
         public static string key = "myoutlook_";
         public static string _sql = "";
@@ -22,33 +22,31 @@ namespace Book.BLL
         
         public static DataSet GetLogData(int uid)
         {
-            _sql = " select * from book_schedular where uid=" + uid;
+            string _sql = " select * from book_schedular where uid=" + uid;
             // The result is cached in session under key, so repeated calls return the cached set
             // until RefreshSession clears it.
             return (DataSet)Helper.GetSession(key, _sql);
         }
         public static DataSet GetLogData(int uid, DateTime dt)
         {
-            // Prepends to the shared static key on every call, so the key keeps growing and the
-            // refresh methods clear the new, longer key.
-            key = "mate_" + uid + key;
-            // Returns only entries lying entirely within four days before and four days after dt.
+            // Returns only entries lying entirely within four days before and four days after dt,
+            // read afresh on every call, since the refresh methods clear only key.
             DateTime dt1 = dt.AddDays(-4);
             DateTime dt2 = dt.AddDays(+4);
-            _sql = " select * from book_schedular where uid=" + uid + " and begintime>='" + dt1.ToString() + "' and endtime<='" + dt2.ToString() + "' ";
-            return (DataSet)Helper.GetSession(key, _sql);
+            string _sql = " select * from book_schedular where uid=" + uid + " and begintime>='" + dt1.ToString("s") + "' and endtime<='" + dt2.ToString("s") + "' ";
+            return DBHelper.Instance.ExeDataSet(_sql);
         }
         public static void DeleteLogData(int id, int uid)
         {
             // The uid condition limits deletes and updates to the user's own entries; a mismatched
             // id silently changes nothing.
-            _sql = " delete from book_schedular  where id=" + id + " and uid=" + uid;
+            string _sql = " delete from book_schedular  where id=" + id + " and uid=" + uid;
             DBHelper.Instance.ExeNonquery(_sql);
             Helper.RefreshSession(key);
         }
         public static void UpdateLogDateData(int id, DateTime start, DateTime end, int uid)
         {
-            _sql = " update book_schedular set begintime='" + start.ToString() + "' , endtime='" + end.ToString() + "' where id=" + id + " and uid=" + uid;
+            string _sql = " update book_schedular set begintime='" + start.ToString("s") + "' , endtime='" + end.ToString("s") + "' where id=" + id + " and uid=" + uid;
             DBHelper.Instance.ExeNonquery(_sql);
             Helper.RefreshSession(key);
         }
@@ -56,13 +54,13 @@ namespace Book.BLL
         {
             // Single quotes are doubled so the text stays inside its SQL literal; null is stored
             // as an empty title.
-            _sql = " update book_schedular set title=N'" + (contents ?? "").Replace("'", "''") + "' where id=" + id + " and uid=" + uid;
+            string _sql = " update book_schedular set title=N'" + (contents ?? "").Replace("'", "''") + "' where id=" + id + " and uid=" + uid;
             DBHelper.Instance.ExeNonquery(_sql);
             Helper.RefreshSession(key);
         }
         public static void InsertLogData(string name, DateTime starttime, DateTime endtime, int uid)
         {
-            _sql = "insert into book_schedular(title,begintime,endtime,uid) values('" + (name ?? "").Replace("'", "''") + "','" + starttime + "','" + endtime + "','" + uid + "')";
+            string _sql = "insert into book_schedular(title,begintime,endtime,uid) values(N'" + (name ?? "").Replace("'", "''") + "','" + starttime.ToString("s") + "','" + endtime.ToString("s") + "','" + uid + "')";
             DBHelper.Instance.ExeNonquery(_sql);
             Helper.RefreshSession(key);
         }
@@ -70,11 +68,11 @@ namespace Book.BLL
         {
             // Counts entries with ispop=1 that overlap [begin, end); entries that only touch
             // either end are excluded.
-            return int.Parse(DBHelper.Instance.ExeScalar("select count(*) from book_schedular where (uid=" + uid + ") and (ispop=1) and  NOT (([endtime] <= '" + begin + "') OR ([begintime] >= '" + end + "'))").ToString());
+            return int.Parse(DBHelper.Instance.ExeScalar("select count(*) from book_schedular where (uid=" + uid + ") and (ispop=1) and  NOT (([endtime] <= '" + begin.ToString("s") + "') OR ([begintime] >= '" + end.ToString("s") + "'))").ToString());
         }
         public static DataSet GetSchedularData(int uid, DateTime begin, DateTime end)
         {
-            return DBHelper.Instance.ExeDataSet("select *  from book_schedular where (uid=" + uid + ") and (ispop=1) and  NOT (([endtime] <= '" + begin + "') OR ([begintime] >= '" + end + "'))");
+            return DBHelper.Instance.ExeDataSet("select *  from book_schedular where (uid=" + uid + ") and (ispop=1) and  NOT (([endtime] <= '" + begin.ToString("s") + "') OR ([begintime] >= '" + end.ToString("s") + "'))");
         }
     }
 }
