@@ -86,7 +86,7 @@ public class MobileTests
     public void My_meetings_list_own_and_attended_bookings_by_page_day_and_date()
     {
         Browser b = site.Register("mmy1", "pw", "mmy1@example.com");
-        site.Register("mmy2", "pw", "mmy2@example.com");
+        Browser b2 = site.Register("mmy2", "pw", "mmy2@example.com");
         int room = Rooms("我的区", 1)[1];
         DateTime tomorrow = Today.AddDays(1);
         Booking("mmy1", room, "今天的会", Today, Late);
@@ -131,6 +131,13 @@ public class MobileTests
         Assert.Contains(Day(Today) + "(今天) <span class=ui-li-count>1</span>", list);
         Assert.Contains(Day(tomorrow) + " <span class=ui-li-count>2</span>", list);
         Assert.Equal(13, Regex.Matches(list, "特别需求").Count);
+
+        // another user's title stays text, and a special requirement with a space stays inside its alert
+        int marked = Booking("mmy1", room, "<b>粗体</b>", Today.AddDays(3), Today.AddDays(3).AddHours(1), "mmy2;");
+        site.Query("update book_booklist set specialrequire=@p1 where id=@p0", marked, "白板 两块");
+        list = b2.Get("m/book/__default.aspx");
+        Assert.Contains("<p>&lt;b&gt;粗体&lt;/b&gt;</p>", list);
+        Assert.Contains("onclick=\"alert('特别需求:白板 两块')\"", list);
     }
 
     [Fact]
@@ -297,6 +304,16 @@ public class MobileTests
             string cancel = site.Mail("mreq2@example.com");
             Assert.Contains("METHOD:CANCEL", cancel);
             Assert.Contains("UID:" + r["guid"], cancel);
+
+            // an organizer without an email still sends the change and the cancel to the attendees
+            Browser none = site.Register("mreq3", "pw", "");
+            int id = Booking("mreq3", room, "无邮箱", Today.AddDays(45).AddHours(9), Today.AddDays(45).AddHours(10), "mreq2;");
+            none.PostBack("m/EditBook.aspx?id=" + id, F("ddl_start", "10:00", "ddl_end", "11:00", "txt_specialrequire", ""), "btnsubmit");
+            Assert.Contains("UID:" + Row(id)["guid"], site.Mail("mreq2@example.com"));
+            none.Get("m/book/del.aspx?id=" + id);
+            cancel = site.Mail("mreq2@example.com");
+            Assert.Contains("METHOD:CANCEL", cancel);
+            Assert.Contains("UID:" + Row(id)["guid"], cancel);
         }
         finally
         {

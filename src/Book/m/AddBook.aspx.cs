@@ -214,7 +214,7 @@ namespace Book.m
 				string text16 = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
 				try
 				{
-					string text17 = text12.Replace(this.hf_myemail.Value, "");
+					string text17 = this.hf_myemail.Value == "" ? text12 : text12.Replace(this.hf_myemail.Value, "");
 					if (text17.Contains("@"))
 					{
 						MailHelper.SendMeetingRequest(dateTime, dateTime2, displayName, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), text17.Replace(";", ",").Split(new char[]

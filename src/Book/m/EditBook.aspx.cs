@@ -130,6 +130,7 @@ namespace Book.m
 				}
 				catch
 				{
+					this.ddl_room.Items.Add(new ListItem(dataRow["roomname"].ToString(), dataRow["roomid"].ToString()) { Selected = true });
 				}
 				try
 				{
@@ -143,6 +144,7 @@ namespace Book.m
 				}
 				catch
 				{
+					this.ddl_pc.Items.Add(new ListItem(dataRow["pcname"].ToString(), dataRow["pcid"].ToString()) { Selected = true });
 				}
 				try
 				{
@@ -156,6 +158,7 @@ namespace Book.m
 				}
 				catch
 				{
+					this.ddl_projector.Items.Add(new ListItem(dataRow["projectorname"].ToString(), dataRow["projectorid"].ToString()) { Selected = true });
 				}
 				this.txt_contactname.Text = dataRow["ContactName"].ToString();
 				this.txt_contactdept.Text = dataRow["ContactDept"].ToString();
@@ -330,7 +333,7 @@ namespace Book.m
 				string text18 = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
 				try
 				{
-					string text19 = text12.Replace(this.hf_myemail.Value, "");
+					string text19 = this.hf_myemail.Value == "" ? text12 : text12.Replace(this.hf_myemail.Value, "");
 					bool flag13 = text19.Contains("@");
 					if (flag13)
 					{

@@ -13,8 +13,8 @@
         <ul class="list">
             <asp:Repeater ID="rpt_list" runat="server">
                 <ItemTemplate>
-                    <li><%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %> <%# Eval("roomname") %>
-                        <p><%# Eval("intro") %>（<%# Eval("contactdept") %> <%# Eval("contactname") %>）</p></li>
+                    <li><%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %> <%# HttpUtility.HtmlEncode(Eval("roomname")) %>
+                        <p><%# HttpUtility.HtmlEncode(Eval("intro")) %>（<%# HttpUtility.HtmlEncode(Eval("contactdept")) %> <%# HttpUtility.HtmlEncode(Eval("contactname")) %>）</p></li>
                 </ItemTemplate>
             </asp:Repeater>
         </ul>

@@ -5,13 +5,13 @@
     <h3>今天</h3>
     <asp:ListView ID="lv_lists" runat="server">
         <LayoutTemplate><ul class="list"><li id="itemPlaceholder" runat="server"></li></ul></LayoutTemplate>
-        <ItemTemplate><li><%# Eval("intro") %><p><%# Eval("roomname") %>，<%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# Eval("contactname") %>，<%# Eval("numbers") %>人</p></li></ItemTemplate>
+        <ItemTemplate><li><%# HttpUtility.HtmlEncode(Eval("intro")) %><p><%# HttpUtility.HtmlEncode(Eval("roomname")) %>，<%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# HttpUtility.HtmlEncode(Eval("contactname")) %>，<%# HttpUtility.HtmlEncode(Eval("numbers")) %>人</p></li></ItemTemplate>
         <EmptyDataTemplate><p>没有会议</p></EmptyDataTemplate>
     </asp:ListView>
     <h3>明天</h3>
     <asp:ListView ID="lv_lists2" runat="server">
         <LayoutTemplate><ul class="list"><li id="itemPlaceholder" runat="server"></li></ul></LayoutTemplate>
-        <ItemTemplate><li><%# Eval("intro") %><p><%# Eval("roomname") %>，<%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# Eval("contactname") %>，<%# Eval("numbers") %>人</p></li></ItemTemplate>
+        <ItemTemplate><li><%# HttpUtility.HtmlEncode(Eval("intro")) %><p><%# HttpUtility.HtmlEncode(Eval("roomname")) %>，<%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# HttpUtility.HtmlEncode(Eval("contactname")) %>，<%# HttpUtility.HtmlEncode(Eval("numbers")) %>人</p></li></ItemTemplate>
         <EmptyDataTemplate><p>没有会议</p></EmptyDataTemplate>
     </asp:ListView>
 </asp:Content>

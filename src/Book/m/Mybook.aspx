@@ -6,8 +6,8 @@
     <asp:ListView ID="lv_lists" runat="server" OnItemDataBound="lv_lists_ItemDataBound" OnPagePropertiesChanging="lv_lists_PagePropertiesChanging">
         <LayoutTemplate><ul class="list"><li id="itemPlaceholder" runat="server"></li></ul></LayoutTemplate>
         <ItemTemplate>
-            <li><%# Eval("intro") %>
-                <p><%# Eval("roomname") %>，<%# Eval("begintime", "{0:yyyy-MM-dd HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# Eval("contactname") %>，<%# Eval("numbers") %>人</p>
+            <li><%# HttpUtility.HtmlEncode(Eval("intro")) %>
+                <p><%# HttpUtility.HtmlEncode(Eval("roomname")) %>，<%# Eval("begintime", "{0:yyyy-MM-dd HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# HttpUtility.HtmlEncode(Eval("contactname")) %>，<%# HttpUtility.HtmlEncode(Eval("numbers")) %>人</p>
                 <asp:PlaceHolder ID="ph_yanchang" runat="server"><a href="EditBook.aspx?id=<%# Eval("id") %>">延长</a></asp:PlaceHolder>
                 <asp:PlaceHolder ID="ph_end" runat="server"><a href="EditBook.aspx?id=<%# Eval("id") %>">修改</a>
                     <a href="book/del.aspx?id=<%# Eval("id") %>" onclick="return confirm('取消这个预定？')">取消</a></asp:PlaceHolder></li>

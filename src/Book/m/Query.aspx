@@ -8,8 +8,8 @@
     <ul class="list">
         <asp:Repeater ID="rpt_query" runat="server">
             <ItemTemplate>
-                <li><%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %> <%# Eval("roomname") %>，<%# Eval("numbers") %>人
-                    <p><%# Eval("intro") %>（<%# Eval("contactdept") %> <%# Eval("contactname") %> <%# Eval("contacttel") %>）</p></li>
+                <li><%# Eval("begintime", "{0:HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %> <%# HttpUtility.HtmlEncode(Eval("roomname")) %>，<%# HttpUtility.HtmlEncode(Eval("numbers")) %>人
+                    <p><%# HttpUtility.HtmlEncode(Eval("intro")) %>（<%# HttpUtility.HtmlEncode(Eval("contactdept")) %> <%# HttpUtility.HtmlEncode(Eval("contactname")) %> <%# HttpUtility.HtmlEncode(Eval("contacttel")) %>）</p></li>
             </ItemTemplate>
         </asp:Repeater>
     </ul>

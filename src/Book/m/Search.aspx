@@ -14,8 +14,8 @@
     <asp:ListView ID="lv_lists" runat="server" OnPagePropertiesChanging="lv_lists_PagePropertiesChanging">
         <LayoutTemplate><ul class="list"><li id="itemPlaceholder" runat="server"></li></ul></LayoutTemplate>
         <ItemTemplate>
-            <li><%# Eval("intro") %>
-                <p><%# Eval("roomname") %>，<%# Eval("begintime", "{0:yyyy-MM-dd HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# Eval("contactname") %>，<%# Eval("numbers") %>人</p></li>
+            <li><%# HttpUtility.HtmlEncode(Eval("intro")) %>
+                <p><%# HttpUtility.HtmlEncode(Eval("roomname")) %>，<%# Eval("begintime", "{0:yyyy-MM-dd HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# HttpUtility.HtmlEncode(Eval("contactname")) %>，<%# HttpUtility.HtmlEncode(Eval("numbers")) %>人</p></li>
         </ItemTemplate>
         <EmptyDataTemplate><p>没有找到会议</p></EmptyDataTemplate>
     </asp:ListView>

@@ -23,9 +23,12 @@ order by book_categories.catname asc ";
             ddl_room.DataBind();
             if (Request.QueryString["roomid"] != null)
             {
-                // A roomid not in the list makes FindByValue return null and throws here; unlike
-                // the cookie branch, this case is not caught.
-                ddl_room.Items.FindByValue(Request.QueryString["roomid"]).Selected = true;
+                // A roomid not in the list (e.g. a deleted room) leaves the first room selected.
+                ListItem room = ddl_room.Items.FindByValue(Request.QueryString["roomid"]);
+                if (room != null)
+                {
+                    room.Selected = true;
+                }
                 // Remembers the chosen room for 20 days across the whole site so later visits
                 // without a roomid reopen it.
                 Response.Cookies["vroomid"].Value = ddl_room.SelectedValue;

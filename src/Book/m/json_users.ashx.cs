@@ -31,11 +31,11 @@ namespace Book.m
 				bool flag = num == count;
 				if (flag)
 				{
-					str = "[\"" + ((dataRow["username"] == null) ? null : dataRow["username"].ToString()) + "\",\"" + ((dataRow["displayname"] == null) ? null : dataRow["displayname"].ToString()) + "\",\"" + ((dataRow["deptname"] == null) ? null : dataRow["deptname"].ToString()) + "\"]";
+					str = "[\"" + ((dataRow["username"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["username"].ToString())) + "\",\"" + ((dataRow["displayname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["displayname"].ToString())) + "\",\"" + ((dataRow["deptname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["deptname"].ToString())) + "\"]";
 				}
 				else
 				{
-					str = "[\"" + ((dataRow["username"] == null) ? null : dataRow["username"].ToString()) + "\",\"" + ((dataRow["displayname"] == null) ? null : dataRow["displayname"].ToString()) + "\",\"" + ((dataRow["deptname"] == null) ? null : dataRow["deptname"].ToString()) + "\"],";
+					str = "[\"" + ((dataRow["username"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["username"].ToString())) + "\",\"" + ((dataRow["displayname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["displayname"].ToString())) + "\",\"" + ((dataRow["deptname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["deptname"].ToString())) + "\"],";
 				}
 				stringBuilder.Append(str);
 				num++;

@@ -5,8 +5,8 @@
     <ul class="list">
         <asp:Repeater ID="rpt_list" runat="server">
             <ItemTemplate>
-                <li><a href="EditBook.aspx?id=<%# Eval("id") %>"><%# Eval("intro") %></a>
-                    <p><%# Eval("roomname") %>，<%# Eval("begintime", "{0:yyyy-MM-dd HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# Eval("numbers") %>人</p></li>
+                <li><a href="EditBook.aspx?id=<%# Eval("id") %>"><%# HttpUtility.HtmlEncode(Eval("intro")) %></a>
+                    <p><%# HttpUtility.HtmlEncode(Eval("roomname")) %>，<%# Eval("begintime", "{0:yyyy-MM-dd HH:mm}") %>~<%# Eval("endtime", "{0:HH:mm}") %>，<%# HttpUtility.HtmlEncode(Eval("numbers")) %>人</p></li>
             </ItemTemplate>
         </asp:Repeater>
     </ul>

@@ -67,11 +67,11 @@ select id,   CONVERT(nvarchar(100), begintime, 23) as date, specialrequire as sr
                     DateTime bt = DateTime.Parse(item["begintime"].ToString());
                     DateTime et = DateTime.Parse(item["endtime"].ToString());
 
-                    itemhtml = " <li><a href=# >" + item["contactname"] + "(" + item["numbers"] + "人)</h2>";
-                    itemhtml += " <p><strong>" + item["roomname"] + "," + bt.ToString("HH:mm") + "~" + et.ToString("HH:mm") + " &nbsp;&nbsp;" + item["attendtext"] + " </strong></p>";
-                    itemhtml += "   <p>" + item["intro"] + "</p>";
+                    itemhtml = " <li><a href=# >" + HttpUtility.HtmlEncode(item["contactname"]) + "(" + HttpUtility.HtmlEncode(item["numbers"]) + "人)</h2>";
+                    itemhtml += " <p><strong>" + HttpUtility.HtmlEncode(item["roomname"]) + "," + bt.ToString("HH:mm") + "~" + et.ToString("HH:mm") + " &nbsp;&nbsp;" + HttpUtility.HtmlEncode(item["attendtext"]) + " </strong></p>";
+                    itemhtml += "   <p>" + HttpUtility.HtmlEncode(item["intro"]) + "</p>";
                     itemhtml += " <p class=ui-li-aside><strong>" + (et - bt).TotalMinutes / 60 + "</strong>H</p></a> " +
-                                "   <a href=# onclick=alert('特别需求:" + item["sr"].ToString().Replace("'", "") + "')>Purchase album</a> </li>";
+                                "   <a href=# onclick=\"alert('特别需求:" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(item["sr"].ToString())) + "')\">Purchase album</a> </li>";
                     strhtml.Append(itemhtml);
                 }
             }

@@ -98,7 +98,7 @@ namespace m.book
             {
                 try
                 {
-                    cc = Helper.FormatEmail(cc + ";" + alwaysto);
+                    cc = Helper.FormatEmail(cc + ";" + (Helper.GetWebconfig("issendmeetingrequest") == "1" ? "" : alwaysto));
                     Helper.Sendmail(cc, subject, body);
                 }
                 catch { }
@@ -114,7 +114,7 @@ namespace m.book
                 {
                     try
                     {
-                        string tomail = Helper.FormatEmail(ViewState["cc"].ToString()).Replace(ViewState["myemail"].ToString(), "");
+                        string tomail = ViewState["myemail"].ToString() == "" ? Helper.FormatEmail(ViewState["cc"].ToString()) : Helper.FormatEmail(ViewState["cc"].ToString()).Replace(ViewState["myemail"].ToString(), "");
                         if(tomail.Contains("@"))
                         {
 
@@ -130,6 +130,10 @@ namespace m.book
                                                                    false,seq);
                                                                    
                         }
+                    }
+                    catch { }
+                    try
+                    {
                             if (ViewState["myemail"].ToString().Contains("@"))
                             {
 
