@@ -37,7 +37,7 @@ CASE others2
 WHEN '外部会议' THEN '外部会议;'
 ELSE '内部会议' END) as prop  
 from book_booklist   
-where  begintime<='" + DateTime.Now.ToString() + "' and endtime>='" + DateTime.Now.ToString() + "' and  process<>'2' and process<>'4'     and roomid='" + roomid.ToString() + "'").Tables[0];
+where  begintime<=getdate() and endtime>=getdate() and  process<>'2' and process<>'4'     and roomid='" + roomid.ToString() + "'").Tables[0];
 
             if (dt.Rows.Count > 0)
             {

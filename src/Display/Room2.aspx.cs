@@ -28,7 +28,7 @@ namespace Display
                 return;
             }
             string z = "select catname from book_categories where id=" + roomid.ToString();
-            lbl_roomname.Text = DBHelper.Instance.ExeScalar(z).ToString();
+            lbl_roomname.Text = DBHelper.Instance.ExeScalar(z)?.ToString() ?? "";
 
             if (!File.Exists(Server.MapPath("template2/" + roomid.ToString() + ".png")))
             {

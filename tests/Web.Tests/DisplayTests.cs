@@ -157,9 +157,10 @@ public class DisplayTests
         Assert.Equal("[]", Json("GetAjaxCurrentBook.ashx?roomid=99999"));
         Assert.Equal("", Json("GetAjaxBookList.ashx"));
 
+        Assert.Equal("{\"roomname\":\"\"}", Json("Wap/GetRoom.aspx?roomid=99999"));
+        Assert.Contains("<span id=\"lbl_roomname\"></span>", Json("Display/Room1.aspx?roomid=99999"));
+        Assert.Contains("<span id=\"lbl_roomname\"></span>", Json("Display/Room2.aspx?roomid=99999"));
         Browser b = new Browser(site);
-        b.Get("Wap/GetRoom.aspx?roomid=99999");
-        Assert.Equal(500, b.Status);
         b.Get("Display/Room1.aspx");
         Assert.Contains("<span id=\"lbl_roomname\"></span>", b.Body);
         Assert.Contains("url(template1/0.png)", b.Body);

@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Web;
 
 using System.Web.UI;
 using Book.BLL;
@@ -36,10 +37,10 @@ namespace Book.Wap
                  
                     str = str + " \"begintime\":\"" + begintime + "\",";
                     str = str + " \"endtime\":\"" + endtime + "\",";
-                    str = str + " \"intro\":\"" + intro + "\",";
+                    str = str + " \"intro\":\"" + HttpUtility.JavaScriptStringEncode(intro) + "\",";
                     str = str + " \"bookid\":\"" + bookid + "\",";
-                    str = str + " \"contactdept\":\"" + contactdept + "\",";
-                    str = str + " \"contactname\":\"" + contactname + "\"";
+                    str = str + " \"contactdept\":\"" + HttpUtility.JavaScriptStringEncode(contactdept) + "\",";
+                    str = str + " \"contactname\":\"" + HttpUtility.JavaScriptStringEncode(contactname) + "\"";
 
             }
             else

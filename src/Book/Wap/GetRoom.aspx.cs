@@ -12,8 +12,8 @@ namespace Book.Wap
         {
             string roomid = Request["roomid"];
             string sql = "select catname from book_categories where id=" + int.Parse(roomid);
-            string roomname = DBHelper.Instance.ExeScalar(sql).ToString();
-            string jsonText = "{\"roomname\":\"" + roomname + "\"}";
+            string roomname = DBHelper.Instance.ExeScalar(sql)?.ToString() ?? "";
+            string jsonText = "{\"roomname\":\"" + HttpUtility.JavaScriptStringEncode(roomname) + "\"}";
             Response.Write(jsonText);
         }
     }

@@ -25,8 +25,8 @@ namespace Book.Wap
             }
 
             string sql = "select catname from book_categories where id=" + roomid.ToString();
-            // ExeScalar yields null when no room has this id, and ToString on that throws.
-            lbl_roomname.Text = DBHelper.Instance.ExeScalar(sql).ToString();
+            // ExeScalar yields null when no room has this id: the label stays empty.
+            lbl_roomname.Text = DBHelper.Instance.ExeScalar(sql)?.ToString() ?? "";
 
         }
 
