@@ -25,10 +25,13 @@ namespace Worklog {
             string code = Request.QueryString["code"];
             string pwd2 = pwd.Text;
 
-            if (Session["c"] != null)
+            // The count is kept per user on the server for a day, the life of a code, so a new
+            // session does not start it again.
+            string c = "c" + int.Parse(uid);
+            if (Cache[c] != null)
             {
 
-                int ccc = int.Parse(Session["c"].ToString());
+                int ccc = int.Parse(Cache[c].ToString());
                 
                 if (ccc > 5)
                 {
@@ -36,12 +39,12 @@ namespace Worklog {
                     return;
                 }
                 ccc++;
-                Session["c"] = ccc;
+                Cache.Insert(c, ccc, null, DateTime.Now.AddDays(1), System.Web.Caching.Cache.NoSlidingExpiration);
 
             }
             else
             {
-                Session["c"]=0;
+                Cache.Insert(c, 0, null, DateTime.Now.AddDays(1), System.Web.Caching.Cache.NoSlidingExpiration);
             }
             
             

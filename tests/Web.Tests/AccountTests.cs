@@ -32,6 +32,29 @@ public class AccountTests
         Assert.Equal(new[] { "参数无法为空" }, b.Alerts);
         b.PostBack("Install/Default.aspx", F("svr", "127.0.0.1,1", "db", "x", "uid", "sa", "pwd", "sa"), "Button1");
         Assert.Equal(new[] { "请先删除install下的lock.txt文件" }, b.Alerts);
+
+        // a failing batch of the script, or a web.config without its entries, locks nothing in
+        string sql = Path.Combine(site.Folder, "app_data", "book.sql"), script = File.ReadAllText(sql), lockFile = Path.Combine(site.Folder, "Install", "lock.txt");
+        Dictionary<string, string> install = F("svr", Regex.Match(config, "server=([^;]*);").Groups[1].Value, "db", "book", "uid", "sa", "pwd", "sa");
+        File.Delete(lockFile);
+        try
+        {
+            File.WriteAllText(sql, script + "\nGO\nselect nosuchcolumn from users_users\n");
+            Assert.Contains("An error occured", b.PostBack("Install/Default.aspx", install, "Button1"));
+            Assert.False(File.Exists(lockFile));
+
+            File.WriteAllText(sql, script);
+            site.Edit("web.config", s => Regex.Replace(s, "<connectionStrings>[\\s\\S]*</connectionStrings>", ""));
+            b.PostBack("Install/Default.aspx", install, "Button1");
+            Assert.Equal(new[] { "系统无法修改web.config文件，请检查该文件。" }, b.Alerts);
+            Assert.False(File.Exists(lockFile));
+        }
+        finally
+        {
+            File.WriteAllText(sql, script);
+            File.WriteAllText(lockFile, "1");
+            site.Edit("web.config", s => config);
+        }
     }
 
     [Fact]
@@ -176,6 +199,15 @@ public class AccountTests
 
         new Browser(site).PostBack(link, F("pwd", "again"), "btn_submit");
         Assert.EndsWith("/book/", site.Login("pwd1", "fresh").Url.ToLower());
+
+        // the tries are counted for the user, so a new session does not start the count again
+        for (int i = 0; i < 6; i++)
+        {
+            new Browser(site).PostBack(link, F("pwd", "guess"), "btn_submit");
+        }
+        bad = new Browser(site);
+        bad.PostBack(link, F("pwd", "guess"), "btn_submit");
+        Assert.Equal(new[] { "你多次修改失败，系统暂停修改密码" }, bad.Alerts);
     }
 
     [Fact]

@@ -96,6 +96,7 @@ namespace Helpdesk.Install
                                 command.CommandText = builder.ToString();
                                 command.CommandTimeout = 0xbb8;
                                 command.ExecuteNonQuery();
+                                command.Dispose();
                             }
                         }
                         base.Response.Write("T-SQL file executed successfully");
@@ -103,6 +104,7 @@ namespace Helpdesk.Install
                     catch (Exception exception)
                     {
                         base.Response.Write(string.Format("An error occured: {0}", exception.ToString()));
+                        return;
                     }
                     finally
                     {
@@ -119,27 +121,35 @@ namespace Helpdesk.Install
                             }
                         }
                     }
-                    WriteWebConfig(base.Server.MapPath("~/web.config"), str3, applicationPath);
+                    if (!WriteWebConfig(base.Server.MapPath("~/web.config"), str3, applicationPath))
+                    {
+                        Helper.Result(this, "系统无法修改web.config文件，请检查该文件。");
+                        return;
+                    }
                     File.WriteAllText(base.Server.MapPath("lock.txt"), "1");
                     base.Response.Redirect("../");
                 }
             }
         }
 
-        public static void DeleteDatabase(string conn, string dbname)
+        public static bool DeleteDatabase(string conn, string dbname)
         {
             string name = dbname ?? "";
             string cmdText = string.Format("EXEC msdb.dbo.sp_delete_database_backuphistory @database_name = '{0}'; ALTER DATABASE [{1}] SET SINGLE_USER WITH ROLLBACK IMMEDIATE; DROP DATABASE [{1}]", name.Replace("'", "''"), name.Replace("]", "]]"));
             try
             {
-                SqlConnection connection = new SqlConnection(conn);
-                SqlCommand command = new SqlCommand(cmdText) { Connection = connection };
-                connection.Open();
-                command.ExecuteNonQuery();
-                connection.Close();
+                using (SqlConnection connection = new SqlConnection(conn))
+                {
+                    SqlCommand command = new SqlCommand(cmdText) { Connection = connection };
+                    connection.Open();
+                    command.ExecuteNonQuery();
+                    connection.Close();
+                }
+                return true;
             }
             catch (Exception)
             {
+                return false;
             }
         }
 
@@ -182,11 +192,13 @@ namespace Helpdesk.Install
             string cmdText = string.Format("CREATE DATABASE [{0}] ", (dbname ?? "").Replace("]", "]]"));
             try
             {
-                SqlConnection connection = new SqlConnection(conn);
-                SqlCommand command = new SqlCommand(cmdText) { Connection = connection };
-                connection.Open();
-                command.ExecuteNonQuery();
-                connection.Close();
+                using (SqlConnection connection = new SqlConnection(conn))
+                {
+                    SqlCommand command = new SqlCommand(cmdText) { Connection = connection };
+                    connection.Open();
+                    command.ExecuteNonQuery();
+                    connection.Close();
+                }
                 return true;
             }
             catch (Exception)
