@@ -90,6 +90,7 @@ namespace Helpdesk.Admin
                         command.CommandText = builder.ToString();
                         command.CommandTimeout = 0xbb8;
                         command.ExecuteNonQuery();
+                        command.Dispose();
                     }
                 }
                 Helper.Result(this, "操作成功");
@@ -117,18 +118,19 @@ namespace Helpdesk.Admin
 
         public string GetTable()
         {
-            string str = File.ReadAllText(base.Server.MapPath("~/app_data/keep_db.txt"));
+            string[] str = File.ReadAllText(base.Server.MapPath("~/app_data/keep_db.txt")).Split((char[]) null, StringSplitOptions.RemoveEmptyEntries);
             string str2 = "";
             SqlDataReader reader = DBHelper.Instance.ExeDataReader(" select name from sysobjects where type='U' ");
             string item = "";
             while (reader.Read())
             {
                 item = reader["name"].ToString().ToLower();
-                if (!str.Contains(item))
+                if (Array.IndexOf(str, item) < 0)
                 {
                     str2 = str2 + " truncate table " + item + " ; ";
                 }
             }
+            reader.Close();
             return str2;
         }
 
