@@ -131,7 +131,7 @@ public class DirectoryTests
         site.Query("insert into users_users(username, displayname, email, oudept) values ('mk1', '市场一', '', '示例/市场部')");
 
         string tree = new Browser(site).Get("Admin/DingTalk_Dept.aspx");
-        Assert.Contains("href=\"Dingtalk_Dept_Users.aspx?root=示例/研发部/前端组\" target=\"_right\"", tree);
+        Assert.Contains("href=\"Dingtalk_Dept_Users.aspx?root=" + Uri.EscapeDataString("示例/研发部/前端组").ToLower() + "\" target=\"_right\"", tree);
         Assert.True(tree.IndexOf("研发部(11)") < tree.IndexOf("前端组(11)") && tree.Contains("市场部(1)"), tree);
 
         Browser b = new Browser(site);
@@ -151,7 +151,7 @@ public class DirectoryTests
 
         string tree = new Browser(site).Get("Admin/Wx_Dept.aspx");
         Assert.Contains("href=\"Qywx_Dept_Users.aspx\" target=\"_right\"", tree);
-        Assert.Contains("href=\"Qywx_Dept_Users.aspx?root=总部/研发中心\" target=\"_right\"", tree);
+        Assert.Contains("href=\"Qywx_Dept_Users.aspx?root=" + Uri.EscapeDataString("总部/研发中心").ToLower() + "\" target=\"_right\"", tree);
         Assert.Contains("研发中心(1)", tree);
 
         Assert.Equal(new[] { "wx1" }, Users(new Browser(site).PostBack("Admin/Qywx_Dept_Users.aspx?root=总部", F("txt_key", "微信"), "btn_search")));

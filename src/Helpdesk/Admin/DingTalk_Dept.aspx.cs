@@ -35,7 +35,7 @@ namespace helpdesk.admin
                         count = 0;
                         // Prefix match on fullpath, so a department's count includes users of
                         // every sub-department under it.
-                        dv_user_counts.RowFilter = "oudept like '" + row["fullpath"] + "%'";
+                        dv_user_counts.RowFilter = "oudept like '" + row["fullpath"].ToString().Replace("'", "''") + "%'";
                         foreach (DataRowView rv in dv_user_counts)
                         {
                             count += int.Parse(rv["count"].ToString());
@@ -69,7 +69,7 @@ namespace helpdesk.admin
                 tn.Text = row["deptname"].ToString();
                 tn.Value = row["deptid"].ToString();
                 tn.Target = "_right";
-                tn.NavigateUrl = "Dingtalk_Dept_Users.aspx?root=" + row["fullpath"];
+                tn.NavigateUrl = "Dingtalk_Dept_Users.aspx?root=" + Server.UrlEncode(row["fullpath"].ToString());
                 node.ChildNodes.Add(tn);
 
                 AddNodes(dt, tn, tn.Value);

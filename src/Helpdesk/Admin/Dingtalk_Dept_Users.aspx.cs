@@ -28,7 +28,7 @@ namespace helpdesk.Admin
             }
             if (!string.IsNullOrEmpty(Request.QueryString["root"]))
             {
-                strwhere += " and oudept like '" + Server.UrlDecode(Request.QueryString["root"]).Replace("'", "''") + "%'";
+                strwhere += " and oudept like '" + Request.QueryString["root"].Replace("'", "''") + "%'";
                 DataSet dsrole = DBHelper.Instance.ExeDataSet(strwhere);
                 ListView1.DataSource = dsrole;
                 ListView1.DataBind();

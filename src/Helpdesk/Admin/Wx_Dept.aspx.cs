@@ -14,8 +14,8 @@ namespace helpdesk.admin
     public partial class Wx_Dept : System.Web.UI.Page
     {
         /// <summary>
-        /// The root node is added on every request, postbacks included, because it is created in
-        /// code rather than markup.
+        /// The root node is created in code rather than markup and added on the first request; on
+        /// postback the TreeView restores it from view state.
         /// </summary>
         protected void Page_Load(object sender, EventArgs e)
         {
@@ -36,7 +36,10 @@ namespace helpdesk.admin
             root.Value = rootid;
             root.NavigateUrl = "Qywx_Dept_Users.aspx";
             root.Target = "_right";
-            tv1.Nodes.Add(root);
+            if (!Page.IsPostBack)
+            {
+                tv1.Nodes.Add(root);
+            }
 
 
 
@@ -56,7 +59,7 @@ namespace helpdesk.admin
                         count = 0;
                         // Prefix match on fullpath, so each department counts its own users plus
                         // those of all descendants.
-                        dv_user_counts.RowFilter = "oudept like '" + row["fullpath"] + "%'";
+                        dv_user_counts.RowFilter = "oudept like '" + row["fullpath"].ToString().Replace("'", "''") + "%'";
                         foreach (DataRowView rv in dv_user_counts)
                         {
                             count += int.Parse(rv["count"].ToString());
@@ -92,7 +95,7 @@ namespace helpdesk.admin
                 tn.Text = row["deptname"].ToString();
                 tn.Value = row["deptid"].ToString();
                 tn.Target = "_right";
-                tn.NavigateUrl = "Qywx_Dept_Users.aspx?root=" + row["fullpath"];
+                tn.NavigateUrl = "Qywx_Dept_Users.aspx?root=" + Server.UrlEncode(row["fullpath"].ToString());
                 node.ChildNodes.Add(tn);
 
                 AddNodes(dt, tn, tn.Value);
