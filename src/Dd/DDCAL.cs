@@ -47,7 +47,7 @@ namespace Dd
                 return "";
             }
             // Same separators as the WeCom calls. Empty pieces are skipped.
-            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "").Split(new char[] { '|' });
+            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "|").Split(new char[] { '|' });
             // On construction, schedule sets calendar_id to "primary" and reads agentid from
             // DdParam.AgentId, which needs a current HTTP session.
             schedule sc = new schedule();
@@ -101,8 +101,9 @@ namespace Dd
 
                 System.Web.Script.Serialization.JavaScriptSerializer js2 = new System.Web.Script.Serialization.JavaScriptSerializer();
                 result2 r = js2.Deserialize<result2>(ret);
-                // The event id sits inside the nested result object of the reply.
-                return r.result.event_id;
+                // The event id sits inside the nested result object of the reply; an error reply
+                // has none, and "" is returned as when no event is created.
+                return r.result == null ? "" : r.result.event_id;
             }
         }
 
@@ -115,7 +116,7 @@ namespace Dd
             {
                 return "";
             }
-            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "").Split(new char[] { '|' });
+            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "|").Split(new char[] { '|' });
             schedule2 sc = new schedule2();
             
             List<attendee> _ls = new List<attendee>();

@@ -52,9 +52,9 @@ namespace Dd
             {
                 return "";
             }
-            // Recipients may be split by commas, semicolons or full-width commas. Empty pieces are
+            // Recipients may be split by commas, semicolons or their full-width forms. Empty pieces are
             // dropped and the rest are joined with commas, so "u1;;u2," becomes "u1,u2".
-            string[] l = toUser.Replace(",","|").Replace(";", "|").Replace("，", "|").Replace("；","").Split(new char[] { '|' });
+            string[] l = toUser.Replace(",","|").Replace(";", "|").Replace("，", "|").Replace("；","|").Split(new char[] { '|' });
             string newUsers = "";
             foreach (string s in l)
             {
@@ -242,7 +242,7 @@ namespace Dd
                             retList.AddRange(result.result.list);
                         }
                         if (!result.result.has_more)break;
-                        cursor =cursor +1;
+                        cursor =result.result.next_cursor;
                     }
                 }
             }
@@ -253,8 +253,8 @@ namespace Dd
        
 
         /// <summary>
-        /// The URL is built once per session with the token valid at that moment. That same string
-        /// is reused for the rest of the session.
+        /// The URL template is read once per session; the current access token is put into it at
+        /// each call.
         /// </summary>
         public static string UserDetailList_URL()
         {
@@ -262,9 +262,9 @@ namespace Dd
             if (System.Web.HttpContext.Current.Session[sesionKey] == null)
             {
                 string u = GetDdKey("UserDetailList_URL");
-                System.Web.HttpContext.Current.Session [sesionKey]= u.Replace("{token}", GetAccessToken());
+                System.Web.HttpContext.Current.Session [sesionKey]= u;
             }
-            return System.Web.HttpContext.Current.Session[sesionKey].ToString();
+            return System.Web.HttpContext.Current.Session[sesionKey].ToString().Replace("{token}", GetAccessToken());
         }
 
 

@@ -26,9 +26,9 @@ namespace _CalNS
             {
                 return "";
             }
-            // Commas, semicolons and full-width commas all separate user ids, and empty pieces are
+            // Commas, semicolons and their full-width forms all separate user ids, and empty pieces are
             // skipped, so "u1,u2;;u3" gives three attendees.
-            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "").Split(new char[] { '|' });
+            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "|").Split(new char[] { '|' });
             List<attendee> _ls = new List<attendee>();
             foreach (string s in l)
             {
@@ -73,7 +73,7 @@ namespace _CalNS
             {
                 return "";
             }
-            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "").Split(new char[] { '|' });
+            string[] l = attendList.Replace(",", "|").Replace(";", "|").Replace("，", "|").Replace("；", "|").Split(new char[] { '|' });
             List<attendee> _ls = new List<attendee>();
             foreach (string s in l)
             {

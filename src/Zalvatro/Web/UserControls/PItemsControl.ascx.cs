@@ -41,7 +41,7 @@ namespace Zalvatro.Web.UserControls
         {
             PItems items = new PItems();
             items.ReadXml(this.XmlPath);
-            items.PItem.AddPItemRow(this.name.Text, this.name.Text);
+            items.PItem.AddPItemRow(this.name.Text, this.value.Text);
             items.WriteXml(this.XmlPath);
             this.BindGrid();
         }
@@ -73,7 +73,7 @@ namespace Zalvatro.Web.UserControls
             string strValue = "";
             if (this.KeyRead)
             {
-                strValue = this.gv.Rows[e.RowIndex].Cells[1].Text;
+                strValue = HttpUtility.HtmlDecode(this.gv.Rows[e.RowIndex].Cells[1].Text);
             }
             else
             {
