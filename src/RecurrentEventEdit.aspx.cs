@@ -160,7 +160,7 @@ public partial class Calendar_RecurrentEventEdit : System.Web.UI.Page
             
             case EventMode.Master:
                 ButtonDel.Visible = true;
-                RecurrenceRule _rule2 = RecurrenceRule.FromJson( masterId.ToString(),master.eventstart, Recurrence.Value);
+                RecurrenceRule _rule2 = RecurrenceRule.FromJson( masterId.ToString(),starttime, Recurrence.Value);
                 master.name = TextBoxName.Text;
                 master.eventstart = Convert.ToDateTime(TextBoxStart.Text);
                 master.eventend = Convert.ToDateTime(TextBoxEnd.Text);
@@ -311,7 +311,9 @@ values(@username,getdate(),@begintime, @endtime, @intro,@rec,@uid,@roomid,1, @ma
             this.Page.RegisterClientScriptBlock("close", sb.ToString());
         }
         catch
-        { }
+        {
+            Helper.Result(this, "删除失败");
+        }
     }
 
     private EventMode Mode

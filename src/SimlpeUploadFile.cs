@@ -45,7 +45,7 @@ public class SimlpeUploadFile : System.Web.UI.Page
 
         string cid = HttpUtility.JavaScriptStringEncode(Request.QueryString["cid"]); 
 
-        js = "window.opener.AddAttach('" + cid + "','" + divname + "','" + pathname + "','" + filename + "'); self.close();";
+        js = "window.opener.AddAttach('" + cid + "','" + divname + "','" + pathname + "','" + HttpUtility.JavaScriptStringEncode(filename) + "'); self.close();";
 
         this.Page.RegisterStartupScript("uploads", "<script>" + js + "</script>");
 

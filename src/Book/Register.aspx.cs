@@ -58,9 +58,9 @@ namespace Book
             // username already existing.
             if (id > 0)
             {
-                // Redirect ends the response here, so the two calls below it do not run on this
-                // path.
-                Response.Redirect(FormsAuthentication.GetRedirectUrl(id.ToString(), true));
+                // The redirect leaves the response open, so the cache is refreshed; the browser
+                // follows the redirect and does not show the alert.
+                Response.Redirect(FormsAuthentication.GetRedirectUrl(id.ToString(), true), false);
                 Helper.Refresh("users_users_");
                 Helper.Result(this, "注册成功", "default.aspx");
             }

@@ -49,6 +49,7 @@ namespace Book
                 string _uid = sdr["uid"].ToString();
                 string _display = sdr["displayname"].ToString();
                 string _username = sdr["username"].ToString();
+                sdr.Close();
                 string str5 = Helper.GetRand(6);
                 string appPath = AppHelper.GetAppPath();
                 string str6 = "";
@@ -90,6 +91,7 @@ namespace Book
                     return false;
                 }
             }
+            sdr.Close();
             return false;
         }
     }

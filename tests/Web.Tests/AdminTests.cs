@@ -268,6 +268,7 @@ public class AdminTests
         Upload(b, "x9.aspx", "<%@ Page %>");
         Assert.Equal(new[] { "禁止上传.aspx类型的文件" }, b.Alerts);
         Assert.Equal(files, Directory.GetFiles(Path.Combine(site.Folder, "upload"), "*", SearchOption.AllDirectories).Length);
+        Assert.Contains("','b9\\u0027s.txt'); self.close();", Upload(b, "b9's.txt", "x"));
     }
 
     // Posts SimlpeUploadFile.aspx with a file, as the upload window of Admin/Upload.aspx does.

@@ -138,6 +138,10 @@ public class BookingTests
             string cancel = site.Mail("att4@example.com");
             Assert.Contains("method=CANCEL", cancel);
             Assert.Contains("SEQUENCE:10", cancel);
+
+            site.Query("update users_users set email='att4@@example' where username='att4'");
+            Book(b, room, "2031-03-06", "09:00", "10:00", "hf_attend", "att4;", "hf_attend_text", "att4 D;");
+            Assert.Equal(new[] { "申请成功，会议请求发送失败" }, b.Alerts);
         }
         finally
         {
@@ -160,6 +164,8 @@ public class BookingTests
         Assert.Equal("FREQ=WEEKLY;INTERVAL=1;DAYS=1;COUNT=4|每周 一 次数 4", rule.Groups[1].Value + "|" + rule.Groups[2].Value);
         b.PostBack("book/AddBookOccur.aspx", F("tip", "每周 一 次数 4"), "ButtonDel");
         Assert.Contains("parent.setRule('',''); var index = parent.layer.getFrameIndex", b.Body);
+        b.PostBack("book/AddBookOccur.aspx", F("tip", "Tom's"), "ButtonSave");
+        Assert.Contains("parent.setRule('','Tom\\u0027s');", b.Body);
 
         Book(b, room, "2031-03-03", "09:00", "10:00", "rec", rule.Groups[1].Value, "tip", rule.Groups[2].Value);
         Assert.Equal("FREQ=WEEKLY;INTERVAL=1;DAYS=1;COUNT=4|每周 一 次数 4", Row(Last(room), "rec, txt"));
@@ -228,6 +234,11 @@ public class BookingTests
         b.PostBack("book/quickbook.2.aspx?t=layer&roomid=" + room + "&start=2031-03-09%2009:30&end=2031-03-09%2010:30", F("TextBoxName", "y"), "ButtonOK");
         Assert.Contains("parent._setCell(" + room + ",'09:30:00','10:30:00')", b.Body);
         Assert.Equal("y|", Row(Last(room), "intro, rec"));
+
+        string closed = Resource("预定室9b", "room", "boss");
+        b.PostBack("book/quickbook.2.aspx?roomid=" + closed + "&start=2031-03-10%2009:00&end=2031-03-10%2010:00", F("TextBoxName", "qb2"), "ButtonOK");
+        new Browser(site).PostBack("book/quickbook.2.aspx?roomid=" + room + "&start=2031-03-10%2009:00&end=2031-03-10%2010:00", F("TextBoxName", "qb2"), "ButtonOK");
+        Assert.Equal(0, site.Query("select id from book_booklist where intro='qb2'").Rows.Count);
     }
 
     [Fact]
@@ -255,6 +266,14 @@ public class BookingTests
         Browser auditor = site.Login("bk10b", "pw");
         auditor.PostBack("book/editbook.aspx?id=" + id, F("txt_intro", "改"), "btn_add");
         Assert.Equal("改|5|10", Row(id, "intro, process, seq"));
+
+        // the form of the own booking, posted with another booking's id in the address
+        Book(other, room, "2031-03-07", "14:00", "15:00");
+        string theirs = Last(room);
+        owner.Get("book/editbook.aspx?id=" + id);
+        owner.Body = owner.Body.Replace("editbook.aspx?id=" + id, "editbook.aspx?id=" + theirs);
+        owner.PostBack(null, F("txt_intro", "改他", "ddl_starttime", "16:00", "ddl_endtime", "17:00"), "btn_add");
+        Assert.Equal("会议" + room, Row(theirs, "intro"));
     }
 
     [Fact]
@@ -267,6 +286,12 @@ public class BookingTests
         Browser other = site.Register("bk11b", "pw", "bk11b@example.com");
         other.Get("book/deletebook.aspx?id=" + first);
         Assert.EndsWith("/deny.aspx", other.Url);
+        Book(other, room, "2031-03-08", "11:00", "12:00");
+        string theirs = Last(room);
+        owner.Get("book/deletebook.aspx?id=" + first);
+        owner.Body = owner.Body.Replace("deletebook.aspx?id=" + first, "deletebook.aspx?id=" + theirs);
+        owner.PostBack(null, F(), "Button1");
+        Assert.Equal("1", Row(theirs, "process"));
 
         owner.PostBack("book/deletebook.aspx?id=" + first, F(), "Button1");
         Assert.Equal(new[] { "操作成功" }, owner.Alerts);

@@ -121,6 +121,9 @@ public class CalendarTests
         b.PostBack(null, F("TextBox1", ""), "Button1");
         Assert.Contains("value=\"" + today + "\"", b.Body);
         Assert.Contains("<th>" + today, b.Body);
+        b.PostBack(null, F("TextBox1", "", "ddl_selectdays", "5", "__EVENTTARGET", "ddl_selectdays"), null);
+        Assert.Contains("09:00-10:00 ForCld", b.Body);
+        Assert.Contains(">R&amp;D</span>", b.Get("book/Cld.aspx?username=R%26D"));
     }
 
     [Fact]
@@ -190,10 +193,12 @@ public class CalendarTests
         Book(a[1], day.AddHours(1), 30, "T1", "contactdept", "TimesDept");
         Book(a[1], day.AddHours(2), 30, "T2", "contactdept", "TimesDept");
         Book(a[1], day.AddHours(3), 30, "T3", "contactdept", "TimesDept", "process", 2);
+        Book(a[1], day.AddHours(4), 30, "T4", "contactdept", "R<b>D");
         Browser b = User("times1", a[0]);
 
         b.Get("book/Month_Times.aspx");
         Assert.Contains("<td class=\"tbheader hd\">TimesDept</td>", b.Body);
+        Assert.Contains("<td class=\"tbheader hd\">R&lt;b&gt;D</td>", b.Body);
         Assert.Contains("ViewMeeting.aspx?dept=TimesDept&dt=" + day.ToString("yyyy-MM-dd") + "','1000','550','查看会议');return false;\" class=contleave>2</div>", b.Body);
         b.PostBack(null, F("__EVENTTARGET", "ctl00$cont_form$lb_m" + (day.Month % 12 + 1)), null);
         Assert.DoesNotContain("TimesDept", b.Body);
@@ -283,16 +288,17 @@ public class CalendarTests
     {
         site.Query("insert into users_dept(catname, orderid) values(@p0, 99)", "PickDept");
         site.Register("pick2", "pw", "pick2@example.com");
+        site.Query("update users_users set department=@p0 where username='pick2'", "R'D");
         Browser b = site.Register("pick1", "pw", "pick1@example.com");
         int uid = Id("select uid from users_users where username='pick1'"), uid2 = Id("select uid from users_users where username='pick2'");
 
         b.Get("book/Popup2.aspx?t=open");
         b.PostBack(null, F("txtAD", "pick"), "Search");
-        Assert.Matches("name=\"BhMover1\\$left\"><option value=\"0\">pick1 Dpick1（）</option><option value=\"1\">pick2 Dpick2（）</option></select>", b.Body);
+        Assert.Matches("name=\"BhMover1\\$left\"><option value=\"0\">pick1 Dpick1（）</option><option value=\"1\">pick2 Dpick2（R&#39;D）</option></select>", b.Body);
         b.PostBack(null, F("BhMover1$left", "0", "BhMover1$move", ">"), null);
         b.PostBack(null, F("BhMover1$left", "0", "BhMover1$move", ">"), null);
         b.PostBack(null, F(), "Close");
-        Assert.Contains("window.opener.SetOpValue('" + uid + "$pick1$pick1 D$$$pick1@example.com$;" + uid2 + "$pick2$pick2 D$$$pick2@example.com$;'); window.close();", b.Body);
+        Assert.Contains("window.opener.SetOpValue('" + uid + "$pick1$pick1 D$$$pick1@example.com$;" + uid2 + "$pick2$pick2 D$R\\u0027D$$pick2@example.com$;'); window.close();", b.Body);
 
         b.PostBack("book/Searchusers.aspx", F("txt_search", "pick1"), "btn_search");
         Assert.Contains("return add(\"pick1@example.com\");'>pick1 D</a>", b.Body);

@@ -325,6 +325,7 @@ namespace Book.Book
             #endregion
             //发送会议请求
             #region 发送会议请求
+            string result = "申请成功";
             if (Helper.GetWebconfig("issendmeetingrequest") == "1")
             {
                 string tmid = ((object)Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail")).ToString();
@@ -341,9 +342,9 @@ namespace Book.Book
                         MailHelper.SendMeetingRequest(dtstart, dtend, roomname, txt_intro.Text, txt_specialrequire.Text.Replace("\r\n", " "), hf_myemail.Value.Split(','), guid, false, displayName, tmid, true, 0);//组织者
                     }
                 }
-                catch (Exception ex)
+                catch (Exception)
                 {
-                    Response.Write(ex.ToString());
+                    result = "申请成功，会议请求发送失败";
                 }
 
                 string newsubject = "[New BookID:" + returnid + "]" + displayName + "添加了会议室 " + roomname;
@@ -351,7 +352,7 @@ namespace Book.Book
             }
             #endregion
 
-            Page.RegisterClientScriptBlock("news", "<script>alert('申请成功');window.location='mybook.aspx';</script>");
+            Page.RegisterClientScriptBlock("news", "<script>alert('" + result + "');window.location='mybook.aspx';</script>");
 
 
 

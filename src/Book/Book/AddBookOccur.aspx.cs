@@ -63,10 +63,10 @@ namespace Book.Book
         //把规则交给预定表单并关闭窗口
         private void SetRule(object sender, string repository, string tip)
         {
-            string scripts = "<script>parent.setRule('" + repository + "','" + tip.Trim() + "'); var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
+            string scripts = "<script>parent.setRule('" + repository + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
             if ((sender as Button).CommandArgument.ToString() == "mobile")
             {
-                    scripts = "<script>parent.setRule('" + repository + "','" + tip.Trim() + "'); parent.document.getElementById('popWinClose').click();  </script> ";
+                    scripts = "<script>parent.setRule('" + repository + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); parent.document.getElementById('popWinClose').click();  </script> ";
             }
           
             

@@ -32,9 +32,9 @@ namespace Book.Book
         public void Bind()
         {
             string name = Request.QueryString["username"];
-            Label2.Text = name;
+            Label2.Text = HttpUtility.HtmlEncode(name);
          
-            DateTime start = DateTime.Parse(TextBox1.Value);
+            DateTime start = string.IsNullOrEmpty(TextBox1.Value) ? DateTime.Today : DateTime.Parse(TextBox1.Value);
             string strinit = @"
 select book_booklist.id, 
           

@@ -226,9 +226,14 @@ namespace Book.Book
 
 
             #region 根据属性生成查询语句
-            DateTime begintime = DateTime.Parse(txt_startdate.Text + " " + ddl_starttime.SelectedItem.Value);
+            DateTime begintime;
 
-            DateTime endtime = DateTime.Parse(txt_startdate.Text + " " + ddl_endtime.SelectedItem.Value);
+            DateTime endtime;
+            if (!DateTime.TryParse(txt_startdate.Text + " " + ddl_starttime.SelectedItem.Value, out begintime) || !DateTime.TryParse(txt_startdate.Text + " " + ddl_endtime.SelectedItem.Value, out endtime))
+            {
+                Helper.Result(this, "日期错误");
+                return;
+            }
 
             string strn6 = "";
 

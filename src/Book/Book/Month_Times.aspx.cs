@@ -220,7 +220,7 @@ select COUNT(*) count, contactdept, CONVERT(nvarchar(20), begintime,23) begintim
                             HtmlTableCell c = new HtmlTableCell();
                             c.Attributes.Add("class", "tbheader hd");
                             // Row j shows department j - 1, because row 0 is the header.
-                            c.Controls.Add(new LiteralControl(dtDept.Rows[j - 1]["dept"].ToString()));
+                            c.Controls.Add(new LiteralControl(Server.HtmlEncode(dtDept.Rows[j - 1]["dept"].ToString())));
                             tr.Cells.Add(c);
                         }
                         else

@@ -46,11 +46,11 @@ namespace Book.Book
             string returnvalue = "";
             if (Request.QueryString["t"] == "open")
             {
-                returnvalue = "<script language=javascript>window.opener.SetOpValue('" + values + "'); window.close();</script>";
+                returnvalue = "<script language=javascript>window.opener.SetOpValue('" + HttpUtility.JavaScriptStringEncode(values) + "'); window.close();</script>";
             }
             else
             {
-                returnvalue = "<script language=javascript>parent.SetOpValue('" + values + "');var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
+                returnvalue = "<script language=javascript>parent.SetOpValue('" + HttpUtility.JavaScriptStringEncode(values) + "');var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
             }
             Page.RegisterStartupScript("returnvalue", returnvalue);
         }

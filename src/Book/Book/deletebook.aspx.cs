@@ -22,7 +22,7 @@ namespace Book.Book
      
         protected void Page_Load(object sender, EventArgs e)
         {
-            id = int.Parse(Request.QueryString["id"]);
+            id = IsPostBack ? (int)ViewState["id"] : int.Parse(Request.QueryString["id"]);
             uid = UserHelper.GetUserId;
             username = UserHelper.GetUserName;
             if (uid <= 0)
@@ -31,6 +31,7 @@ namespace Book.Book
             }
             if (!IsPostBack)
             {
+                ViewState["id"] = id;
                 InitUser();
                 DataSet ds = Booklisthelper.GetBooklistById(id);
                 if (ds.Tables[0].Rows.Count == 0)
@@ -65,7 +66,7 @@ namespace Book.Book
 
             int process = 2;
 
-            int seq = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + id.ToString()).ToString()) + 5;
+            int seq = Convert.ToInt32(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + id.ToString())) + 5;
             if (uid == int.Parse(ViewState["userid"].ToString()))
             {
                 process = 2;
@@ -95,6 +96,7 @@ namespace Book.Book
                 {
                 }
             }
+            string result = "操作成功";
             if (Helper.GetWebconfig("issendmeetingrequest") == "1")
             {
                 string admin = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
@@ -114,12 +116,13 @@ namespace Book.Book
                     }
                     catch
                     {
+                        result = "操作成功，会议请求发送失败";
                     }
                 }
                 Helper.Sendmail(alwaysentto, Subject, mailBody);
             }
             Session["Day"] = null;
-            RegisterClientScriptBlock("news", "<script>alert('操作成功');window.location='mybook.aspx';</script>");
+            RegisterClientScriptBlock("news", "<script>alert('" + result + "');window.location='mybook.aspx';</script>");
 
         }
 

@@ -35,7 +35,7 @@ namespace Book.Book
 
         protected void Page_Load(object sender, EventArgs e)
         {
-            id = int.Parse(Request.QueryString["id"]);
+            id = IsPostBack ? (int)ViewState["id"] : int.Parse(Request.QueryString["id"]);
             userid = UserHelper.GetUserId;
             displayname = UserHelper.GetUserName;
 
@@ -45,6 +45,7 @@ namespace Book.Book
 
             if (!IsPostBack)
             {
+                ViewState["id"] = id;
                 //部门用会议电脑、投影数量
                 pc_count = CategoryHelper.GetTotalPc();
                 projector_count = CategoryHelper.GetTotalProjector();
@@ -279,6 +280,7 @@ namespace Book.Book
                 Helper.Sendmail(ccto, Subject, mbody);
             }
             //发送会议请求
+            string result = "操作成功";
             if (Helper.GetWebconfig("issendmeetingrequest") == "1")
             {
                 try
@@ -296,12 +298,12 @@ namespace Book.Book
                 }
                 catch (Exception)
                 {
-
+                    result = "操作成功，会议请求发送失败";
                 }
                 Subject = "[Update BookID:" + id + "]" + displayname + "更新了会议室 " + roomname;
                 Helper.Sendmail(msgTo1 + ";" + alwaysTo, Subject, mbody);
             }
-            RegisterClientScriptBlock("news", "<script>alert('操作成功');window.location='mybook.aspx';</script>");
+            RegisterClientScriptBlock("news", "<script>alert('" + result + "');window.location='mybook.aspx';</script>");
         }
 
 

@@ -32,7 +32,7 @@ namespace Book.Book
                 str.Append("},");
                 foreach (DataRow row in tabel.Rows)
                 {
-                    str.Append("{\"href\":\"#\",\"link\":\"false\",\"text\":\"" + row[txtCol] + "\",\"tags\":\"" + row[txtCol] + "\"");
+                    str.Append("{\"href\":\"#\",\"link\":\"false\",\"text\":\"" + HttpUtility.JavaScriptStringEncode(row[txtCol].ToString()) + "\",\"tags\":\"" + HttpUtility.JavaScriptStringEncode(row[txtCol].ToString()) + "\"");
                     str.Append("},");
                 }
                 str = str.Remove(str.Length - 1, 1);//去掉最后一个","

@@ -30,11 +30,11 @@ namespace Book.Book
             {
                 if (i == rows)
                 {
-                    jsonStr = "[\"" + row["username"] + "\",\"" + row["displayname"] + "\",\"" + row["email"] + "\",\"" + row["deptname"] + "\",\"" + row["deptid"] + "\",\"" + row["pinyin"] + "\"]";
+                    jsonStr = "[\"" + HttpUtility.JavaScriptStringEncode(row["username"].ToString()) + "\",\"" + HttpUtility.JavaScriptStringEncode(row["displayname"].ToString()) + "\",\"" + HttpUtility.JavaScriptStringEncode(row["email"].ToString()) + "\",\"" + HttpUtility.JavaScriptStringEncode(row["deptname"].ToString()) + "\",\"" + row["deptid"] + "\",\"" + row["pinyin"] + "\"]";
                 }
                 else
                 {
-                    jsonStr = "[\"" + row["username"] + "\",\"" + row["displayname"] + "\",\"" + row["email"] + "\",\"" + row["deptname"] + "\",\"" + row["deptid"] + "\",\"" + row["pinyin"] + "\"],";
+                    jsonStr = "[\"" + HttpUtility.JavaScriptStringEncode(row["username"].ToString()) + "\",\"" + HttpUtility.JavaScriptStringEncode(row["displayname"].ToString()) + "\",\"" + HttpUtility.JavaScriptStringEncode(row["email"].ToString()) + "\",\"" + HttpUtility.JavaScriptStringEncode(row["deptname"].ToString()) + "\",\"" + row["deptid"] + "\",\"" + row["pinyin"] + "\"],";
                 }
                 JsonString.Append(jsonStr);
                 i++;

@@ -25,6 +25,6 @@ function SetOpValue(v) {
             $f('hf_numbers').value = $f('hf_attend').value.split(';').length - 1;
         }
     });
-    $f('attend_text').innerHTML = $f('hf_attend_text').value;
+    $f('attend_text').textContent = $f('hf_attend_text').value;
 }
 function clearAttend() { $f('hf_attend').value = ''; $f('hf_attend_text').value = ''; $f('hf_numbers').value = '1'; $f('attend_text').innerHTML = ''; }

@@ -82,7 +82,7 @@ namespace Book.Book
         protected void ButtonOK_Click(object sender, EventArgs e)
         {
 
-            if (roomid <= 0)
+            if (roomid <= 0 || _uid <= 0 || !RoomHelper.IsCatEnabled2(DBHelper.Instance.ExeScalar(" select allowroles from book_categories where id=" + roomid) ?? ""))
             {
                 return;
             }

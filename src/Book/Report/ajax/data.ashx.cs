@@ -69,7 +69,7 @@ namespace Book.Report.ajax
 
                     ArrayList al1 = new ArrayList();
 
-                    sql = "select roomname as name, count(*) as value from book_booklist   where begintime>='" + dt1 + "'  and begintime<='" + nextday + "' and process in (1,3,5)  group by roomname order by count(*) desc ";
+                    sql = "select roomname as name, count(*) as value from book_booklist   where begintime>='" + dt1 + "'  and begintime<'" + nextday + "' and process in (1,3,5)  group by roomname order by count(*) desc ";
                     ds = DBHelper.Instance.ExeDataSet(sql);
 
 
@@ -129,7 +129,7 @@ namespace Book.Report.ajax
 
 
                     //因为饼图的数据太多，需要在前端做处理
-                    sql = "  select roomname as name,  sum(datediff(Hour,begintime,endtime))   as value  from book_booklist   where begintime>='" + dt1 + "'  and begintime<='" + nextday + "' and process in (1,3,5)  group by roomname order by  sum(datediff(Hour,begintime,endtime))  desc ";
+                    sql = "  select roomname as name,  sum(datediff(Hour,begintime,endtime))   as value  from book_booklist   where begintime>='" + dt1 + "'  and begintime<'" + nextday + "' and process in (1,3,5)  group by roomname order by  sum(datediff(Hour,begintime,endtime))  desc ";
                     break;
                 
                 #endregion
@@ -144,7 +144,7 @@ namespace Book.Report.ajax
                     //因为饼图的数据太多，需要在前端做处理
                     ArrayList al2 = new ArrayList();
 
-                    sql = "select contactdept as name, count(*) as value from book_booklist   where begintime>='" + dt1 + "'  and begintime<='" + nextday + "' and process in (1,3,5)  group by contactdept order by count(*) desc ";
+                    sql = "select contactdept as name, count(*) as value from book_booklist   where begintime>='" + dt1 + "'  and begintime<'" + nextday + "' and process in (1,3,5)  group by contactdept order by count(*) desc ";
                     ds = DBHelper.Instance.ExeDataSet(sql);
 
 
@@ -200,7 +200,7 @@ namespace Book.Report.ajax
 
 
                     //因为饼图的数据太多，需要在前端做处理
-                    sql = "  select contactdept as name,  sum(datediff(Hour,begintime,endtime))   as value  from book_booklist   where begintime>='" + dt1 + "'  and begintime<='" + nextday + "' and process in (1,3,5)  group by contactdept order by  sum(datediff(Hour,begintime,endtime))  desc ";
+                    sql = "  select contactdept as name,  sum(datediff(Hour,begintime,endtime))   as value  from book_booklist   where begintime>='" + dt1 + "'  and begintime<'" + nextday + "' and process in (1,3,5)  group by contactdept order by  sum(datediff(Hour,begintime,endtime))  desc ";
                     break;
                 
                 #endregion
@@ -212,7 +212,7 @@ namespace Book.Report.ajax
 
                 case "trending":
                 //不同月份的使用情况
-                sql = "  select CONVERT(NVARCHAR(7),begintime,120)  as name,  count(*) as value   from book_booklist   where begintime>='" + dt1 + "'  and begintime<='" + nextday + "' and process in (1,3,5)   group by CONVERT(NVARCHAR(7),begintime ,120)  ";
+                sql = "  select CONVERT(NVARCHAR(7),begintime,120)  as name,  count(*) as value   from book_booklist   where begintime>='" + dt1 + "'  and begintime<'" + nextday + "' and process in (1,3,5)   group by CONVERT(NVARCHAR(7),begintime ,120)  ";
                 break;
                 #endregion
 
@@ -230,7 +230,7 @@ namespace Book.Report.ajax
                     //堆叠柱形图，是会议分布数据，与规模无关
                     //设置前端分组，显示为：时长！ 
 
-                    sql = "  select  CONVERT(nvarchar(20), datediff(MINUTE,begintime,endtime))+'分钟' as name ,    count(*) as value,  '时长' as [group] from book_booklist   where  begintime>='" + dt1 + "'  and begintime<='" + nextday + "' and process in (1,3,5)   group by  CONVERT(nvarchar(20), datediff(MINUTE,begintime,endtime))+'分钟'     ";
+                    sql = "  select  CONVERT(nvarchar(20), datediff(MINUTE,begintime,endtime))+'分钟' as name ,    count(*) as value,  '时长' as [group] from book_booklist   where  begintime>='" + dt1 + "'  and begintime<'" + nextday + "' and process in (1,3,5)   group by  CONVERT(nvarchar(20), datediff(MINUTE,begintime,endtime))+'分钟'     ";
                     break;
 
                     #endregion
