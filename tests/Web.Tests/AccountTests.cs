@@ -182,7 +182,7 @@ public class AccountTests
     public void Forgot_password_mails_a_link_that_sets_a_new_password_once()
     {
         site.Register("pwd1", "old", "pwd1@example.com");
-        Browser b = new Browser(site);
+        Browser b = new Browser(site) { Host = "example.org" };  // the link names the site, whatever host the browser names
         b.PostBack("getpassword.aspx", F("myemail", "pwd1@example.com"), "btn_getpassword");
         Assert.Equal(new[] { "系统已经把账户发送到您的邮件里，由于网络延时，可能需要几分钟" }, b.Alerts);
         string link = Regex.Match(site.Mail("pwd1@example.com"), "href=(\\S+)").Groups[1].Value;

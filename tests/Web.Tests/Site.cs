@@ -266,6 +266,7 @@ public class Browser
     readonly Site site;
     public readonly CookieContainer Cookies = new CookieContainer();
     public string Url;      // address of the last page, after redirects
+    public string Host;     // a Host header other than the address's own
     public int Status;
     public string Body;
 
@@ -371,6 +372,10 @@ public class Browser
             HttpWebRequest req = (HttpWebRequest)WebRequest.Create(url);
             req.AllowAutoRedirect = false;
             req.CookieContainer = Cookies;
+            if (Host != null)
+            {
+                req.Host = Host;
+            }
             if (post != null)
             {
                 req.Method = "POST";
