@@ -6,8 +6,6 @@ namespace Book.BLL
 {
     public class CategoryHelper
     {
-        static string sql = "";
-
         public static System.Data.DataSet GetArea()
         {
             string cachekey = "area";

@@ -90,10 +90,6 @@ namespace Book.BLL
             //一、时间段在已有时间段的内部
             else if (nStart >= oStart && nEnd <= oEnd)
             {
-                if (isRoomChange)
-                {
-                    return ValidDateIsOk(nStart, nEnd, datatable);
-                }
                 return true;
             }
             //二、时间段在已有时间段的外部

@@ -13,11 +13,9 @@ namespace Book.BLL
     {
 
         /// <summary>
-        /// These fields are static, so they are shared by every request and user; the methods
-        /// only read key and build their statements in their own _sql.
+        /// The session key of GetLogData(uid); static, so shared by every request, and only read.
         /// </summary>
         public static string key = "myoutlook_";
-        public static string _sql = "";
 
         
         public static DataSet GetLogData(int uid)
