@@ -8,7 +8,6 @@ Public Class Form1
     Private iCost As Integer = 0
 
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim str(8) As String
         ' The bounds 8 and 11 give 9 by 12 entries, indexed 0 to 8 and 0 to 11.
         BookCal.CardList = New CardData(8, 11) {}
         BookCal.ReadCardData()
@@ -19,52 +18,52 @@ Public Class Form1
     End Sub
     '■ストックデータの読み込み
     Private Sub ReadStockData()
-        If System.IO.File.Exists("Stock.dat") = False Then
+        If System.IO.File.Exists(STOCK_FILE) = False Then
             Exit Sub
         End If
         Dim i As Integer, j As Integer, k As Integer
         ' Each card takes five lines, in the order WriteStockData writes them: rank/group/name,
         ' status ranks, status nums, gain skills, own skills.
-        Dim sr As New System.IO.StreamReader("Stock.dat", System.Text.Encoding.GetEncoding("shift_jis"))
+        Dim sr As New System.IO.StreamReader(STOCK_FILE, System.Text.Encoding.GetEncoding("shift_jis"))
         Dim strLine As String
-        Dim Line() As String
-        Dim s1 As CardData
+        Dim fields() As String
+        Dim card As CardData
         Do Until sr.EndOfStream = True
-            s1 = New CardData
+            card = New CardData
 
             strLine = sr.ReadLine
-            Line = strLine.Split(","c)
-            s1.Rank = CInt(Line(0))
-            s1.GroupName = Line(1)
-            s1.Name = Line(2)
+            fields = strLine.Split(","c)
+            card.Rank = CInt(fields(0))
+            card.GroupName = fields(1)
+            card.Name = fields(2)
 
             strLine = sr.ReadLine
-            Line = strLine.Split(","c)
+            fields = strLine.Split(","c)
             ' The status count comes from the card, not the line, so a line with fewer fields
             ' throws here.
-            For i = 0 To s1.Status.Length - 1
-                s1.Status(i).Rank = Line(i)
+            For i = 0 To card.Status.Length - 1
+                card.Status(i).Rank = fields(i)
             Next
 
             strLine = sr.ReadLine
-            Line = strLine.Split(","c)
-            For j = 0 To s1.Status.Length - 1
-                s1.Status(j).Num = Integer.Parse(Line(j))
+            fields = strLine.Split(","c)
+            For j = 0 To card.Status.Length - 1
+                card.Status(j).Num = Integer.Parse(fields(j))
             Next
 
             strLine = sr.ReadLine
-            Line = strLine.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
-            For k = 0 To Line.Length - 1
-                s1.GainSkill.Add(BookCal.CCardSkill(Line(k)))
+            fields = strLine.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
+            For k = 0 To fields.Length - 1
+                card.GainSkill.Add(BookCal.CCardSkill(fields(k)))
             Next k
 
             strLine = sr.ReadLine
-            Line = strLine.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
-            For k = 0 To Line.Length - 1
-                s1.OwnSkill.Add(BookCal.CCardSkill(Line(k)))
+            fields = strLine.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
+            For k = 0 To fields.Length - 1
+                card.OwnSkill.Add(BookCal.CCardSkill(fields(k)))
             Next k
 
-            CardStock.Add(s1)
+            CardStock.Add(card)
         Loop
 
         sr.Close()
@@ -76,23 +75,23 @@ Public Class Form1
         Dim strLine As String
         ' Overwrites the whole file. It is only written on FormClosed, so stock changes are lost
         ' if the app ends any other way.
-        Dim sw As New System.IO.StreamWriter("Stock.dat", False, System.Text.Encoding.GetEncoding("shift_jis"))
+        Dim sw As New System.IO.StreamWriter(STOCK_FILE, False, System.Text.Encoding.GetEncoding("shift_jis"))
 
-        For Each s1 As CardData In CardStock
-            strLine = s1.Rank.ToString()
-            strLine &= "," & s1.GroupName
-            strLine &= "," & s1.Name
+        For Each card As CardData In CardStock
+            strLine = card.Rank.ToString()
+            strLine &= "," & card.GroupName
+            strLine &= "," & card.Name
             sw.WriteLine(strLine)
 
-            strLine = s1.Status(0).Rank
-            For i = 1 To s1.Status.Length - 1
-                strLine &= "," & s1.Status(i).Rank
+            strLine = card.Status(0).Rank
+            For i = 1 To card.Status.Length - 1
+                strLine &= "," & card.Status(i).Rank
             Next
             sw.WriteLine(strLine)
 
-            strLine = s1.Status(0).Num.ToString
-            For j = 1 To s1.Status.Length - 1
-                strLine &= "," & s1.Status(j).Num.ToString
+            strLine = card.Status(0).Num.ToString
+            For j = 1 To card.Status.Length - 1
+                strLine &= "," & card.Status(j).Num.ToString
             Next
             sw.WriteLine(strLine)
 
@@ -100,14 +99,14 @@ Public Class Form1
             ' empty line, so every record stays five lines. Skill text must not contain commas,
             ' because ReadStockData splits on them.
             strLine = Nothing
-            For Each sk As CardSkill In s1.GainSkill
+            For Each sk As CardSkill In card.GainSkill
                 If Not String.IsNullOrEmpty(strLine) Then strLine &= ","
                 strLine &= sk.SkillText
             Next
             sw.WriteLine(strLine)
 
             strLine = Nothing
-            For Each sk As CardSkill In s1.OwnSkill
+            For Each sk As CardSkill In card.OwnSkill
                 If Not String.IsNullOrEmpty(strLine) Then strLine &= ","
                 strLine &= sk.SkillText
             Next
@@ -220,15 +219,15 @@ MixSkipJump:
         lvw.Items.Clear()
         Dim lvwItem As ListViewItem
 
-        For Each s1 As CardData In CardStock
+        For Each card As CardData In CardStock
             lvwItem = New ListViewItem
-            lvwItem.Text = s1.GroupName
-            lvwItem.SubItems.Add(s1.Rank.ToString)
-            lvwItem.SubItems.Add(s1.Name)
+            lvwItem.Text = card.GroupName
+            lvwItem.SubItems.Add(card.Rank.ToString)
+            lvwItem.SubItems.Add(card.Name)
             ' One subitem per own skill. The list has three fixed columns plus eight skill
             ' columns.
-            For Each fu1 As CardSkill In s1.OwnSkill
-                lvwItem.SubItems.Add(fu1.SimpleSkillText)
+            For Each skill As CardSkill In card.OwnSkill
+                lvwItem.SubItems.Add(skill.SimpleSkillText)
             Next
             lvw.Items.Add(lvwItem)
         Next
@@ -263,40 +262,40 @@ MixSkipJump:
     '■レシピの記録
     Private Sub AddRcp()
 
-        ' Appends one line per recipe, shaped like "A(s1/s2) + B(s1) → C(s1/s2)".
-        Dim sw As New System.IO.StreamWriter("レシピ.txt", True, System.Text.Encoding.GetEncoding("shift_jis"))
-        Dim strLine As String, str1 As String
+        ' Appends one line per recipe, shaped like "A(card/s2) + B(card) → C(card/s2)".
+        Dim sw As New System.IO.StreamWriter(RCP_FILE, True, System.Text.Encoding.GetEncoding("shift_jis"))
+        Dim strLine As String, skills As String
 
         strLine = Nothing
-        str1 = Nothing
+        skills = Nothing
 
         strLine &= cvw1.Card.Name & "("
-        str1 = Nothing
-        For Each fu1 As CardSkill In cvw1.Card.OwnSkill
-            If Not String.IsNullOrEmpty(str1) Then str1 &= "/"
-            str1 &= fu1.SimpleSkillText
+        skills = Nothing
+        For Each skill As CardSkill In cvw1.Card.OwnSkill
+            If Not String.IsNullOrEmpty(skills) Then skills &= "/"
+            skills &= skill.SimpleSkillText
         Next
-        strLine &= str1 & ")"
+        strLine &= skills & ")"
 
         strLine &= " + "
 
         strLine &= cvw2.Card.Name & "("
-        str1 = Nothing
-        For Each fu1 As CardSkill In cvw2.Card.OwnSkill
-            If Not String.IsNullOrEmpty(str1) Then str1 &= "/"
-            str1 &= fu1.SimpleSkillText
+        skills = Nothing
+        For Each skill As CardSkill In cvw2.Card.OwnSkill
+            If Not String.IsNullOrEmpty(skills) Then skills &= "/"
+            skills &= skill.SimpleSkillText
         Next
-        strLine &= str1 & ")"
+        strLine &= skills & ")"
 
         strLine &= " → "
 
         strLine &= cvwMix.Card.Name & "("
-        str1 = Nothing
-        For Each fu1 As CardSkill In cvwMix.Card.OwnSkill
-            If Not String.IsNullOrEmpty(str1) Then str1 &= "/"
-            str1 &= fu1.SimpleSkillText
+        skills = Nothing
+        For Each skill As CardSkill In cvwMix.Card.OwnSkill
+            If Not String.IsNullOrEmpty(skills) Then skills &= "/"
+            skills &= skill.SimpleSkillText
         Next
-        strLine &= str1 & ")"
+        strLine &= skills & ")"
 
         sw.WriteLine(strLine)
 
