@@ -21,14 +21,14 @@ Module BookCal
         ' not match GROUPNAME.
         Dim sr As New IO.StreamReader(CARD_FILE, System.Text.Encoding.GetEncoding("shift_jis"))
         Dim sLine As String
-        Dim str() As String
+        Dim fields() As String
         Dim i As Integer, j As Integer
         Try
             ' Row 0 stays empty so ranks 1 to 8 index CardList directly, and every call replaces the
             ' whole table.
             ReDim CardList(MAX_RANK, MAX_GROUP)
             '1行目はヘッダー行
-            For i = 1 To 8
+            For i = MIN_RANK To MAX_RANK
                 ' Each rank block starts with four lines that are not read.
                 sr.ReadLine()
                 sr.ReadLine()
@@ -39,19 +39,19 @@ Module BookCal
                     c.Rank = i
                     ' A card line holds the name, the group name, seven status numbers in fields 2 to
                     ' 8 and the first skill in field 9.
-                    str = sr.ReadLine().Split(ControlChars.Tab)
-                    c.Name = str(0)
-                    c.GroupName = str(1)
+                    fields = sr.ReadLine().Split(ControlChars.Tab)
+                    c.Name = fields(0)
+                    c.GroupName = fields(1)
                     For K As Integer = 0 To STATE_COUNT - 1
-                        c.Status(K).Num = CInt(str(K + 2))
+                        c.Status(K).Num = CInt(fields(K + 2))
                     Next
-                    c.AddSkill(CCardSkill(str(9)))
+                    c.AddSkill(CCardSkill(fields(9)))
                     ' Up to nine more skill lines follow. A line with more than one tab field is the
                     ' last skill line, and its first field is still added.
                     For K As Integer = 0 To MAX_SKILL
-                        str = sr.ReadLine().Split(ControlChars.Tab)
-                        c.AddSkill(CCardSkill(str(0)))
-                        If str.Length > 1 Then Exit For
+                        fields = sr.ReadLine().Split(ControlChars.Tab)
+                        c.AddSkill(CCardSkill(fields(0)))
+                        If fields.Length > 1 Then Exit For
                     Next
                     '行揃えも兼ねてる
                     sLine = sr.ReadLine()
@@ -60,9 +60,9 @@ Module BookCal
                     While GetStateCode(sLine.Substring(0, 1)) < 0
                         sLine = sr.ReadLine()
                     End While
-                    str = sLine.Split(ControlChars.Tab)
+                    fields = sLine.Split(ControlChars.Tab)
                     For K As Integer = 0 To STATE_COUNT - 1
-                        c.Status(K).Rank = str(K)
+                        c.Status(K).Rank = fields(K)
                     Next
                     CardList(i, j) = c
                 Next
@@ -113,13 +113,13 @@ Module BookCal
         ' position 1) and 5 (section 1, position 2) give section 2, position 0, which is group 6.
         If section1 < 3 And section2 < 3 Then
             'セクション内での配置
-            Dim nextsec As Integer = GetSection(iG1 Mod 3, iG2 Mod 3)
-            Dim cursec As Integer = GetSection(section1, section2)
-            Return cursec * 3 + nextsec
+            Dim place As Integer = GetSection(iG1 Mod 3, iG2 Mod 3)
+            Dim section As Integer = GetSection(section1, section2)
+            Return section * 3 + place
         ElseIf section1 = 3 And section2 = 3 Then
             'セクション3も同じ
-            Dim nextsec As Integer = GetSection(iG1 Mod 3, iG2 Mod 3)
-            Return section1 * 3 + nextsec
+            Dim place As Integer = GetSection(iG1 Mod 3, iG2 Mod 3)
+            Return section1 * 3 + place
         Else
             ' pivot1 is the group in section 3, and pivot2 is the other one.
             Dim pivot1 As Integer = IIf(section1 = 3, iG1, iG2)
@@ -141,9 +141,9 @@ Module BookCal
     ''' give 8.
     ''' </summary>
     Public Function GetMixRank(ByVal iR1 As Integer, ByVal iR2 As Integer) As Integer
-        Dim tmp As Integer = Math.Ceiling((iR1 + iR2) / 2) + 1
-        If tmp > 8 Then Return 8
-        Return Math.Ceiling((iR1 + iR2) / 2) + 1
+        Dim rank As Integer = Math.Ceiling((iR1 + iR2) / 2) + 1
+        If rank > MAX_RANK Then Return MAX_RANK
+        Return rank
     End Function
     ''' <summary>
     ''' Sums below 2 pass through. Otherwise the count is floor(sum / 4) + 2, so 3 and 5 give 4, 1

@@ -23,8 +23,8 @@ Public Class CardListView
         dgv.Rows(0).DefaultCellStyle.BackColor = Color.Gainsboro
 
         ' ReadCardData must have filled CardList before this runs.
-        For i As Integer = 1 To 8
-            For j As Integer = 0 To 11
+        For i As Integer = MIN_RANK To MAX_RANK
+            For j As Integer = MIN_GROUP To MAX_GROUP
                 dgv.Item(i, j + 1).Value = CardList(i, j).Name
                 If CardList(i, j).OwnSkill.Count = 0 Then
                     dgv.Item(i, j + 1).Style.BackColor = Color.Pink
