@@ -36,8 +36,6 @@ Public Class SimulatorTests
             .Invoke(f.lvw, New Object() {EventArgs.Empty})
     End Sub
 
-    ' ---- jobs ----
-
     <Fact>
     Public Sub GridShowsAllCardsPinkWhereNoOwnSkill()
         Dim f = Start()
@@ -184,8 +182,6 @@ Public Class SimulatorTests
         f.Close()
         Assert.Equal(New Point(123, 45), Start().Location)
     End Sub
-
-    ' ---- rules ----
 
     <Theory>
     <InlineData(1, 5, 6)>
