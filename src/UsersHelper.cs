@@ -83,11 +83,11 @@ public class UsersHelper
         userinfo.Expires = DateTime.Now.AddDays(30);
         userinfo.Path = apppath;
 
-        string userData = FormsAuthentication.Encrypt(new FormsAuthenticationTicket(1, dr["uid"].ToString(), DateTime.Now, DateTime.Now.AddDays(7), true, roles));
-        HttpCookie authCookies = new HttpCookie(FormsAuthentication.FormsCookieName, userData);
-        authCookies.Path = apppath;
-        authCookies.Expires = DateTime.Now.AddDays(30);
-        context.Response.Cookies.Add(authCookies);
+        string ticket = FormsAuthentication.Encrypt(new FormsAuthenticationTicket(1, dr["uid"].ToString(), DateTime.Now, DateTime.Now.AddDays(7), true, roles));
+        HttpCookie authCookie = new HttpCookie(FormsAuthentication.FormsCookieName, ticket);
+        authCookie.Path = apppath;
+        authCookie.Expires = DateTime.Now.AddDays(30);
+        context.Response.Cookies.Add(authCookie);
         return int.Parse(dr["uid"].ToString());
     }
 
