@@ -15,7 +15,7 @@ public class LngHelper
             }
             else
             {
-                return HttpContext.Current.Request.Cookies["isen"].Value == "1" ? true : false;
+                return HttpContext.Current.Request.Cookies["isen"].Value == "1";
 
             }
         }

@@ -62,11 +62,9 @@ namespace Book.BLL
         /// </summary>
         public static void GenerateTable(int numrows, int numcells, HtmlTable tb)
         {
-            int cus = 0;
             for (int i = 0; i < numrows; i++)
             {
                 HtmlTableRow r = new HtmlTableRow();
-                cus++;
                 for (int j = 0; j < numcells; j++)
                 {
                     HtmlTableCell c = new HtmlTableCell();
@@ -85,11 +83,9 @@ namespace Book.BLL
         public static void SetPopDept(Literal lb_dept)
         {
             DataSet ds = DBHelper.Instance.ExeDataSet(" select catname from users_dept order by orderid asc");
-            int i = 0;
             foreach (DataRow dr in ds.Tables[0].Rows)
             {
                 lb_dept.Text += "    <li><a href=# rel=" + dr["catname"] + ">" + dr["catname"] + "</a></li>";
-                i++;
             }
         }
         /// <summary>

@@ -241,7 +241,7 @@ namespace Book.BLL
                 try
                 {
                     // A missing or unreadable isssl setting leaves SSL off, not failing the send.
-                    isssl = Helper.ReadConfigValue(dtemail, "isssl").ToString() == "1" ? true : false;
+                    isssl = Helper.ReadConfigValue(dtemail, "isssl").ToString() == "1";
                 }
                 catch
                 {
@@ -364,8 +364,7 @@ namespace Book.BLL
             icalBuilder.AppendLine("END:VEVENT");
             icalBuilder.AppendLine("END:VCALENDAR");
 
-            string formatIcs = icalBuilder.ToString();
-            return formatIcs;
+            return icalBuilder.ToString();
         }
         /// <summary>
         /// Builds an empty calendar table with an auto-incrementing id primary key; the date
