@@ -16,8 +16,8 @@ class Var
 
 class Node
 {
-    public char K;              // s statement, i if, b block, d declare, v set variable
-    public List<Token> T;       // statement, condition, expression or initial value
+    public char Kind;           // s statement, i if, b block, d declare, v set variable
+    public List<Token> Tokens;  // statement, condition, expression or initial value
     public string Name, Type;   // variable
     public List<Node> Body = new List<Node>();   // block; if: then, else; declare: its variables
 }
@@ -52,7 +52,7 @@ class Parser
         if (x.Is("if"))
         {
             pos++;
-            var n = new Node { K = 'i', T = Collect("") };
+            var n = new Node { Kind = 'i', Tokens = Collect("") };
             n.Body.Add(Statement() ?? throw new SqlError(102, "Incorrect syntax near the end of the batch."));
             while (Peek.Op(";")) pos++;
             if (Peek.Is("else")) { pos++; n.Body.Add(Statement() ?? throw new SqlError(102, "Incorrect syntax near 'else'.")); }
@@ -61,7 +61,7 @@ class Parser
         if (x.Is("begin") && !(pos + 1 < t.Count && (t[pos + 1].Is("tran") || t[pos + 1].Is("transaction"))))
         {
             pos++;
-            var n = new Node { K = 'b' };
+            var n = new Node { Kind = 'b' };
             while (true)
             {
                 while (Peek.Op(";")) pos++;
@@ -72,30 +72,30 @@ class Parser
         if (x.Is("declare"))
         {
             pos++;
-            var n = new Node { K = 'd' };
+            var n = new Node { Kind = 'd' };
             while (true)
             {
-                if (Peek.K != 'v') throw new SqlError(102, "Incorrect syntax near 'declare'.");
-                var v = new Node { K = 'v', Name = t[pos++].S };
+                if (Peek.Kind != 'v') throw new SqlError(102, "Incorrect syntax near 'declare'.");
+                var v = new Node { Kind = 'v', Name = t[pos++].Text };
                 if (Peek.Is("as")) pos++;
                 int start = pos++;
                 if (Peek.Op("(")) pos = Translator.Close(t, pos) + 1;
-                v.Type = string.Concat(t.GetRange(start, pos - start).Select(y => y.S)).ToLowerInvariant();
-                if (Peek.Op("=")) { pos++; v.T = Collect("", true); }
+                v.Type = string.Concat(t.GetRange(start, pos - start).Select(y => y.Text)).ToLowerInvariant();
+                if (Peek.Op("=")) { pos++; v.Tokens = Collect("", true); }
                 n.Body.Add(v);
                 if (!Peek.Op(",")) return n;
                 pos++;
             }
         }
-        if (x.Is("set") && pos + 2 < t.Count && t[pos + 1].K == 'v' && t[pos + 2].Op("="))
+        if (x.Is("set") && pos + 2 < t.Count && t[pos + 1].Kind == 'v' && t[pos + 2].Op("="))
         {
             pos += 3;
-            return new Node { K = 'v', Name = t[pos - 2].S, T = Collect("") };
+            return new Node { Kind = 'v', Name = t[pos - 2].Text, Tokens = Collect("") };
         }
-        if (x.Is("end") || x.Is("else")) throw new SqlError(156, "Incorrect syntax near the keyword '" + x.S + "'.");
+        if (x.Is("end") || x.Is("else")) throw new SqlError(156, "Incorrect syntax near the keyword '" + x.Text + "'.");
         pos++;
-        var s = new Node { K = 's', T = new List<Token> { x } };
-        s.T.AddRange(Collect(x.S.ToLowerInvariant()));
+        var s = new Node { Kind = 's', Tokens = new List<Token> { x } };
+        s.Tokens.AddRange(Collect(x.Text.ToLowerInvariant()));
         return s;
     }
 
@@ -112,11 +112,11 @@ class Parser
             else if (x.Op(")")) depth--;
             if (depth > 0) continue;
             if (x.Op(";") || comma && x.Op(",")) break;
-            if (x.K != 'w') continue;
+            if (x.Kind != 'w') continue;
             if (x.Is("case")) cases++;
             else if (x.Is("end") && cases > 0) cases--;
             else if (x.Is("values")) rows = true;
-            else if (cases == 0 && Starts.Contains(x.S))
+            else if (cases == 0 && Starts.Contains(x.Text))
             {
                 Token prev = pos > 0 ? t[pos - 1] : x;
                 bool compound = prev.Is("union") || prev.Is("all") || prev.Is("except") || prev.Is("intersect");
@@ -262,10 +262,10 @@ class Session : IDisposable
     void Run(Node n)
     {
         SqlError.Last = null;
-        switch (n.K)
+        switch (n.Kind)
         {
             case 'i':
-                Node branch = (long)Scalar("select case when " + Tr().Sql(n.T) + " then 1 else 0 end") == 1 ? n.Body[0] : n.Body.ElementAtOrDefault(1);
+                Node branch = (long)Scalar("select case when " + Tr().Sql(n.Tokens) + " then 1 else 0 end") == 1 ? n.Body[0] : n.Body.ElementAtOrDefault(1);
                 if (branch != null) Run(branch);
                 break;
             case 'b':
@@ -275,14 +275,14 @@ class Session : IDisposable
                 foreach (Node v in n.Body)
                 {
                     vars[v.Name] = new Var { Type = v.Type };
-                    if (v.T != null) Assign(v.Name, Scalar("select " + Tr().Sql(v.T)));
+                    if (v.Tokens != null) Assign(v.Name, Scalar("select " + Tr().Sql(v.Tokens)));
                 }
                 break;
             case 'v':
-                Assign(n.Name, Scalar("select " + Tr().Sql(n.T)));
+                Assign(n.Name, Scalar("select " + Tr().Sql(n.Tokens)));
                 break;
             default:
-                Statement(n.T);
+                Statement(n.Tokens);
                 break;
         }
     }
@@ -295,11 +295,11 @@ class Session : IDisposable
 
     void Statement(List<Token> t)
     {
-        string first = t[0].S.ToLowerInvariant();
+        string first = t[0].Text.ToLowerInvariant();
         switch (first)
         {
             case "select":
-                if (t.Count > 2 && t[1].K == 'v' && t[2].Op("=")) SelectAssign(t);
+                if (t.Count > 2 && t[1].Kind == 'v' && t[2].Op("=")) SelectAssign(t);
                 else Query(t);
                 return;
             case "insert":
@@ -311,7 +311,7 @@ class Session : IDisposable
             case "truncate":
                 // also restarts the table's identity, as in SQL Server
                 Exec("DELETE FROM " + t[t.Count - 1].Sql);
-                vars["@table"] = new Var { Value = t[t.Count - 1].S };
+                vars["@table"] = new Var { Value = t[t.Count - 1].Text };
                 if (Scalar("select count(*) from sqlite_master where name = 'sqlite_sequence'") is long n && n > 0)
                     Exec("DELETE FROM sqlite_sequence WHERE name = @table");
                 return;
@@ -323,22 +323,22 @@ class Session : IDisposable
                 return;
             case "use":
                 string old = Db;
-                if (!t[1].S.Equals(Db, StringComparison.OrdinalIgnoreCase)) Open(t[1].S);
+                if (!t[1].Text.Equals(Db, StringComparison.OrdinalIgnoreCase)) Open(t[1].Text);
                 w.EnvDatabase(Db, old);
                 return;
             case "backup":
                 // backup database <name> to disk='<file>': a copy of the SQLite file
                 int disk = t.FindIndex(x => x.Is("disk"));
-                vars["@disk"] = new Var { Value = t[disk + 2].S };
+                vars["@disk"] = new Var { Value = t[disk + 2].Text };
                 Exec("VACUUM INTO @disk");
                 return;
             case "set":   // SET NOCOUNT, DATEFORMAT, ...: the stand-in keeps one fixed setting
                 return;
             case "exec":
             case "execute":
-                throw new SqlError(2812, "Could not find stored procedure '" + (t.Count > 1 ? t[1].S : "") + "'.");
+                throw new SqlError(2812, "Could not find stored procedure '" + (t.Count > 1 ? t[1].Text : "") + "'.");
         }
-        throw new SqlError(102, "Incorrect syntax near '" + t[0].S + "'.");
+        throw new SqlError(102, "Incorrect syntax near '" + t[0].Text + "'.");
     }
 
     // select @a = expr, @b = expr [from ...]: the variables take the last row's values
@@ -348,7 +348,7 @@ class Session : IDisposable
         var q = new List<Token> { t[0] };
         for (int i = 1; ; )
         {
-            names.Add(t[i].S);
+            names.Add(t[i].Text);
             int e = i + 2, depth = 0;
             for (; e < t.Count; e++)
             {
@@ -357,7 +357,7 @@ class Session : IDisposable
                 else if (depth == 0 && (t[e].Op(",") || t[e].Is("from"))) break;
             }
             q.AddRange(t.GetRange(i + 2, e - i - 2));
-            if (e + 2 < t.Count && t[e].Op(",") && t[e + 1].K == 'v' && t[e + 2].Op("=")) { q.Add(t[e]); i = e + 1; continue; }
+            if (e + 2 < t.Count && t[e].Op(",") && t[e + 1].Kind == 'v' && t[e + 2].Op("=")) { q.Add(t[e]); i = e + 1; continue; }
             q.AddRange(t.GetRange(e, t.Count - e));
             break;
         }
@@ -405,7 +405,7 @@ class Session : IDisposable
         {
             if (t[i].Op("(")) depth++;
             else if (t[i].Op(")")) depth--;
-            else if (t[i].Name && t[i].S.Equals(name, StringComparison.OrdinalIgnoreCase) && !(i + 1 < t.Count && t[i + 1].Op("("))) return t[i].S;
+            else if (t[i].Name && t[i].Text.Equals(name, StringComparison.OrdinalIgnoreCase) && !(i + 1 < t.Count && t[i + 1].Op("("))) return t[i].Text;
         }
         // an expression without a name has none in SQL Server; SQLite names it by its text
         return Regex.IsMatch(name, @"^[\p{L}_][\p{L}\p{N}_]*$") ? name : "";

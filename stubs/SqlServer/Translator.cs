@@ -11,13 +11,13 @@ using Microsoft.Data.Sqlite;
 
 class Token
 {
-    public char K;    // w word, q [quoted] name, s 'string', n number, v @variable, o operator, r SQLite text
-    public string S;
-    public Token(char k, string s) { K = k; S = s; }
-    public bool Is(string word) => K == 'w' && string.Equals(S, word, StringComparison.OrdinalIgnoreCase);
-    public bool Op(string o) => K == 'o' && S == o;
-    public bool Name => K == 'w' || K == 'q';
-    public string Sql => K == 's' ? "'" + S.Replace("'", "''") + "'" : K == 'q' ? "\"" + S.Replace("\"", "\"\"") + "\"" : S;
+    public char Kind;    // w word, q [quoted] name, s 'string', n number, v @variable, o operator, r SQLite text
+    public string Text;
+    public Token(char kind, string text) { Kind = kind; Text = text; }
+    public bool Is(string word) => Kind == 'w' && string.Equals(Text, word, StringComparison.OrdinalIgnoreCase);
+    public bool Op(string o) => Kind == 'o' && Text == o;
+    public bool Name => Kind == 'w' || Kind == 'q';
+    public string Sql => Kind == 's' ? "'" + Text.Replace("'", "''") + "'" : Kind == 'q' ? "\"" + Text.Replace("\"", "\"\"") + "\"" : Text;
 }
 
 class SqlError : Exception
@@ -187,7 +187,7 @@ class Translator
         return r;
     }
 
-    static string Text(List<Token> t, int from, int to) => string.Concat(t.Skip(from).Take(to - from).Select(x => x.S)).ToLowerInvariant();
+    static string Text(List<Token> t, int from, int to) => string.Concat(t.Skip(from).Take(to - from).Select(x => x.Text)).ToLowerInvariant();
 
     // with(nolock), top N, cast, convert, datediff, getdate, isnull, scope_identity
     List<Token> Functions(List<Token> s)
@@ -197,13 +197,13 @@ class Translator
         {
             Token x = s[i];
             bool call = i + 1 < s.Count && s[i + 1].Op("(");
-            string w = x.K == 'w' ? x.S.ToLowerInvariant() : "";
+            string w = x.Kind == 'w' ? x.Text.ToLowerInvariant() : "";
             if (w == "with" && call && i + 2 < s.Count && s[i + 2].Is("nolock")) { i = Close(s, i + 1); continue; }
             if (w == "top" && i > 0 && (s[i - 1].Is("select") || s[i - 1].Is("distinct")))
             {
                 // select top N ... becomes select ... limit N, at the end of this select
                 int k = s[i + 1].Op("(") ? i + 4 : i + 2;
-                string n = s[k - 1].Op(")") ? s[k - 2].S : s[k - 1].S;
+                string n = s[k - 1].Op(")") ? s[k - 2].Text : s[k - 1].Text;
                 int end = k, depth = 0;
                 for (; end < s.Count; end++)
                 {
@@ -241,13 +241,13 @@ class Translator
             }
             if (w == "datediff" && call)
             {
-                t.AddRange(new[] { W("tsql_datediff"), O("("), new Token('s', s[i + 2].S.ToLowerInvariant()) });
+                t.AddRange(new[] { W("tsql_datediff"), O("("), new Token('s', s[i + 2].Text.ToLowerInvariant()) });
                 i += 2;
                 continue;
             }
             if (w == "getdate" && call) { t.Add(new Token('r', Now)); i += 2; continue; }
             if (w == "isnull" && call) { t.Add(W("ifnull")); continue; }
-            if (w == "scope_identity" && call || x.K == 'v' && x.S == "@@identity")
+            if (w == "scope_identity" && call || x.Kind == 'v' && x.Text == "@@identity")
             {
                 UsesIdentity = true;
                 t.Add(new Token('r', "last_insert_rowid()"));
@@ -291,8 +291,8 @@ class Translator
         if (j >= t.Count) return -1;
         Token x = t[j];
         if (x.Op("(")) { if (Chain(t, j + 1, null)) text = true; return Close(t, j) + 1; }
-        if (x.K == 's' || x.K == 'v' && varIsText(x.S)) { text = true; return j + 1; }
-        if (x.K == 'v' || x.K == 'n' || x.K == 'r') return j + 1;
+        if (x.Kind == 's' || x.Kind == 'v' && varIsText(x.Text)) { text = true; return j + 1; }
+        if (x.Kind == 'v' || x.Kind == 'n' || x.Kind == 'r') return j + 1;
         if (!x.Name) return -1;
         if (x.Is("case"))
         {
@@ -305,14 +305,14 @@ class Translator
         }
         if (j + 1 < t.Count && t[j + 1].Op("("))
         {
-            string f = x.S.ToLowerInvariant();
-            if (f == "tsql_convert" && (t[j + 2].S.Contains("char") || t[j + 2].S.Contains("text"))
+            string f = x.Text.ToLowerInvariant();
+            if (f == "tsql_convert" && (t[j + 2].Text.Contains("char") || t[j + 2].Text.Contains("text"))
                 || f == "ifnull" && Chain(t, j + 2, null) || TextFunctions.Contains(f)) text = true;
             return Close(t, j + 1) + 1;
         }
         int n = j;
         while (n + 2 < t.Count && t[n + 1].Op(".") && t[n + 2].Name) n += 2;
-        if (schema.Text.Contains(t[n].S)) text = true;
+        if (schema.Text.Contains(t[n].Text)) text = true;
         return n + 1;
     }
 
@@ -322,13 +322,13 @@ class Translator
         var wrap = new HashSet<int>();
         for (int i = 1; i + 1 < t.Count; i++)
         {
-            if (t[i].K != 'o' || !Compare.Contains(t[i].S)) continue;
+            if (t[i].Kind != 'o' || !Compare.Contains(t[i].Text)) continue;
             int r = i + 1;
             while (r + 2 < t.Count && t[r].Name && t[r + 1].Op(".")) r += 2;
-            bool leftDate = t[i - 1].Name && schema.Dates.Contains(t[i - 1].S);
-            bool rightDate = t[r].Name && schema.Dates.Contains(t[r].S) && !(r + 1 < t.Count && t[r + 1].Op("("));
-            if (leftDate && (t[i + 1].K == 's' || t[i + 1].K == 'v')) wrap.Add(i + 1);
-            if (rightDate && (t[i - 1].K == 's' || t[i - 1].K == 'v')) wrap.Add(i - 1);
+            bool leftDate = t[i - 1].Name && schema.Dates.Contains(t[i - 1].Text);
+            bool rightDate = t[r].Name && schema.Dates.Contains(t[r].Text) && !(r + 1 < t.Count && t[r + 1].Op("("));
+            if (leftDate && (t[i + 1].Kind == 's' || t[i + 1].Kind == 'v')) wrap.Add(i + 1);
+            if (rightDate && (t[i - 1].Kind == 's' || t[i - 1].Kind == 'v')) wrap.Add(i - 1);
         }
         if (wrap.Count == 0) return t;
         var res = new List<Token>();
@@ -343,7 +343,7 @@ class Translator
     {
         int i = t[1].Is("into") ? 2 : 1;
         while (i + 2 < t.Count && t[i + 1].Op(".")) i += 2;
-        string table = t[i].S;
+        string table = t[i].Text;
         List<string[]> cols;
         if (!schema.Tables.TryGetValue(table, out cols)) return t;
         i++;
@@ -354,7 +354,7 @@ class Translator
             if (i < t.Count && t[i].Op("("))
             {
                 int c = Close(t, i);
-                names = t.GetRange(i + 1, c - i - 1).Where(x => x.Name).Select(x => x.S).ToList();
+                names = t.GetRange(i + 1, c - i - 1).Where(x => x.Name).Select(x => x.Text).ToList();
                 res.AddRange(t.GetRange(i, c - i + 1));
                 i = c + 1;
             }
@@ -392,7 +392,7 @@ class Translator
                     else if (t[e].Op(")")) depth--;
                     else if (depth == 0 && (t[e].Op(",") || t[e].Is("where") || t[e].Is("from"))) break;
                 }
-                Convert(res, t.GetRange(eq + 1, e - eq - 1), schema.ColumnKind(table, t[eq - 1].S));
+                Convert(res, t.GetRange(eq + 1, e - eq - 1), schema.ColumnKind(table, t[eq - 1].Text));
                 i = e;
                 if (e < t.Count && t[e].Op(",")) res.Add(t[i++]);
                 else break;
@@ -425,7 +425,7 @@ class Translator
             d.RemoveAll(x => x.Is("clustered") || x.Is("nonclustered"));
             if (d.Any(x => x.Is("identity"))) { defs.Add(d[0].Sql + " integer PRIMARY KEY AUTOINCREMENT"); continue; }
             if (d[0].Is("constraint") || d[0].Is("primary") || d[0].Is("unique")) { defs.Add(Join(d)); continue; }
-            string type = d[1].S;
+            string type = d[1].Text;
             int k = 2;
             if (k < d.Count && d[k].Op("("))
             {
