@@ -5,7 +5,7 @@ using Xunit;
 using static Site;
 
 /// <summary>
-/// Issue 5: install, the site root and the booking home, and the account jobs.
+/// Install, the site root and the booking home, and the account jobs.
 /// </summary>
 [Collection("site")]
 public class AccountTests

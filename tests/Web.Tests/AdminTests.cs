@@ -11,7 +11,7 @@ using Xunit;
 using static Site;
 
 /// <summary>
-/// Issue 9: the administration pages, the mail settings and the database tools.
+/// The administration pages, the mail settings and the database tools.
 /// </summary>
 [Collection("site")]
 public class AdminTests

@@ -6,7 +6,7 @@ using Xunit;
 using static Site;
 
 /// <summary>
-/// Issue 6, part 1: booking, recurrence, quick booking, editing, cancelling and the booking lists.
+/// Booking, recurrence, quick booking, editing, cancelling and the booking lists.
 /// </summary>
 [Collection("site")]
 public class BookingTests

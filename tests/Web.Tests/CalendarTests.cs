@@ -6,7 +6,7 @@ using Xunit;
 using static Site;
 
 /// <summary>
-/// Issue 6, part 2: calendars, free-room search, pickers, floor plan and room calendar JSON.
+/// Calendars, free-room search, pickers, floor plan and room calendar JSON.
 /// </summary>
 [Collection("site")]
 public class CalendarTests

@@ -7,7 +7,7 @@ using Xunit;
 using static Site;
 
 /// <summary>
-/// Issue 10: sign-in through the directory (slapd) and DingTalk, the DingTalk and WeCom department
+/// Sign-in through the directory (slapd) and DingTalk, the DingTalk and WeCom department
 /// views and settings (the open API stand-in), and the car module's location and free/busy pages.
 /// </summary>
 [Collection("site")]

@@ -5,7 +5,7 @@ using System.Text.RegularExpressions;
 using Xunit;
 
 /// <summary>
-/// Issue 7: the room door displays (Book/Wap, Display) and the JSON they poll.
+/// The room door displays (Book/Wap, Display) and the JSON they poll.
 /// </summary>
 [Collection("site")]
 public class DisplayTests

@@ -6,7 +6,7 @@ using Xunit;
 using static Site;
 
 /// <summary>
-/// Issue 7, part 1: the mobile site under m/ and m/book/.
+/// The mobile site under m/ and m/book/.
 /// </summary>
 [Collection("site")]
 public class MobileTests

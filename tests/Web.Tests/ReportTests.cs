@@ -8,7 +8,7 @@ using Xunit;
 using static Site;
 
 /// <summary>
-/// Issue 8: the reports of Book/Report and the export to .xlsx.
+/// The reports of Book/Report and the export to .xlsx.
 /// </summary>
 [Collection("site")]
 public class ReportTests
