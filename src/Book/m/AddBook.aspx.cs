@@ -63,13 +63,11 @@ namespace Book.m
 				Helper.FillTimes(this.ddl_start);
 				Helper.FillTimes(this.ddl_end);
 				AreaHelper.InitArea(this.ddl_area, this.uid);
-				System.Data.DataSet dataSet = Helper.Readxml(VarHelper.Other1Xmlpath);
-				this.cb_other1.DataSource = dataSet;
+				this.cb_other1.DataSource = Helper.Readxml(VarHelper.Other1Xmlpath);
 				this.cb_other1.DataTextField = "name";
 				this.cb_other1.DataValueField = "value";
 				this.cb_other1.DataBind();
-				System.Data.DataSet dataSet2 = Helper.Readxml(VarHelper.Other2Xmlpath);
-				this.rbl_types.DataSource = dataSet2;
+				this.rbl_types.DataSource = Helper.Readxml(VarHelper.Other2Xmlpath);
 				this.rbl_types.DataTextField = "name";
 				this.rbl_types.DataValueField = "value";
 				this.rbl_types.DataBind();
@@ -90,152 +88,131 @@ namespace Book.m
 		protected void btnsubmit_Click(object sender, EventArgs e)
 		{
 			string checkBoxListText = Helper.GetCheckBoxListText(this.cb_other1);
-			DateTime dateTime = DateTime.Now;
-			DateTime dateTime2 = DateTime.Now;
-			string text = this.ddl_area.SelectedItem.Value;
-			string text2 = base.Request["ddl_room"];
-			string text4 = base.Request["ddl_pc"];
-			string text5 = "";
-			string text6 = base.Request["ddl_projector"];
-			string text7 = "";
-			string text8 = base.Request["hf_attend"];
-			string text9 = base.Request["hf_attend_text"];
-			dateTime = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_start.SelectedValue);
-			dateTime2 = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_end.SelectedValue);
-			if (dateTime >= dateTime2)
+			DateTime start = DateTime.Now;
+			DateTime end = DateTime.Now;
+			string areaId = this.ddl_area.SelectedItem.Value;
+			string roomId = base.Request["ddl_room"];
+			string pcId = base.Request["ddl_pc"];
+			string pcName = "";
+			string projectorId = base.Request["ddl_projector"];
+			string projectorName = "";
+			string attend = base.Request["hf_attend"];
+			string attendText = base.Request["hf_attend_text"];
+			start = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_start.SelectedValue);
+			end = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_end.SelectedValue);
+			if (start >= end)
 			{
 				Helper.Result(this, "开始时间必须小于结束时间");
 				return;
 			}
-			string strSQL = string.Concat(new string[]
-			{
-				"",
-				" select areaid, catname from book_categories where id=",
-				int.Parse(text2).ToString(),
-				" ; ",
-				" select areaid, catname from book_categories where id=",
-				int.Parse(text4).ToString(),
-				" ; ",
-				" select areaid, catname from book_categories where id=",
-				int.Parse(text6).ToString(),
-				" ; "
-			});
+			string strSQL = " select areaid, catname from book_categories where id=" + int.Parse(roomId).ToString() + " ; "
+				+ " select areaid, catname from book_categories where id=" + int.Parse(pcId).ToString() + " ; "
+				+ " select areaid, catname from book_categories where id=" + int.Parse(projectorId).ToString() + " ; ";
 			System.Data.DataSet dataSet = DBHelper.Instance.ExeDataSet(strSQL);
-			System.Data.DataRow dataRow = dataSet.Tables[0].Rows[0];
-			string displayName = dataRow["catname"].ToString();
-			text = dataRow["areaid"].ToString();
-			if (text4 != "0")
+			System.Data.DataRow roomRow = dataSet.Tables[0].Rows[0];
+			string roomName = roomRow["catname"].ToString();
+			areaId = roomRow["areaid"].ToString();
+			if (pcId != "0")
 			{
-				text5 = dataSet.Tables[1].Rows[0]["catname"].ToString();
+				pcName = dataSet.Tables[1].Rows[0]["catname"].ToString();
 			}
-			if (text6 != "0")
+			if (projectorId != "0")
 			{
-				text7 = dataSet.Tables[2].Rows[0]["catname"].ToString();
+				projectorName = dataSet.Tables[2].Rows[0]["catname"].ToString();
 			}
-			if (!global::MOService.isFree(dateTime, dateTime2, "room", text2))
+			if (!global::MOService.isFree(start, end, "room", roomId))
 			{
 				Helper.Result(this, "会议室冲突");
 				return;
 			}
-			if (text4 != "0" && !global::MOService.isFree(dateTime, dateTime2, "pc", text4))
+			if (pcId != "0" && !global::MOService.isFree(start, end, "pc", pcId))
 			{
 				Helper.Result(this, "笔记本冲突");
 				return;
 			}
-			if (text6 != "0" && !global::MOService.isFree(dateTime, dateTime2, "projector", text6))
+			if (projectorId != "0" && !global::MOService.isFree(start, end, "projector", projectorId))
 			{
 				Helper.Result(this, "投影仪冲突");
 				return;
 			}
 			strSQL = " select displayname, Tel, Department, email from users_users where uid=" + this.uid.ToString() + " ; ";
 			dataSet = DBHelper.Instance.ExeDataSet(strSQL);
-			System.Data.DataRow dataRow2 = dataSet.Tables[0].Rows[0];
-			string contactEmail = dataRow2["email"].ToString();
+			System.Data.DataRow userRow = dataSet.Tables[0].Rows[0];
+			string contactEmail = userRow["email"].ToString();
 			this.hf_myemail.Value = contactEmail;
-			string contactName = dataRow2["displayname"].ToString();
-			string department = dataRow2["Department"].ToString();
-			string tel = dataRow2["Tel"].ToString();
-			string text10 = "";
-			string text11 = "";
-			string text12 = "";
-			string text13 = "";
-			string text14 = "";
-			text10 = Helper.GetCheckBoxListValue(this.cb_other1);
-			text11 = Helper.GetWebconfig("alwaysentto");
+			string contactName = userRow["displayname"].ToString();
+			string department = userRow["Department"].ToString();
+			string tel = userRow["Tel"].ToString();
+			string serviceEmails = "";
+			string alwaysSendTo = "";
+			string attendEmails = "";
+			string cc = "";
+			string mailTo = "";
+			serviceEmails = Helper.GetCheckBoxListValue(this.cb_other1);
+			alwaysSendTo = Helper.GetWebconfig("alwaysentto");
 			if (Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				if (text8.Contains(";"))
+				if (attend.Contains(";"))
 				{
-					string[] array = text8.Split(new char[]
-					{
-						';'
-					});
+					string[] attendees = attend.Split(';');
 					strSQL = " select  email from users_users where   username in (";
-					string[] array2 = array;
-					for (int i = 0; i < array2.Length; i++)
+					foreach (string attendee in attendees)
 					{
-						string text15 = array2[i];
-						if (text15 != "")
+						if (attendee != "")
 						{
-							strSQL = strSQL + " '" + text15.Replace("'", "''") + "', ";
+							strSQL = strSQL + " '" + attendee.Replace("'", "''") + "', ";
 						}
 					}
 					strSQL += " '-1' ) ";
-					System.Data.DataSet dataSet2 = DBHelper.Instance.ExeDataSet(strSQL);
-					foreach (System.Data.DataRow dataRow3 in dataSet2.Tables[0].Rows)
+					System.Data.DataSet attendSet = DBHelper.Instance.ExeDataSet(strSQL);
+					foreach (System.Data.DataRow emailRow in attendSet.Tables[0].Rows)
 					{
-						text12 = text12 + ((dataRow3["email"] == null) ? null : dataRow3["email"].ToString()) + ";";
+						attendEmails = attendEmails + emailRow["email"] + ";";
 					}
 				}
 			}
-			text13 = Helper.FormatEmail(contactEmail + ";" + text12 + ";" + this.txt_notice.Text);
+			cc = Helper.FormatEmail(contactEmail + ";" + attendEmails + ";" + this.txt_notice.Text);
 			if (Helper.GetWebconfig("issendmail") == "1")
 			{
-				text14 = text13 + ";" + text11 + ";" + text10;
+				mailTo = cc + ";" + alwaysSendTo + ";" + serviceEmails;
 			}
 			if (Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				text14 = text13;
+				mailTo = cc;
 			}
-			string value = Guid.NewGuid().ToString();
-			object obj = Booklisthelper.InsertBooklist(this.username, this.uid, DateTime.Now, DateTime.Parse(this.txt_start.Text), dateTime, dateTime2, contactName, department, tel, contactEmail, base.Request["total"], this.txt_title.Text, displayName, text2, text5, text4, text7, text6, checkBoxListText, base.Request["meetingtype"], text8, text9, this.txt_notice.Text, this.txt_specialrequire.Text, text13, 1, value, text);
+			string guid = Guid.NewGuid().ToString();
+			object bookId = Booklisthelper.InsertBooklist(this.username, this.uid, DateTime.Now, DateTime.Parse(this.txt_start.Text), start, end, contactName, department, tel, contactEmail, base.Request["total"], this.txt_title.Text, roomName, roomId, pcName, pcId, projectorName, projectorId, checkBoxListText, base.Request["meetingtype"], attend, attendText, this.txt_notice.Text, this.txt_specialrequire.Text, cc, 1, guid, areaId);
 			string body = "";
 			if (Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				body = MailHelper.GetMailContent(int.Parse(obj.ToString()));
+				body = MailHelper.GetMailContent(int.Parse(bookId.ToString()));
 			}
-			if (Helper.IsSendmail && text14 != "")
+			if (Helper.IsSendmail && mailTo != "")
 			{
-				string subject = "[New BookID:" + ((obj == null) ? null : obj.ToString()) + "]" + contactName + "添加了会议室 " + displayName;
-				Helper.Sendmail(text14, subject, body);
+				string subject = "[New BookID:" + bookId + "]" + contactName + "添加了会议室 " + roomName;
+				Helper.Sendmail(mailTo, subject, body);
 			}
 			if (Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				string text16 = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
+				string fromMail = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
 				try
 				{
-					string text17 = this.hf_myemail.Value == "" ? text12 : text12.Replace(this.hf_myemail.Value, "");
-					if (text17.Contains("@"))
+					string attendTo = this.hf_myemail.Value == "" ? attendEmails : attendEmails.Replace(this.hf_myemail.Value, "");
+					if (attendTo.Contains("@"))
 					{
-						MailHelper.SendMeetingRequest(dateTime, dateTime2, displayName, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), text17.Replace(";", ",").Split(new char[]
-						{
-							','
-						}), value, false, contactName, this.hf_myemail.Value, false, 0);
+						MailHelper.SendMeetingRequest(start, end, roomName, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), attendTo.Replace(";", ",").Split(','), guid, false, contactName, this.hf_myemail.Value, false, 0);
 					}
 					if (this.hf_myemail.Value.Contains("@"))
 					{
-						MailHelper.SendMeetingRequest(dateTime, dateTime2, displayName, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), this.hf_myemail.Value.Split(new char[]
-						{
-							','
-						}), value, false, contactName, text16, true, 0);
+						MailHelper.SendMeetingRequest(start, end, roomName, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), this.hf_myemail.Value.Split(','), guid, false, contactName, fromMail, true, 0);
 					}
 				}
 				catch (Exception ex)
 				{
 					base.Response.Write(ex.ToString());
 				}
-				string subject2 = "[New BookID:" + ((obj == null) ? null : obj.ToString()) + "]" + contactName + "添加了会议室 " + displayName;
-				Helper.Sendmail(text10 + ";" + text11, subject2, body);
+				string subject2 = "[New BookID:" + bookId + "]" + contactName + "添加了会议室 " + roomName;
+				Helper.Sendmail(serviceEmails + ";" + alwaysSendTo, subject2, body);
 			}
 			base.Session["c"] = null;
 			Helper.Result(this, "预定成功", "Mybook.aspx");
