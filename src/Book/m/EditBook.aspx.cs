@@ -85,13 +85,11 @@ namespace Book.m
 				this.txt_start.Text = DateTime.Now.ToString("yyyy-MM-dd");
 				Helper.FillTimes(this.ddl_start);
 				Helper.FillTimes(this.ddl_end);
-				DataSet dataSet = Helper.Readxml(VarHelper.Other1Xmlpath);
-				this.cb_other1.DataSource = dataSet;
+				this.cb_other1.DataSource = Helper.Readxml(VarHelper.Other1Xmlpath);
 				this.cb_other1.DataTextField = "name";
 				this.cb_other1.DataValueField = "value";
 				this.cb_other1.DataBind();
-				DataSet dataSet2 = Helper.Readxml(VarHelper.Other2Xmlpath);
-				this.rbl_types.DataSource = dataSet2;
+				this.rbl_types.DataSource = Helper.Readxml(VarHelper.Other2Xmlpath);
 				this.rbl_types.DataTextField = "name";
 				this.rbl_types.DataValueField = "value";
 				this.rbl_types.DataBind();
@@ -105,14 +103,13 @@ namespace Book.m
 					return;
 				}
 				DataRow dataRow = bookInfo.Tables[0].Rows[0];
-				bool flag = int.Parse(dataRow["userid"].ToString()) != this.uid && !RoleHelper.IsAudit;
-				if (flag)
+				if (int.Parse(dataRow["userid"].ToString()) != this.uid && !RoleHelper.IsAudit)
 				{
 					Helper.Result(this, "无权编辑", "default.aspx");
 					return;
 				}
-				string value = dataRow["aid"].ToString();
-				this.ddl_area.Items.FindByValue(value).Selected = true;
+				string areaId = dataRow["aid"].ToString();
+				this.ddl_area.Items.FindByValue(areaId).Selected = true;
 				this.txt_title.Text = dataRow["intro"].ToString();
 				this.num = dataRow["numbers"].ToString();
 				this.txt_start.Text = DateTime.Parse(dataRow["bookdate"].ToString()).ToString("yyyy-MM-dd");
@@ -122,7 +119,7 @@ namespace Book.m
 				this.ddl_end.Items.FindByText(dateTime2.ToString("HH:mm")).Selected = true;
 				try
 				{
-					foreach (KeyValuePair<string, string> keyValuePair in RoomHelper.GetAllRoom("room", value))
+					foreach (KeyValuePair<string, string> keyValuePair in RoomHelper.GetAllRoom("room", areaId))
 					{
 						this.ddl_room.Items.Add(new ListItem(keyValuePair.Key, keyValuePair.Value));
 					}
@@ -134,7 +131,7 @@ namespace Book.m
 				}
 				try
 				{
-					Dictionary<string, string> allRoom = RoomHelper.GetAllRoom("pc", value);
+					Dictionary<string, string> allRoom = RoomHelper.GetAllRoom("pc", areaId);
 					this.ddl_pc.Items.Add(new ListItem("==无需笔记本==", "0"));
 					foreach (KeyValuePair<string, string> keyValuePair2 in allRoom)
 					{
@@ -148,7 +145,7 @@ namespace Book.m
 				}
 				try
 				{
-					Dictionary<string, string> allRoom = RoomHelper.GetAllRoom("projector", value);
+					Dictionary<string, string> allRoom = RoomHelper.GetAllRoom("projector", areaId);
 					this.ddl_projector.Items.Add(new ListItem("==无需投影仪==", "0"));
 					foreach (KeyValuePair<string, string> keyValuePair3 in allRoom)
 					{
@@ -165,8 +162,7 @@ namespace Book.m
 				this.hf_myemail.Value = (this.txt_contactemail.Text = dataRow["ContactEmail"].ToString());
 				this.txt_contacttel.Text = dataRow["ContactTel"].ToString();
 				this._meetingtype = dataRow["others2"].ToString();
-				bool flag2 = dataRow["others2"].ToString().Contains("外");
-				if (flag2)
+				if (dataRow["others2"].ToString().Contains("外"))
 				{
 					this.rbl_types.SelectedIndex = 1;
 				}
@@ -204,106 +200,85 @@ namespace Book.m
 				return;
 			}
 			string checkBoxListText = Helper.GetCheckBoxListText(this.cb_other1);
-			DateTime dateTime = DateTime.Now;
-			DateTime dateTime2 = DateTime.Now;
-			string value = this.ddl_room.SelectedItem.Value;
-			string text = "";
-			string value2 = "0";
-			string value3 = this.ddl_pc.SelectedItem.Value;
-			string text2 = "";
-			string value4 = this.ddl_projector.SelectedItem.Value;
-			string text3 = "";
-			string text4 = base.Request["hf_attend"];
-			string text5 = base.Request["hf_attend_text"];
-			dateTime = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_start.SelectedValue);
-			dateTime2 = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_end.SelectedValue);
-			if (dateTime >= dateTime2)
+			DateTime start = DateTime.Now;
+			DateTime end = DateTime.Now;
+			string roomId = this.ddl_room.SelectedItem.Value;
+			string roomName = "";
+			string areaId = "0";
+			string pcId = this.ddl_pc.SelectedItem.Value;
+			string pcName = "";
+			string projectorId = this.ddl_projector.SelectedItem.Value;
+			string projectorName = "";
+			string attend = base.Request["hf_attend"];
+			string attendText = base.Request["hf_attend_text"];
+			start = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_start.SelectedValue);
+			end = Convert.ToDateTime(this.txt_start.Text + " " + this.ddl_end.SelectedValue);
+			if (start >= end)
 			{
 				Helper.Result(this, "开始时间必须小于结束时间");
 				return;
 			}
-			string strSQL = string.Concat(new string[]
-			{
-				"",
-				" select areaid, catname from book_categories where id=",
-				int.Parse(value).ToString(),
-				" ; ",
-				" select areaid, catname from book_categories where id=",
-				int.Parse(value3).ToString(),
-				" ; ",
-				" select areaid, catname from book_categories where id=",
-				int.Parse(value4).ToString(),
-				" ; "
-			});
+			string strSQL = " select areaid, catname from book_categories where id=" + int.Parse(roomId).ToString() + " ; "
+				+ " select areaid, catname from book_categories where id=" + int.Parse(pcId).ToString() + " ; "
+				+ " select areaid, catname from book_categories where id=" + int.Parse(projectorId).ToString() + " ; ";
 			System.Data.DataSet dataSet = DBHelper.Instance.ExeDataSet(strSQL);
-			System.Data.DataRow dataRow = dataSet.Tables[0].Rows[0];
-			text = dataRow["catname"].ToString();
-			value2 = dataRow["areaid"].ToString();
-			if (value3 != "0")
+			System.Data.DataRow roomRow = dataSet.Tables[0].Rows[0];
+			roomName = roomRow["catname"].ToString();
+			areaId = roomRow["areaid"].ToString();
+			if (pcId != "0")
 			{
-				text2 = dataSet.Tables[1].Rows[0]["catname"].ToString();
+				pcName = dataSet.Tables[1].Rows[0]["catname"].ToString();
 			}
-			if (value4 != "0")
+			if (projectorId != "0")
 			{
-				text3 = dataSet.Tables[2].Rows[0]["catname"].ToString();
+				projectorName = dataSet.Tables[2].Rows[0]["catname"].ToString();
 			}
 			strSQL = " select displayname, Tel, Department, email from users_users where uid=" + this.uid.ToString() + " ; ";
-			System.Data.DataSet dataSet2 = DBHelper.Instance.ExeDataSet(strSQL);
-			System.Data.DataRow dataRow2 = dataSet2.Tables[0].Rows[0];
-			string text6 = dataRow2["email"].ToString();
-			string text7 = dataRow2["displayname"].ToString();
-			string text8 = dataRow2["Department"].ToString();
-			string text9 = dataRow2["Tel"].ToString();
-			string text10 = "";
-			string text11 = "";
-			string text12 = "";
-			string text13 = "";
-			string text14 = "";
-			text10 = Helper.GetCheckBoxListValue(this.cb_other1);
-			text11 = Helper.GetWebconfig("alwaysentto");
-			bool flag4 = Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1";
-			if (flag4)
+			System.Data.DataSet userSet = DBHelper.Instance.ExeDataSet(strSQL);
+			System.Data.DataRow userRow = userSet.Tables[0].Rows[0];
+			string contactEmail = userRow["email"].ToString();
+			string contactName = userRow["displayname"].ToString();
+			string department = userRow["Department"].ToString();
+			string tel = userRow["Tel"].ToString();
+			string serviceEmails = "";
+			string alwaysSendTo = "";
+			string attendEmails = "";
+			string cc = "";
+			string mailTo = "";
+			serviceEmails = Helper.GetCheckBoxListValue(this.cb_other1);
+			alwaysSendTo = Helper.GetWebconfig("alwaysentto");
+			if (Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				bool flag5 = text4.Contains(";");
-				if (flag5)
+				if (attend.Contains(";"))
 				{
-					string[] array = text4.Split(new char[]
-					{
-						';'
-					});
+					string[] attendees = attend.Split(';');
 					strSQL = " select  email from users_users where   username in (";
-					string[] array2 = array;
-					for (int i = 0; i < array2.Length; i++)
+					foreach (string attendee in attendees)
 					{
-						string text15 = array2[i];
-						bool flag6 = text15 != "";
-						if (flag6)
+						if (attendee != "")
 						{
-							strSQL = strSQL + " '" + text15.Replace("'", "''") + "', ";
+							strSQL = strSQL + " '" + attendee.Replace("'", "''") + "', ";
 						}
 					}
 					strSQL += " '-1' ) ";
-					System.Data.DataSet dataSet3 = DBHelper.Instance.ExeDataSet(strSQL);
-					foreach (System.Data.DataRow dataRow3 in dataSet3.Tables[0].Rows)
+					System.Data.DataSet attendSet = DBHelper.Instance.ExeDataSet(strSQL);
+					foreach (System.Data.DataRow emailRow in attendSet.Tables[0].Rows)
 					{
-						text12 = text12 + ((dataRow3["email"] == null) ? null : dataRow3["email"].ToString()) + ";";
+						attendEmails = attendEmails + emailRow["email"] + ";";
 					}
 				}
 			}
-			text13 = Helper.FormatEmail(text6 + ";" + text12 + ";" + this.txt_notice.Text);
-			bool flag7 = Helper.GetWebconfig("issendmail") == "1";
-			if (flag7)
+			cc = Helper.FormatEmail(contactEmail + ";" + attendEmails + ";" + this.txt_notice.Text);
+			if (Helper.GetWebconfig("issendmail") == "1")
 			{
-				text14 = text13 + ";" + text11 + ";" + text10;
+				mailTo = cc + ";" + alwaysSendTo + ";" + serviceEmails;
 			}
-			bool flag8 = Helper.GetWebconfig("issendmeetingrequest") == "1";
-			if (flag8)
+			if (Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				text14 = text13;
+				mailTo = cc;
 			}
-			bool flag9 = this.uid == ownerId;
 			int process;
-			if (flag9)
+			if (this.uid == ownerId)
 			{
 				process = 3;
 			}
@@ -312,51 +287,39 @@ namespace Book.m
 				process = 5;
 			}
 			string strGuid = this.hf_guid.Value;
-			int num = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + this.id.ToString()).ToString()) + 5;
-			Booklisthelper.UpdateBooklist(this.id, this.username, DateTime.Now, DateTime.Parse(this.txt_start.Text), dateTime, dateTime2, text7, text8, text9, text6, base.Request["total"], this.txt_title.Text, text, value, text2, value3, text3, value4, checkBoxListText, base.Request["meetingtype"], text4, text5, this.txt_notice.Text, this.txt_specialrequire.Text, text13, process, value2, num);
-			string s = this.id.ToString();
+			int seq = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + this.id.ToString()).ToString()) + 5;
+			Booklisthelper.UpdateBooklist(this.id, this.username, DateTime.Now, DateTime.Parse(this.txt_start.Text), start, end, contactName, department, tel, contactEmail, base.Request["total"], this.txt_title.Text, roomName, roomId, pcName, pcId, projectorName, projectorId, checkBoxListText, base.Request["meetingtype"], attend, attendText, this.txt_notice.Text, this.txt_specialrequire.Text, cc, process, areaId, seq);
 			string body = "";
-			bool flag10 = Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1";
-			if (flag10)
+			if (Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				body = MailHelper.GetMailContent(int.Parse(s.ToString()));
+				body = MailHelper.GetMailContent(this.id);
 			}
-			bool flag11 = Helper.IsSendmail && text14 != "";
-			if (flag11)
+			if (Helper.IsSendmail && mailTo != "")
 			{
-				string subject = "[Update BookID:" + this.id.ToString() + "]" + text7 + "更新了会议室 " + text;
-				Helper.Sendmail(text14, subject, body);
+				string subject = "[Update BookID:" + this.id.ToString() + "]" + contactName + "更新了会议室 " + roomName;
+				Helper.Sendmail(mailTo, subject, body);
 			}
-			bool flag12 = Helper.GetWebconfig("issendmeetingrequest") == "1";
-			if (flag12)
+			if (Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{
-				string text18 = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
+				string fromMail = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
 				try
 				{
-					string text19 = this.hf_myemail.Value == "" ? text12 : text12.Replace(this.hf_myemail.Value, "");
-					bool flag13 = text19.Contains("@");
-					if (flag13)
+					string attendTo = this.hf_myemail.Value == "" ? attendEmails : attendEmails.Replace(this.hf_myemail.Value, "");
+					if (attendTo.Contains("@"))
 					{
-						MailHelper.SendMeetingRequest(dateTime, dateTime2, text, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), text19.Replace(";", ",").Split(new char[]
-						{
-							','
-						}), strGuid, false, text7, this.hf_myemail.Value, false, num);
+						MailHelper.SendMeetingRequest(start, end, roomName, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), attendTo.Replace(";", ",").Split(','), strGuid, false, contactName, this.hf_myemail.Value, false, seq);
 					}
-					bool flag14 = this.hf_myemail.Value.Contains("@");
-					if (flag14)
+					if (this.hf_myemail.Value.Contains("@"))
 					{
-						MailHelper.SendMeetingRequest(dateTime, dateTime2, text, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), this.hf_myemail.Value.Split(new char[]
-						{
-							','
-						}), strGuid, false, text7, text18, true, num);
+						MailHelper.SendMeetingRequest(start, end, roomName, this.txt_title.Text, this.txt_specialrequire.Text.Replace("\r\n", " "), this.hf_myemail.Value.Split(','), strGuid, false, contactName, fromMail, true, seq);
 					}
 				}
 				catch (Exception ex)
 				{
 					base.Response.Write(ex.ToString());
 				}
-				string subject2 = "[Update BookID:" + this.id.ToString() + "]" + text7 + "更新了会议室 " + text;
-				Helper.Sendmail(text10 + ";" + text11, subject2, body);
+				string subject2 = "[Update BookID:" + this.id.ToString() + "]" + contactName + "更新了会议室 " + roomName;
+				Helper.Sendmail(serviceEmails + ";" + alwaysSendTo, subject2, body);
 			}
 			base.Session["c"] = null;
 			Helper.Result(this, "预定成功", "Mybook.aspx");
