@@ -181,7 +181,7 @@ namespace Book.m
 				mailTo = cc;
 			}
 			string guid = Guid.NewGuid().ToString();
-			object bookId = Booklisthelper.InsertBooklist(this.username, this.uid, DateTime.Now, DateTime.Parse(this.txt_start.Text), start, end, contactName, department, tel, contactEmail, base.Request["total"], this.txt_title.Text, roomName, roomId, pcName, pcId, projectorName, projectorId, checkBoxListText, base.Request["meetingtype"], attend, attendText, this.txt_notice.Text, this.txt_specialrequire.Text, cc, 1, guid, areaId);
+			object bookId = Booklisthelper.InsertBooklist(this.username, this.uid, DateTime.Now, DateTime.Parse(this.txt_start.Text), start, end, contactName, department, tel, contactEmail, base.Request["total"], this.txt_title.Text, roomName, roomId, pcName, pcId, projectorName, projectorId, checkBoxListText, base.Request["meetingtype"], attend, attendText, this.txt_notice.Text, this.txt_specialrequire.Text, cc, (int)BookProcess.Normal, guid, areaId);
 			string body = "";
 			if (Helper.GetWebconfig("issendmail") == "1" || Helper.GetWebconfig("issendmeetingrequest") == "1")
 			{

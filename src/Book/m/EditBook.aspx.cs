@@ -280,11 +280,11 @@ namespace Book.m
 			int process;
 			if (this.uid == ownerId)
 			{
-				process = 3;
+				process = (int)BookProcess.UserUpdate;
 			}
 			else
 			{
-				process = 5;
+				process = (int)BookProcess.AdminUpdate;
 			}
 			string strGuid = this.hf_guid.Value;
 			int seq = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + this.id.ToString()).ToString()) + 5;

@@ -113,7 +113,7 @@ namespace Book.m
            , ""
            , txt_sr.Text
            , ""
-           , 1
+           , (int)BookProcess.Normal
            , Guid.NewGuid().ToString()
            , dr2["areaid"].ToString()
            );

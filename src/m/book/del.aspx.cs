@@ -62,17 +62,17 @@ namespace m.book
                 cc = ViewState["cc"].ToString();
 
             string mydisplayname = UserHelper.GetUserName;
-            int process = 2;
+            int process = (int)BookProcess.UserCancel;
             int seq = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + id.ToString())+"") + 5;
 
             //本人取消 process=2
             if (uid == int.Parse(ViewState["userid"].ToString()))
             {
-                process = 2;
+                process = (int)BookProcess.UserCancel;
             }
             else//别人取消，有管理员权限，process=4
             {
-                process = 4;
+                process = (int)BookProcess.AdminCancel;
             }
 
             Booklisthelper.DeleteBooklist(id,process, mydisplayname);
