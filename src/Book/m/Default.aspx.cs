@@ -28,8 +28,7 @@ namespace Book.m
 			{
 				object count = this.GetCount();
 				string text = (count == null) ? "" : count.ToString();
-				bool flag = text != "0";
-				if (flag)
+				if (text != "0")
 				{
 					this.lt_c2.Text = "   <span class=mui-badge>" + text + "</span>";
 				}
@@ -40,8 +39,7 @@ namespace Book.m
 		{
 			string cmdText = " \r\n  select COUNT(*) from (\r\n          select id  from book_booklist where userid=" + this.uid.ToString() + " and process in (1,3,5) and datediff(day,getdate(), begintime)=0  and endtime>GETDATE()  \r\n   \r\n union \r\n\r\n       select id  from book_booklist where  ';'+attend  like '%;" + (this.username ?? "").Replace("'", "''") + ";%' and process in (1,3,5) and datediff(day,getdate(), begintime)=0 \r\nand endtime>GETDATE() \r\n) C\r\n";
 			object obj = base.Session["c"];
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				obj = int.Parse(DBHelper.Instance.ExeScalar(cmdText).ToString());
 				base.Session["c"] = obj;

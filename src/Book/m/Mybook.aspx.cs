@@ -22,8 +22,7 @@ namespace Book.m
 		protected void Page_Load(object sender, EventArgs e)
 		{
 			this.uid = UserHelper.GetUserId;
-			bool flag = !this.Page.IsPostBack;
-			if (flag)
+			if (!this.Page.IsPostBack)
 			{
 				this.Bind();
 			}
@@ -32,8 +31,7 @@ namespace Book.m
 		public void Bind()
 		{
 			string text = "  select top 200 id, \r\n        begintime, \r\n        endtime, \r\n       roomname , \r\n       numbers, \r\ncontactname,\r\n       intro  from book_booklist where\r\n        userid=" + this.uid.ToString() + " and  process in (1,3,5)   ";
-			bool @checked = this.cb_hiddlepast.Checked;
-			if (@checked)
+			if (this.cb_hiddlepast.Checked)
 			{
 				text += "  and DATEDIFF(day,GETDATE(),begintime)>=0   ";
 			}
@@ -44,8 +42,7 @@ namespace Book.m
 
 		protected void lv_lists_ItemDataBound(object sender, ListViewItemEventArgs e)
 		{
-			bool flag = e.Item.ItemType == ListViewItemType.DataItem;
-			if (flag)
+			if (e.Item.ItemType == ListViewItemType.DataItem)
 			{
 				DataRowView dataRowView = e.Item.DataItem as DataRowView;
 				string text = dataRowView["endtime"].ToString();
@@ -72,16 +69,14 @@ namespace Book.m
 			DateTime dateTime = DateTime.Parse(_endtime.ToString());
 			DateTime dateTime2 = dateTime.AddMinutes(-20.0);
 			DateTime dateTime3 = dateTime.AddMinutes(20.0);
-			bool flag = dateTime2 < this.now && this.now < dateTime3;
-			return flag;
+			return dateTime2 < this.now && this.now < dateTime3;
 		}
 
 		public bool ShowEnd(object _endtime)
 		{
 			string value = _endtime.ToString();
 			DateTime d = DateTime.Parse(value);
-			bool flag = this.now < d;
-			return flag;
+			return this.now < d;
 		}
 	}
 }

@@ -28,8 +28,7 @@ namespace Book.m
 			int count = tb.Rows.Count;
 			foreach (System.Data.DataRow dataRow in tb.Rows)
 			{
-				bool flag = num == count;
-				if (flag)
+				if (num == count)
 				{
 					str = "[\"" + ((dataRow["username"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["username"].ToString())) + "\",\"" + ((dataRow["displayname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["displayname"].ToString())) + "\",\"" + ((dataRow["deptname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["deptname"].ToString())) + "\"]";
 				}

@@ -17,8 +17,7 @@ namespace Book.m
 
 		protected void Page_Load(object sender, EventArgs e)
 		{
-			bool flag = UserHelper.GetUserId <= 0;
-			if (flag)
+			if (UserHelper.GetUserId <= 0)
 			{
 				base.Response.Redirect("login.aspx");
 			}
