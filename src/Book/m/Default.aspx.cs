@@ -27,10 +27,10 @@ namespace Book.m
 			if (!this.Page.IsPostBack)
 			{
 				object count = this.GetCount();
-				string text = (count == null) ? "" : count.ToString();
-				if (text != "0")
+				string countText = (count == null) ? "" : count.ToString();
+				if (countText != "0")
 				{
-					this.lt_c2.Text = "   <span class=mui-badge>" + text + "</span>";
+					this.lt_c2.Text = "   <span class=mui-badge>" + countText + "</span>";
 				}
 			}
 		}

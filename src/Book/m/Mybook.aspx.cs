@@ -30,13 +30,13 @@ namespace Book.m
 
 		public void Bind()
 		{
-			string text = "  select top 200 id, \r\n        begintime, \r\n        endtime, \r\n       roomname , \r\n       numbers, \r\ncontactname,\r\n       intro  from book_booklist where\r\n        userid=" + this.uid.ToString() + " and  process in (1,3,5)   ";
+			string sql = "  select top 200 id, \r\n        begintime, \r\n        endtime, \r\n       roomname , \r\n       numbers, \r\ncontactname,\r\n       intro  from book_booklist where\r\n        userid=" + this.uid.ToString() + " and  process in (1,3,5)   ";
 			if (this.cb_hiddlepast.Checked)
 			{
-				text += "  and DATEDIFF(day,GETDATE(),begintime)>=0   ";
+				sql += "  and DATEDIFF(day,GETDATE(),begintime)>=0   ";
 			}
-			text += " order by id desc";
-			this.lv_lists.DataSource = DBHelper.Instance.ExeDataSet(text);
+			sql += " order by id desc";
+			this.lv_lists.DataSource = DBHelper.Instance.ExeDataSet(sql);
 			this.lv_lists.DataBind();
 		}
 
@@ -45,11 +45,11 @@ namespace Book.m
 			if (e.Item.ItemType == ListViewItemType.DataItem)
 			{
 				DataRowView dataRowView = e.Item.DataItem as DataRowView;
-				string text = dataRowView["endtime"].ToString();
+				string endTime = dataRowView["endtime"].ToString();
 				PlaceHolder placeHolder = e.Item.FindControl("ph_yanchang") as PlaceHolder;
 				PlaceHolder placeHolder2 = e.Item.FindControl("ph_end") as PlaceHolder;
-				placeHolder.Visible = this.ShowYanChang(text);
-				placeHolder2.Visible = this.ShowEnd(text);
+				placeHolder.Visible = this.ShowYanChang(endTime);
+				placeHolder2.Visible = this.ShowEnd(endTime);
 			}
 		}
 
