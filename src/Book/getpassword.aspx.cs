@@ -50,18 +50,18 @@ namespace Book
                 string _display = sdr["displayname"].ToString();
                 string _username = sdr["username"].ToString();
                 sdr.Close();
-                string str5 = Helper.GetRand(6);
+                string code = Helper.GetRand(6);
                 string appPath = AppHelper.GetAppPath();
-                string str6 = "";
+                string link = "";
                 if (appPath == "/")
                 {
                     if (context.Request.Url.Port == 80)
                     {
-                        str6 = httphead + context.Request.Url.Host + "/chagepwd.aspx?uid=" + _uid + "&code=" + str5;
+                        link = httphead + context.Request.Url.Host + "/chagepwd.aspx?uid=" + _uid + "&code=" + code;
                     }
                     else
                     {
-                        str6 = string.Concat(new object[] { httphead, context.Request.Url.Host, ":", context.Request.Url.Port, "/chagepwd.aspx?uid=", _uid, "&code=", str5 });
+                        link = httphead + context.Request.Url.Host + ":" + context.Request.Url.Port + "/chagepwd.aspx?uid=" + _uid + "&code=" + code;
                     }
                 }
                 else
@@ -72,18 +72,18 @@ namespace Book
                     }
                     if (context.Request.Url.Port == 80)
                     {
-                        str6 = httphead + context.Request.Url.Host + appPath + "chagepwd.aspx?uid=" + _uid + "&code=" + str5;
+                        link = httphead + context.Request.Url.Host + appPath + "chagepwd.aspx?uid=" + _uid + "&code=" + code;
                     }
                     else
                     {
-                        str6 = string.Concat(new object[] { httphead, context.Request.Url.Host, ":", context.Request.Url.Port, appPath, "chagepwd.aspx?uid=", _uid, "&code=", str5 });
+                        link = httphead + context.Request.Url.Host + ":" + context.Request.Url.Port + appPath + "chagepwd.aspx?uid=" + _uid + "&code=" + code;
                     }
                 }
-                string str7 = "Dear " + _display + ":<br> 您已经要求取回密码，24小时内有效，您的用户名是" + _username + ", 请单击  <a target=_blank href=" + str6 + " >" + str6 + "</a> 更改密码，如果此邮件不是您所申请，可以忽略";
-                DBHelper.Instance.ExeNonquery(" delete from users_getpwd where  datediff(d,getdate(),createdate)<-1 ;  insert into users_getpwd(uid,display) values(" + _uid + "," + str5 + " )");
+                string body = "Dear " + _display + ":<br> 您已经要求取回密码，24小时内有效，您的用户名是" + _username + ", 请单击  <a target=_blank href=" + link + " >" + link + "</a> 更改密码，如果此邮件不是您所申请，可以忽略";
+                DBHelper.Instance.ExeNonquery(" delete from users_getpwd where  datediff(d,getdate(),createdate)<-1 ;  insert into users_getpwd(uid,display) values(" + _uid + "," + code + " )");
                 try
                 {
-                    Helper.Sendmail(email, "取回密码", str7);
+                    Helper.Sendmail(email, "取回密码", body);
                     return true;
                 }
                 catch
