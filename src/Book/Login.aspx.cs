@@ -28,7 +28,7 @@ namespace Book
     }
     else
     {
-        int n = UsersHelper.LoginAd(this.txt_username.Text);
+        int uid = UsersHelper.LoginAd(this.txt_username.Text);
         if (base.Request.QueryString["t"] == "quicklogin")
         {
             string js = "<script language=javascript>parent.location.href='default.aspx'; var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
@@ -36,7 +36,7 @@ namespace Book
         }
         else
         {
-            base.Response.Redirect(FormsAuthentication.GetRedirectUrl(n.ToString(), true));
+            base.Response.Redirect(FormsAuthentication.GetRedirectUrl(uid.ToString(), true));
         }
     }
             }
@@ -48,8 +48,8 @@ namespace Book
 
         public void LoginForm()
         {
-            int num = UsersHelper.Login(this.txt_username.Text, this.txt_pwd.Text);
-            if (num > 0)
+            int uid = UsersHelper.Login(this.txt_username.Text, this.txt_pwd.Text);
+            if (uid > 0)
             {
                 if (base.Request.QueryString["t"] == "quicklogin")
                 {
@@ -58,7 +58,7 @@ namespace Book
                 }
                 else
                 {
-                    base.Response.Redirect(FormsAuthentication.GetRedirectUrl(num.ToString(), true));
+                    base.Response.Redirect(FormsAuthentication.GetRedirectUrl(uid.ToString(), true));
                 }
             }
             else
