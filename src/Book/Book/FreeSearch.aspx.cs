@@ -177,11 +177,11 @@ namespace Book.Book
         public void BindRoom()
         {
             int areid = 0;
-            DropDownList dt = area1.FindControl("ddl_area") as DropDownList;
+            DropDownList ddl = area1.FindControl("ddl_area") as DropDownList;
 
-            if (dt.SelectedItem != null)
+            if (ddl.SelectedItem != null)
             {
-                areid = int.Parse(dt.SelectedItem.Value);
+                areid = int.Parse(ddl.SelectedItem.Value);
             }
 
             if (areid <= 0)
@@ -214,14 +214,14 @@ namespace Book.Book
 
         public void Bind()
         {
-            string str1 = this.cb_hasprojector.Checked ? "1" : "0";
-            string str2 = this.cb_haspc.Checked ? "1" : "0";
-            string str3 = cb_hastc.Checked ? "1" : "0";
-            string str4 = cb_hasvtc.Checked ? "1" : "0";
-            string str5 = txt_num.Text;
+            string hasProjector = this.cb_hasprojector.Checked ? "1" : "0";
+            string hasPc = this.cb_haspc.Checked ? "1" : "0";
+            string hasTc = cb_hastc.Checked ? "1" : "0";
+            string hasVtc = cb_hasvtc.Checked ? "1" : "0";
+            string numText = txt_num.Text;
             string strn8 = "";
-            string str6 = this.cb_prev1.Checked ? "1" : "0";
-            string str7 = this.cb_prev2.Checked ? "1" : "0";
+            string hasPrev1 = this.cb_prev1.Checked ? "1" : "0";
+            string hasPrev2 = this.cb_prev2.Checked ? "1" : "0";
 
 
 
@@ -235,7 +235,7 @@ namespace Book.Book
                 return;
             }
 
-            string strn6 = "";
+            string roomIds = "";
 
             if (cbl_place.SelectedItem != null)
             {
@@ -243,12 +243,12 @@ namespace Book.Book
                 {
                     if (li.Selected == true)
                     {
-                        strn6 += li.Value + ",";
+                        roomIds += li.Value + ",";
                     }
                 }
-                if (strn6.EndsWith(","))
+                if (roomIds.EndsWith(","))
                 {
-                    strn6 = strn6.Substring(0, strn6.Length - 1);
+                    roomIds = roomIds.Substring(0, roomIds.Length - 1);
                 }
             }
             else
@@ -257,99 +257,99 @@ namespace Book.Book
                 {
                     if (li.Enabled == true)
                     {
-                        strn6 += li.Value+ ",";
+                        roomIds += li.Value+ ",";
                     }
                 }
-                if (strn6.EndsWith(","))
+                if (roomIds.EndsWith(","))
                 {
-                    strn6 = strn6.Substring(0, strn6.Length - 1);
+                    roomIds = roomIds.Substring(0, roomIds.Length - 1);
                 }
             }
             string strwhere =@" select * from book_categories  where cattype='room' and 1=1 ";
 
-            if (str1 == "1")
+            if (hasProjector == "1")
             {
                 strwhere = strwhere + @"  and hasprojector=1 ";
             }
-            if (str2 == "1")
+            if (hasPc == "1")
             {
                 strwhere = strwhere + @"  and haspc=1 ";
             }
-            if (str3 == "1")
+            if (hasTc == "1")
             {
                 strwhere = strwhere + @"  and hastc=1 ";
             }
-            if (str4 == "1")
+            if (hasVtc == "1")
             {
                 strwhere = strwhere + @"  and hasvtc=1 ";
             }
 
-            if (str6=="1")
+            if (hasPrev1=="1")
             {
                 strwhere = strwhere + @"  and prev1=1 ";
             }
-            if (str7 == "1")
+            if (hasPrev2 == "1")
             {
                 strwhere = strwhere + @"  and prev2=1 ";
             }
-            if (str5 != "")
+            if (numText != "")
             {
                 decimal num;
-                if (decimal.TryParse(str5, out num))
+                if (decimal.TryParse(numText, out num))
                 {
                     strwhere = strwhere + " and num>=" + num.ToString(CultureInfo.InvariantCulture) + " ";
                 }
             }
-            if (string.IsNullOrEmpty(strn6))
+            if (string.IsNullOrEmpty(roomIds))
             {
                 strwhere=strwhere+ " ";
             }
             else
             {
-                strwhere = strwhere + " and id in (" + strn6 + ") ";
+                strwhere = strwhere + " and id in (" + roomIds + ") ";
             }
             #endregion
             MOService ser = new MOService();
-            string dd = "";
+            string countSql = "";
             DataSet ds = DBHelper.Instance.ExeDataSet(strwhere);
             int tablecount = ds.Tables[0].Rows.Count;
             foreach (DataRow dr in ds.Tables[0].Rows)
             {
-                dd = dd + " select count(*) from book_booklist where roomid=" + dr["id"].ToString() + @"   and process<>2 and process<>4 and  (NOT (([endtime] <= '" + begintime.ToString() + "') OR ([begintime] >= '" + endtime.ToString() + "')))";
+                countSql = countSql + " select count(*) from book_booklist where roomid=" + dr["id"].ToString() + @"   and process<>2 and process<>4 and  (NOT (([endtime] <= '" + begintime.ToString() + "') OR ([begintime] >= '" + endtime.ToString() + "')))";
             }
             DataSet ds1 = new DataSet();
 
 
-            if (dd != "")
+            if (countSql != "")
             {
-                ds1 = DBHelper.Instance.ExeDataSet(dd);
+                ds1 = DBHelper.Instance.ExeDataSet(countSql);
 
             }
             ArrayList arr = new ArrayList();
             for (int i = 0; i < tablecount; i++)
             {
                 DataRow drm = ds.Tables[0].Rows[i];
-                string strn5_2 = " ";
+                string roomProps = " ";
                 if (drm["hasprojector"].ToString() == "1")
                 {
-                    strn5_2 = strn5_2 + projectorhead + ",";
+                    roomProps = roomProps + projectorhead + ",";
                 }
                 if (drm["haspc"].ToString() == "1")
                 {
-                    strn5_2 = strn5_2 + pchead + ",";
+                    roomProps = roomProps + pchead + ",";
                 }
                 if (drm["hastc"].ToString() == "1")
                 {
-                    strn5_2 = strn5_2 + tchead + ",";
+                    roomProps = roomProps + tchead + ",";
                 }
                 if (drm["hasvtc"].ToString() == "1")
                 {
-                    strn5_2 = strn5_2 + vtchead + ",";
+                    roomProps = roomProps + vtchead + ",";
                 }
-                strn5_2 = strn5_2 + numhead + drm["num"];
+                roomProps = roomProps + numhead + drm["num"];
                 RoomInfo room = new RoomInfo();
                 room.roomid = drm["id"].ToString();
-                room.roomname = drm["catname"].ToString() + strn5_2;
+                room.roomname = drm["catname"].ToString() + roomProps;
                 if (BookHelper.isRec)
                 {
                     if (isFree(int.Parse(drm["id"].ToString()), begintime, endtime))
