@@ -30,11 +30,11 @@ namespace Book.Book
         public void GetRoom()
         {
             int areid = 0;
-            DropDownList dt = area1.FindControl("ddl_area") as DropDownList;
+            DropDownList ddl = area1.FindControl("ddl_area") as DropDownList;
 
-            if (dt.SelectedItem != null)
+            if (ddl.SelectedItem != null)
             {
-                areid = int.Parse(dt.SelectedItem.Value);
+                areid = int.Parse(ddl.SelectedItem.Value);
             }
             if (areid > 0)
             {
@@ -49,11 +49,11 @@ namespace Book.Book
         public string getDataSource()
         {
             int areid = 0;
-            DropDownList dt = area1.FindControl("ddl_area") as DropDownList;
+            DropDownList ddl = area1.FindControl("ddl_area") as DropDownList;
 
-            if (dt.SelectedItem != null)
+            if (ddl.SelectedItem != null)
             {
-                areid = int.Parse(dt.SelectedItem.Value);
+                areid = int.Parse(ddl.SelectedItem.Value);
             }
           
             string strwhere = @"

@@ -35,10 +35,10 @@ namespace Book.Book
         public void Bind()
         {
             int aid = 0;
-            DropDownList  d  = area1.FindControl("ddl_area") as DropDownList;
-            if (d.SelectedItem != null)
+            DropDownList  ddl  = area1.FindControl("ddl_area") as DropDownList;
+            if (ddl.SelectedItem != null)
             {
-                aid = int.Parse(d.SelectedItem.Value);
+                aid = int.Parse(ddl.SelectedItem.Value);
             }
             string sql = " select catname,num,id from book_categories where cattype='room' and areaid=" + aid + "  order by orderid asc ";
             roomlist.DataSource = DBHelper.Instance.ExeDataSet(sql);
