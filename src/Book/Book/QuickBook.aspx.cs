@@ -98,7 +98,7 @@ namespace Book.Book
             }
             //检查参数
             string _dept="";
-            string _position="";
+            string _tel="";
             string _contactname = "";
             string _contactemail = "";
 
@@ -113,7 +113,7 @@ namespace Book.Book
                 DataRow dr = dtOne.Rows[0];
 
                 _dept = dr["department"].ToString();
-               _position= dr["tel"].ToString();
+               _tel= dr["tel"].ToString();
                 _contactname = dr["displayname"].ToString();
                 _contactemail = dr["email"].ToString();
             }
@@ -135,7 +135,7 @@ namespace Book.Book
                                       new SqlParameter("@userid", _uid),
                                       new SqlParameter("@contactname", _contactname),
                                       new SqlParameter("@contactdept", _dept),
-                                      new SqlParameter("@contacttel", _position),
+                                      new SqlParameter("@contacttel", _tel),
                                       new SqlParameter("@contactemail", _contactemail),
                                       new SqlParameter("@aid", _aid),
 

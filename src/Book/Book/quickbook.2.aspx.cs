@@ -57,7 +57,7 @@ namespace Book.Book
                 dr.Read();
                 if (dr.HasRows)
                 {
-                    lbl_roomname.Text = dr["catname"].ToString(); ;
+                    lbl_roomname.Text = dr["catname"].ToString();
                     string allowroles = dr["allowroles"].ToString();
                     if (!allowroles.ToLower().Contains("all roles") && !UserHelper.IsInAnyRoles(allowroles))
                     {
@@ -89,14 +89,13 @@ namespace Book.Book
             DateTime Start = System.Convert.ToDateTime(TextBoxStart.Text);
             DateTime End = System.Convert.ToDateTime(TextBoxEnd.Text);
 
-            int d = 0;
-            d = BookHelper.GetMaxDay(); 
+            int maxDay = BookHelper.GetMaxDay();
 
-            if (d > 0)
+            if (maxDay > 0)
             {
-                if (DateTime.Now.AddDays(d) < Start)
+                if (DateTime.Now.AddDays(maxDay) < Start)
                 {
-                    BookHelper.Close(this,"您仅能预定未来" + d + "天里的会议"); 
+                    BookHelper.Close(this,"您仅能预定未来" + maxDay + "天里的会议"); 
 
                     return;
                 }
@@ -116,19 +115,19 @@ namespace Book.Book
                 Helper.Result(this, "会议室冲突");
                 return;
             }
-            string d1 = ""; 
-            string d2 = "";
-            string d3 = "";
-            string d4 ="";
+            string dept = ""; 
+            string contactName = "";
+            string email = "";
+            string tel ="";
               
             string guid = System.Guid.NewGuid().ToString();
             DataTable userdt = UsersHelper.GetUserInfoById(UserHelper.GetUserId);
             if (userdt.Rows.Count > 0)
             {
-                d1 = userdt.Rows[0]["department"].ToString();
-                d4 = userdt.Rows[0]["tel"].ToString();
-                d2 = userdt.Rows[0]["displayname"].ToString();
-                d3 = userdt.Rows[0]["email"].ToString();
+                dept = userdt.Rows[0]["department"].ToString();
+                tel = userdt.Rows[0]["tel"].ToString();
+                contactName = userdt.Rows[0]["displayname"].ToString();
+                email = userdt.Rows[0]["email"].ToString();
                   
             }
 
@@ -148,10 +147,10 @@ namespace Book.Book
                 new SqlParameter("@roomname", roomname), 
                 new SqlParameter("@username", _username), 
                 new SqlParameter("@userid", _uid), 
-                new SqlParameter("@contactname",d2), 
-                new SqlParameter("@contactdept", d1), 
-                new SqlParameter("@contacttel", d4), 
-                new SqlParameter("@contactemail", d3), 
+                new SqlParameter("@contactname",contactName), 
+                new SqlParameter("@contactdept", dept), 
+                new SqlParameter("@contacttel", tel), 
+                new SqlParameter("@contactemail", email), 
                 new SqlParameter("@aid",aid), 
             };
 
