@@ -37,24 +37,24 @@ namespace Book.Report
         #endregion
         protected void Page_Load(object sender, EventArgs e)
         {
-            DateTime dt1 = DateTime.Now;
-            DateTime dt2 = dt1.AddDays(-1);
-            DateTime dt3 = dt1.AddDays(1);
-            DateTime dt4 = dt1.AddDays(2);
-            DateTime dt5 = dt1.AddDays(3);
+            DateTime today = DateTime.Now;
+            DateTime yesterday = today.AddDays(-1);
+            DateTime tomorrow = today.AddDays(1);
+            DateTime today2 = today.AddDays(2);
+            DateTime today3 = today.AddDays(3);
 
-            lbl_yestoday.Text = dt2.ToString("M/d") + "," + BookHelper.Week(dt2);
-            lbl_today.Text = dt1.ToString("M/d") + "," + BookHelper.Week(dt1);
-            lbl_tomorroy.Text = dt3.ToString("M/d") + "," + BookHelper.Week(dt3);
-            lbl_today2.Text = dt4.ToString("M/d") + "," + BookHelper.Week(dt4);
-            lbl_today3.Text = dt5.ToString("M/d") + "," + BookHelper.Week(dt5);
+            lbl_yestoday.Text = yesterday.ToString("M/d") + "," + BookHelper.Week(yesterday);
+            lbl_today.Text = today.ToString("M/d") + "," + BookHelper.Week(today);
+            lbl_tomorroy.Text = tomorrow.ToString("M/d") + "," + BookHelper.Week(tomorrow);
+            lbl_today2.Text = today2.ToString("M/d") + "," + BookHelper.Week(today2);
+            lbl_today3.Text = today3.ToString("M/d") + "," + BookHelper.Week(today3);
 
             string sql = "";
-            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + dt2 + "')=0   ";
-            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + dt1 + "')=0   ";
-            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + dt3 + "')=0   ";
-            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + dt4 + "')=0   ";
-            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + dt5 + "')=0   ";
+            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + yesterday + "')=0   ";
+            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + today + "')=0   ";
+            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + tomorrow + "')=0   ";
+            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + today2 + "')=0   ";
+            sql += " select count(*) from book_booklist where process<>2 and process<>4 and DateDiff(d,begintime,'" + today3 + "')=0   ";
             DataSet ds = DBHelper.Instance.ExeDataSet(sql);
             hl_yestoday.Text = ds.Tables[0].Rows[0][0].ToString();
             hl_today.Text = ds.Tables[1].Rows[0][0].ToString();
@@ -62,17 +62,17 @@ namespace Book.Report
             hl_today2.Text = ds.Tables[3].Rows[0][0].ToString();
             hl_today3.Text = ds.Tables[4].Rows[0][0].ToString();
 
-            hl_yestoday.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt2.ToString("yyyy-MM-dd"));
-            hl_today.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt1.ToString("yyyy-MM-dd"));
-            hl_tomorroy.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt3.ToString("yyyy-MM-dd"));
-            hl_today2.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt4.ToString("yyyy-MM-dd"));
-            hl_today3.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(dt5.ToString("yyyy-MM-dd"));
+            hl_yestoday.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(yesterday.ToString("yyyy-MM-dd"));
+            hl_today.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(today.ToString("yyyy-MM-dd"));
+            hl_tomorroy.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(tomorrow.ToString("yyyy-MM-dd"));
+            hl_today2.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(today2.ToString("yyyy-MM-dd"));
+            hl_today3.NavigateUrl = "default.2.aspx?dt=" + Server.UrlEncode(today3.ToString("yyyy-MM-dd"));
 
-            hl_yestoday.Attributes.Add("data", dt2.ToString("yyyy-MM-dd"));
-            hl_today.Attributes.Add("data", dt1.ToString("yyyy-MM-dd"));
-            hl_tomorroy.Attributes.Add("data", dt3.ToString("yyyy-MM-dd"));
-            hl_today2.Attributes.Add("data", dt4.ToString("yyyy-MM-dd"));
-            hl_today3.Attributes.Add("data", dt5.ToString("yyyy-MM-dd"));
+            hl_yestoday.Attributes.Add("data", yesterday.ToString("yyyy-MM-dd"));
+            hl_today.Attributes.Add("data", today.ToString("yyyy-MM-dd"));
+            hl_tomorroy.Attributes.Add("data", tomorrow.ToString("yyyy-MM-dd"));
+            hl_today2.Attributes.Add("data", today2.ToString("yyyy-MM-dd"));
+            hl_today3.Attributes.Add("data", today3.ToString("yyyy-MM-dd"));
 
             _dt = DateTime.Now.ToString("yyyy-MM-dd");
             if (!string.IsNullOrEmpty(Request.QueryString["dt"]))
