@@ -80,7 +80,7 @@ namespace Book.Report.ajax
                         int count = ds.Tables[0].Rows.Count;
                         for (int i = 0; i < 9; i++)
                         {
-                            __item item = new __item();
+                            ChartItem item = new ChartItem();
                             item.name = ds.Tables[0].Rows[i]["name"].ToString();
                             item.value = int.Parse(ds.Tables[0].Rows[i]["value"].ToString());
                             al1.Add(item);
@@ -89,18 +89,18 @@ namespace Book.Report.ajax
 
 
                         //构建第10个，"其它"
-                        __item item1 = new __item();
-                        item1.name = "其它";
+                        ChartItem other = new ChartItem();
+                        other.name = "其它";
 
                         int sum = 0;
                         for (int i = 9; i < count; i++)
                         {
                             sum += int.Parse(ds.Tables[0].Rows[i]["value"].ToString());
                         }
-                        item1.value = sum;
+                        other.value = sum;
 
                         //加入第10个，其它的
-                        al1.Add(item1);
+                        al1.Add(other);
 
 
 
@@ -155,7 +155,7 @@ namespace Book.Report.ajax
                         int count = ds.Tables[0].Rows.Count;
                         for (int i = 0; i < 9; i++)
                         {
-                            __item item = new __item();
+                            ChartItem item = new ChartItem();
                             item.name = ds.Tables[0].Rows[i]["name"].ToString();
                             item.value = int.Parse(ds.Tables[0].Rows[i]["value"].ToString());
                             al2.Add(item);
@@ -164,18 +164,18 @@ namespace Book.Report.ajax
 
 
                         //构建第10个，"其它"
-                        __item item1 = new __item();
-                        item1.name = "其它";
+                        ChartItem other = new ChartItem();
+                        other.name = "其它";
 
                         int sum = 0;
                         for (int i = 9; i < count; i++)
                         {
                             sum += int.Parse(ds.Tables[0].Rows[i]["value"].ToString());
                         }
-                        item1.value = sum;
+                        other.value = sum;
 
                         //加入第10个，其它的
-                        al2.Add(item1);
+                        al2.Add(other);
 
 
 
@@ -252,7 +252,7 @@ namespace Book.Report.ajax
     }
 
     //为了输出到json中，需要定义一个类
-    public class __item
+    public class ChartItem
     { 
         public string name;
         public int value;
