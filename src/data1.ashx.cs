@@ -8,7 +8,7 @@ using System.Collections.Generic;
 using System.Runtime.Serialization.Json;
 using Book.BLL;
 
-public  class c<T0, T1, T2, T3,T4>
+public  class CalendarItem<T0, T1, T2, T3,T4>
 {
    
     public T0 id { get; set; }
@@ -23,7 +23,7 @@ public  class c<T0, T1, T2, T3,T4>
 
 
 
-    public c(T0 id, T1 title, T2 day1, T3 starttime, T4 endtime)
+    public CalendarItem(T0 id, T1 title, T2 day1, T3 starttime, T4 endtime)
     {
         this.id = id;
         this.title = title;
@@ -55,8 +55,7 @@ public class api_data1: System.Web.UI.Page
             string starttime = DateTime.Parse(row["begintime"].ToString()).ToString("yyyy-MM-dd HH:mm:ss");
             string endtime = DateTime.Parse(row["endtime"].ToString()).ToString("yyyy-MM-dd HH:mm:ss");
 
-            object dy = new c<string, string, string,  string, string>(id, title, day1, starttime, endtime);
-            list.Add(dy);
+            list.Add(new CalendarItem<string, string, string,  string, string>(id, title, day1, starttime, endtime));
 
         }
 

@@ -36,8 +36,7 @@ public class api_data2 : System.Web.UI.Page
             string starttime = DateTime.Parse(row["begintime"].ToString()).ToString("HH:mm:ss");
             string endtime = DateTime.Parse(row["endtime"].ToString()).ToString("HH:mm:ss");
 
-            object dy = new c<string, string, string, string, string>(id, title, day1, starttime, endtime);
-            list.Add(dy);
+            list.Add(new CalendarItem<string, string, string, string, string>(id, title, day1, starttime, endtime));
 
         }
 
