@@ -233,7 +233,7 @@ namespace Book.Book
 
 
 
-            string process = "1";
+            int process = (int)BookProcess.Normal;
 
 
             string notice = txt_notice.Text;
@@ -298,7 +298,7 @@ namespace Book.Book
             }
 
             #region 添加会议室，将返回最新的ID
-            object returnid = BLL.Booklisthelper.InsertBooklist(displayName, Convert.ToInt32(uid), DateTime.Now, DateTime.Parse(txt_startdate.Text), dtstart, dtend, txt_contactname.Text, txt_contactdept.Text, txt_contacttel.Text, txt_contactemail.Text, numbers, txt_intro.Text, roomname, roomid, pcname, pcid, projectorname, projectorid, otherocr, other2ocr, attendlistvalue, attendlisttext, notice, specialrequire, attendmailto4mail, Convert.ToInt32(process), guid, aidstrlist);
+            object returnid = BLL.Booklisthelper.InsertBooklist(displayName, uid, DateTime.Now, DateTime.Parse(txt_startdate.Text), dtstart, dtend, txt_contactname.Text, txt_contactdept.Text, txt_contacttel.Text, txt_contactemail.Text, numbers, txt_intro.Text, roomname, roomid, pcname, pcid, projectorname, projectorid, otherocr, other2ocr, attendlistvalue, attendlisttext, notice, specialrequire, attendmailto4mail, process, guid, aidstrlist);
             if (!string.IsNullOrEmpty(Request["rec"]))
             {
                 //重复规则（AddBookOccur）里的$$是新预定的ID

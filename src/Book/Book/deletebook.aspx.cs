@@ -64,16 +64,16 @@ namespace Book.Book
 
             string displayname = username;
 
-            int process = 2;
+            int process = (int)BookProcess.UserCancel;
 
             int seq = Convert.ToInt32(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + id.ToString())) + 5;
             if (uid == int.Parse(ViewState["userid"].ToString()))
             {
-                process = 2;
+                process = (int)BookProcess.UserCancel;
             }
             else
             {
-                process = 4;
+                process = (int)BookProcess.AdminCancel;
             }
 
             Booklisthelper.DeleteBooklist(id, process, displayname);//删除

@@ -137,16 +137,16 @@ namespace Book.Book
             int seq = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + id.ToString()).ToString()) + 5;
             string numbers = "1";
             //编辑预定后需要重新审批
-            int process = 1;
+            int process = (int)BookProcess.Normal;
             string displayname = this.displayname;
             if (userid == int.Parse(ViewState["userid"].ToString()))
             {
-                process = 3;
+                process = (int)BookProcess.UserUpdate;
                 displayname = this.displayname;
             }
             else
             {
-                process = 5;
+                process = (int)BookProcess.AdminUpdate;
                 displayname = this.displayname;
             }
             //时间冲突判断
