@@ -48,8 +48,8 @@ public partial class Calendar_RecurrentEventEdit : System.Web.UI.Page
                 eventid = Request.QueryString["id"];
             int eventidValue;
             int.TryParse(eventid, out eventidValue);
-            string dd = DBHelper.Instance.ExeScalar("select userid from book_booklist where id=" + eventidValue.ToString())?.ToString() ?? "";
-            if (dd != UserHelper.GetUserId.ToString() && !UserHelper.IsInAnyRoles(BookConst.AutidRole))
+            string owner = DBHelper.Instance.ExeScalar("select userid from book_booklist where id=" + eventidValue.ToString())?.ToString() ?? "";
+            if (owner != UserHelper.GetUserId.ToString() && !UserHelper.IsInAnyRoles(BookConst.AutidRole))
             {
                 ButtonSave.Enabled = false;
                 ButtonDel.Enabled = false;
@@ -160,11 +160,11 @@ public partial class Calendar_RecurrentEventEdit : System.Web.UI.Page
             
             case EventMode.Master:
                 ButtonDel.Visible = true;
-                RecurrenceRule _rule2 = RecurrenceRule.FromJson( masterId.ToString(),starttime, Recurrence.Value);
+                RecurrenceRule rule = RecurrenceRule.FromJson( masterId.ToString(),starttime, Recurrence.Value);
                 master.name = TextBoxName.Text;
                 master.eventstart = Convert.ToDateTime(TextBoxStart.Text);
                 master.eventend = Convert.ToDateTime(TextBoxEnd.Text);
-                master.recurrence = _rule2.Encode();
+                master.recurrence = rule.Encode();
                 string txt = Request["tip"];
                 sql = " update book_booklist  set txt=@txt, begintime=@begintime, endtime=@endtime,intro=@intro,rec=@rec  where id=" + masterId.ToString();
                 var p3 = new System.Data.SqlClient.SqlParameter[]
@@ -244,7 +244,7 @@ values(@username,getdate(),@begintime, @endtime, @intro,@rec,@uid,@roomid,1, @ma
                 modified.eventend = Convert.ToDateTime(TextBoxEnd.Text);
 
                  modified.recurrence=  RecurrenceRule.FromJson(targetId.ToString(),  modified.eventstart,Recurrence.Value).Encode();
-                string ttp = Request["tip"];
+                string tip = Request["tip"];
                 sql = " update book_booklist  set begintime=@begintime, endtime=@endtime, txt=@txt, intro=@intro, rec=@rec  where id=" + targetId.ToString();
                 var p2 = new System.Data.SqlClient.SqlParameter[]
                 {
@@ -252,7 +252,7 @@ values(@username,getdate(),@begintime, @endtime, @intro,@rec,@uid,@roomid,1, @ma
                     new System.Data.SqlClient.SqlParameter("@begintime", modified.eventstart),
                      new System.Data.SqlClient.SqlParameter("@endtime",modified.eventend),
                      new System.Data.SqlClient.SqlParameter("@rec", modified.recurrence==null?"": modified.recurrence),
-                     new System.Data.SqlClient.SqlParameter("@txt", ttp)
+                     new System.Data.SqlClient.SqlParameter("@txt", tip)
                     
 
                 };

@@ -328,7 +328,7 @@ namespace Book.Book
             string result = "申请成功";
             if (Helper.GetWebconfig("issendmeetingrequest") == "1")
             {
-                string tmid = ((object)Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail")).ToString();
+                string admin = ((object)Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail")).ToString();
                 try
                 {
                     string attendtos = hf_myemail.Value == "" ? attendmailto4ics : attendmailto4ics.Replace(hf_myemail.Value, "");
@@ -339,7 +339,7 @@ namespace Book.Book
 
                     if (hf_myemail.Value.Contains("@"))
                     {
-                        MailHelper.SendMeetingRequest(dtstart, dtend, roomname, txt_intro.Text, txt_specialrequire.Text.Replace("\r\n", " "), hf_myemail.Value.Split(','), guid, false, displayName, tmid, true, 0);//组织者
+                        MailHelper.SendMeetingRequest(dtstart, dtend, roomname, txt_intro.Text, txt_specialrequire.Text.Replace("\r\n", " "), hf_myemail.Value.Split(','), guid, false, displayName, admin, true, 0);//组织者
                     }
                 }
                 catch (Exception)

@@ -50,8 +50,8 @@ namespace Book.Book
             e1.eventstart = Convert.ToDateTime("2012-1-1 8:00:00");
             e1.eventend = Convert.ToDateTime("2012-1-1 9:00:00");
             e1.recurrence = DayPilot.Web.Ui.Recurrence.RecurrenceRule.FromJson("$$", e1.eventstart, Recurrence.Value).Encode();
-            string repository = e1.recurrence == null ? "" : e1.recurrence;
-            SetRule(sender, repository, tip);
+            string rec = e1.recurrence == null ? "" : e1.recurrence;
+            SetRule(sender, rec, tip);
         }
 
         //删除全部：交给预定表单一个空规则
@@ -61,12 +61,12 @@ namespace Book.Book
         }
 
         //把规则交给预定表单并关闭窗口
-        private void SetRule(object sender, string repository, string tip)
+        private void SetRule(object sender, string rec, string tip)
         {
-            string scripts = "<script>parent.setRule('" + repository + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
+            string scripts = "<script>parent.setRule('" + rec + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
             if ((sender as Button).CommandArgument.ToString() == "mobile")
             {
-                    scripts = "<script>parent.setRule('" + repository + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); parent.document.getElementById('popWinClose').click();  </script> ";
+                    scripts = "<script>parent.setRule('" + rec + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); parent.document.getElementById('popWinClose').click();  </script> ";
             }
           
             
