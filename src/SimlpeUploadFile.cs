@@ -28,9 +28,9 @@ public class SimlpeUploadFile : System.Web.UI.Page
 
         string s_fileextension = Path.GetExtension(f.FileName).ToLower();
 
-        string AllowExt = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/allow_ext.xml"), "allow_ext").ToString();
+        string allowExt = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/allow_ext.xml"), "allow_ext").ToString();
         //执行文件类型过滤
-        if (!((string)AllowExt).Contains(s_fileextension))
+        if (!allowExt.Contains(s_fileextension))
         {
             Helper.Result(this, "禁止上传" + s_fileextension + "类型的文件");
             return;

@@ -14,8 +14,7 @@ using System.Web.UI.WebControls;
         public static int weekofyear(DateTime dtime)
         {
             System.Globalization.GregorianCalendar gcal = new System.Globalization.GregorianCalendar();
-            int weekOfYear = gcal.GetWeekOfYear(dtime, System.Globalization.CalendarWeekRule.FirstDay, DayOfWeek.Monday);
-            return weekOfYear;
+            return gcal.GetWeekOfYear(dtime, System.Globalization.CalendarWeekRule.FirstDay, DayOfWeek.Monday);
 
         }
 

@@ -328,7 +328,7 @@ namespace Book.Book
             string result = "申请成功";
             if (Helper.GetWebconfig("issendmeetingrequest") == "1")
             {
-                string admin = ((object)Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail")).ToString();
+                string admin = Helper.ReadConfigValue(Helper.ReadConfigXml("~/app_data/email.xml"), "mail").ToString();
                 try
                 {
                     string attendtos = hf_myemail.Value == "" ? attendmailto4ics : attendmailto4ics.Replace(hf_myemail.Value, "");

@@ -46,7 +46,7 @@ namespace Book.Book
          
            
             Event e1 = new Event();
-            e1.name = TextBoxName.Text; ;
+            e1.name = TextBoxName.Text;
             e1.eventstart = Convert.ToDateTime("2012-1-1 8:00:00");
             e1.eventend = Convert.ToDateTime("2012-1-1 9:00:00");
             e1.recurrence = DayPilot.Web.Ui.Recurrence.RecurrenceRule.FromJson("$$", e1.eventstart, Recurrence.Value).Encode();
@@ -64,7 +64,7 @@ namespace Book.Book
         private void SetRule(object sender, string rec, string tip)
         {
             string scripts = "<script>parent.setRule('" + rec + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); var index = parent.layer.getFrameIndex(window.name);parent.layer.close(index);</script>";
-            if ((sender as Button).CommandArgument.ToString() == "mobile")
+            if ((sender as Button).CommandArgument == "mobile")
             {
                     scripts = "<script>parent.setRule('" + rec + "','" + HttpUtility.JavaScriptStringEncode(tip.Trim()) + "'); parent.document.getElementById('popWinClose').click();  </script> ";
             }

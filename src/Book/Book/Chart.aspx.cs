@@ -74,12 +74,11 @@ on A.roomid=B.roomid
 
            foreach (DataRow dataRow in bookCount.Tables[0].Rows)
            {
-               var tmp = new
+               chartData.Add(new
                {
                    NAME = dataRow["name"],
                    count = dataRow["count"]
-               };
-               chartData.Add(tmp);
+               });
            }
 
            JavaScriptSerializer serializer = new JavaScriptSerializer();

@@ -164,12 +164,7 @@ namespace Book.Book
             System.Data.SqlClient.SqlDataAdapter mySqlDataAdapter1 = new System.Data.SqlClient.SqlDataAdapter(dt1, Helper.GetCon("connectionstring"));
             mySqlDataAdapter1.Fill(table);
 
-            DataTable table1 = table;
-
-
-            DataTable tabl = RecurrenceExpander.Expand(table1, "rec", "begintime", "endtime", "id", "Mid", DateTime.Parse(dt), DateTime.Parse(dt).AddDays(1));
-
-            return tabl;
+            return RecurrenceExpander.Expand(table, "rec", "begintime", "endtime", "id", "Mid", DateTime.Parse(dt), DateTime.Parse(dt).AddDays(1));
 
 
         }
@@ -219,7 +214,6 @@ namespace Book.Book
             string hasTc = cb_hastc.Checked ? "1" : "0";
             string hasVtc = cb_hasvtc.Checked ? "1" : "0";
             string numText = txt_num.Text;
-            string strn8 = "";
             string hasPrev1 = this.cb_prev1.Checked ? "1" : "0";
             string hasPrev2 = this.cb_prev2.Checked ? "1" : "0";
 

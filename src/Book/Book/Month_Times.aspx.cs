@@ -54,7 +54,7 @@ namespace Book.Book
 
             // Stored as the raw string, so ViewState["month"] is an int after first load but a
             // string after a month click; readers must go through ToString().
-            string _month = ((LinkButton)sender).CommandArgument.ToString();
+            string _month = ((LinkButton)sender).CommandArgument;
             ViewState["month"] = _month;
 
             //选中月
@@ -98,7 +98,7 @@ namespace Book.Book
                     LinkButton lb = (LinkButton)c;
                     // Compared as text, so CommandArgument must be written without a leading zero
                     // ("3", not "03").
-                    if (lb.CommandArgument.ToString() == month.ToString())
+                    if (lb.CommandArgument == month.ToString())
                     {
                         lb.CssClass = "btn btn-flat btn-xs bg-green";
                     }

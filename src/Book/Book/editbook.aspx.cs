@@ -138,16 +138,13 @@ namespace Book.Book
             string numbers = "1";
             //编辑预定后需要重新审批
             int process = (int)BookProcess.Normal;
-            string displayname = this.displayname;
             if (userid == int.Parse(ViewState["userid"].ToString()))
             {
                 process = (int)BookProcess.UserUpdate;
-                displayname = this.displayname;
             }
             else
             {
                 process = (int)BookProcess.AdminUpdate;
-                displayname = this.displayname;
             }
             //时间冲突判断
             try

@@ -54,7 +54,7 @@ namespace Book.UserControls
                     LinkButton lb = (LinkButton)wc;
                     // Highlights the button whose CommandArgument equals the month number; all
                     // others get the plain style.
-                    if (lb.CommandArgument.ToString() == month.ToString())
+                    if (lb.CommandArgument == month.ToString())
                     {
                         lb.CssClass = "btn btn-flat btn-xs bg-green";
                     }
@@ -83,7 +83,7 @@ namespace Book.UserControls
 
         public void lbm_click(object sender, EventArgs e)
         {
-            string month = ((LinkButton)sender).CommandArgument.ToString();
+            string month = ((LinkButton)sender).CommandArgument;
 
             ViewState["month"] = month;
             DateTime perioddate = DateTime.Parse(ddl_year.SelectedItem.Value + "-" + month + "-1");
