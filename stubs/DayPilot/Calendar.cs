@@ -110,8 +110,7 @@ namespace DayPilot.Web.Ui
                         continue;
                     w.Write(string.Format("<div style=\"background:{0};border:1px solid {1};border-left:4px solid {2};margin:2px\">",
                         HttpUtility.HtmlAttributeEncode((string)ev[3]), HttpUtility.HtmlAttributeEncode((string)ev[4]), HttpUtility.HtmlAttributeEncode((string)ev[5])));
-                    string text = ((DateTime)ev[0]).ToString("HH:mm") + "-" + ((DateTime)ev[1]).ToString("HH:mm") + " " + HttpUtility.HtmlEncode((string)ev[2]);
-                    w.Write(text + "</div>");
+                    w.Write(((DateTime)ev[0]).ToString("HH:mm") + "-" + ((DateTime)ev[1]).ToString("HH:mm") + " " + HttpUtility.HtmlEncode((string)ev[2]) + "</div>");
                 }
                 w.Write("</td>");
             }
