@@ -137,17 +137,14 @@ namespace Book.Book
             int seq = int.Parse(DBHelper.Instance.ExeScalar(" select seq from book_booklist where id=" + id.ToString()).ToString()) + 5;
             string numbers = "1";
             //编辑预定后需要重新审批
-            int process = 1;
-            string displayname = this.displayname;
+            int process = (int)BookProcess.Normal;
             if (userid == int.Parse(ViewState["userid"].ToString()))
             {
-                process = 3;
-                displayname = this.displayname;
+                process = (int)BookProcess.UserUpdate;
             }
             else
             {
-                process = 5;
-                displayname = this.displayname;
+                process = (int)BookProcess.AdminUpdate;
             }
             //时间冲突判断
             try
