@@ -14,9 +14,4 @@ public class BookConst
     {
         get { return R.Audit; }
     }
-
-    public static string AutidRole
-    {
-        get { return R.Audit; }
-    }
 }

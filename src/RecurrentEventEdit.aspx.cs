@@ -49,7 +49,7 @@ public partial class Calendar_RecurrentEventEdit : System.Web.UI.Page
             int eventidValue;
             int.TryParse(eventid, out eventidValue);
             string owner = DBHelper.Instance.ExeScalar("select userid from book_booklist where id=" + eventidValue.ToString())?.ToString() ?? "";
-            if (owner != UserHelper.GetUserId.ToString() && !UserHelper.IsInAnyRoles(BookConst.AutidRole))
+            if (owner != UserHelper.GetUserId.ToString() && !UserHelper.IsInAnyRoles(BookConst.Audit))
             {
                 ButtonSave.Enabled = false;
                 ButtonDel.Enabled = false;
@@ -285,7 +285,7 @@ values(@username,getdate(),@begintime, @endtime, @intro,@rec,@uid,@roomid,1, @ma
         if (!UserHelper.IsInRole("repeat"))
             return false;
         string owner = DBHelper.Instance.ExeScalar("select userid from book_booklist where id=" + bookId.ToString())?.ToString() ?? "";
-        return owner == UserHelper.GetUserId.ToString() || UserHelper.IsInAnyRoles(BookConst.AutidRole);
+        return owner == UserHelper.GetUserId.ToString() || UserHelper.IsInAnyRoles(BookConst.Audit);
     }
 
     protected void DelSave_Click(object sender, System.EventArgs e)
