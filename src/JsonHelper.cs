@@ -8,7 +8,7 @@ public class JsonHelper
     /// <summary>
     /// JSON array with one object for each row ("" for no rows); dates as "yyyy-MM-dd HH:mm:ss".
     /// </summary>
-    public static string DateTableToJson(DataTable dt)
+    public static string DataTableToJson(DataTable dt)
     {
         if (dt.Rows.Count == 0)
         {

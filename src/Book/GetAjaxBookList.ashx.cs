@@ -44,7 +44,7 @@ from book_booklist  where   datediff(day,begintime,getdate())=0 and   begintime>
 
             if (dt.Rows.Count > 0)
             {
-                Response.Write(JsonHelper.DateTableToJson(dt));
+                Response.Write(JsonHelper.DataTableToJson(dt));
             }
             else
             {

@@ -41,7 +41,7 @@ where  begintime<=getdate() and endtime>=getdate() and  process<>'2' and process
 
             if (dt.Rows.Count > 0)
             {
-                Response.Write(JsonHelper.DateTableToJson(dt));
+                Response.Write(JsonHelper.DataTableToJson(dt));
             }
             else
             {

@@ -100,7 +100,7 @@ order by book_categories.catname asc ";
                 dv.Sort = "begintime asc";
                 DataTable temp = dv.ToTable();
 
-                string strjson = JsonHelper.DateTableToJson(temp);
+                string strjson = JsonHelper.DataTableToJson(temp);
                 if (strjson == "")
                 {
                     this.Page.RegisterClientScriptBlock("json", "<script>var records=[];</script>");

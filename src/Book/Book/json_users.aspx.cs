@@ -16,10 +16,10 @@ namespace Book.Book
         protected void Page_Load(object sender, EventArgs e)
         {
             DataSet ds = DBHelper.Instance.ExeDataSet(" select username,displayname,Department as deptname, 0 deptid,email,'' as pinyin from users_users   ");
-            Response.Write(DateTableToJson(ds.Tables[0]));
+            Response.Write(DataTableToJson(ds.Tables[0]));
         }
         //DataTable转换成Json格式
-        public string DateTableToJson(DataTable tb)
+        public string DataTableToJson(DataTable tb)
         {
             StringBuilder JsonString = new StringBuilder();
             JsonString.Append("{\"data\":[");

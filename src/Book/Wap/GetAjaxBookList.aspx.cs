@@ -55,7 +55,7 @@ namespace Book.Wap
 
             if (datatable2.Rows.Count > 0)
             {
-                Response.Write(JsonHelper.DateTableToJson(datatable2));
+                Response.Write(JsonHelper.DataTableToJson(datatable2));
 
             }
             else

@@ -29,7 +29,7 @@ from book_booklist  where   datediff(day,begintime,getdate())=0 and   endtime>ge
 
             if (dt.Rows.Count > 0)
             {
-                Response.Write(JsonHelper.DateTableToJson(dt));
+                Response.Write(JsonHelper.DataTableToJson(dt));
             }
             else
             {

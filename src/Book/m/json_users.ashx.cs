@@ -16,10 +16,10 @@ namespace Book.m
 		protected void Page_Load(object sender, EventArgs e)
 		{
 			System.Data.DataSet dataSet = DBHelper.Instance.ExeDataSet(" select username, displayname,Department deptname from users_users  order by username asc  ");
-			base.Response.Write(this.DateTableToJson(dataSet.Tables[0]));
+			base.Response.Write(this.DataTableToJson(dataSet.Tables[0]));
 		}
 
-		public string DateTableToJson(System.Data.DataTable tb)
+		public string DataTableToJson(System.Data.DataTable tb)
 		{
 			System.Text.StringBuilder stringBuilder = new System.Text.StringBuilder();
 			stringBuilder.Append("{\"data\":[");

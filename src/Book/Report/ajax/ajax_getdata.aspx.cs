@@ -84,7 +84,7 @@ namespace Book.Report.ajax
 
 
             ds = DBHelper.Instance.ExeDataSet(sql);
-            Response.Write(JsonHelper.DateTableToJson(ds.Tables[0]));
+            Response.Write(JsonHelper.DataTableToJson(ds.Tables[0]));
 
 
         }

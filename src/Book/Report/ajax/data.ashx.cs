@@ -114,7 +114,7 @@ namespace Book.Report.ajax
                     }
                     else
                     {
-                        Response.Write(JsonHelper.DateTableToJson(ds.Tables[0]));
+                        Response.Write(JsonHelper.DataTableToJson(ds.Tables[0]));
                     }
 
 
@@ -189,7 +189,7 @@ namespace Book.Report.ajax
                     }
                     else
                     {
-                        Response.Write(JsonHelper.DateTableToJson(ds.Tables[0]));
+                        Response.Write(JsonHelper.DataTableToJson(ds.Tables[0]));
                     }
 
 
@@ -240,7 +240,7 @@ namespace Book.Report.ajax
 
          
             ds = DBHelper.Instance.ExeDataSet(sql);
-            Response.Write(JsonHelper.DateTableToJson(ds.Tables[0]));
+            Response.Write(JsonHelper.DataTableToJson(ds.Tables[0]));
 
 
 

@@ -36,7 +36,7 @@ namespace Book.Wap.ajax
 
             if (datatable2.Rows.Count > 0)
             {
-                Response.Write(JsonHelper.DateTableToJson(datatable2));
+                Response.Write(JsonHelper.DataTableToJson(datatable2));
 
             }
             else
