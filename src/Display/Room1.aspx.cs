@@ -24,8 +24,8 @@ namespace Display
             {
                 return;
             }
-            string z = "select catname from book_categories where id=" + roomid.ToString();
-            lbl_roomname.Text = DBHelper.Instance.ExeScalar(z)?.ToString() ?? "";
+            string sql = "select catname from book_categories where id=" + roomid.ToString();
+            lbl_roomname.Text = DBHelper.Instance.ExeScalar(sql)?.ToString() ?? "";
 
             if (!File.Exists(Server.MapPath("template1/" + roomid.ToString() + ".png")))
             {

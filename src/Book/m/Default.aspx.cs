@@ -38,13 +38,13 @@ namespace Book.m
 		public object GetCount()
 		{
 			string cmdText = " \r\n  select COUNT(*) from (\r\n          select id  from book_booklist where userid=" + this.uid.ToString() + " and process in (1,3,5) and datediff(day,getdate(), begintime)=0  and endtime>GETDATE()  \r\n   \r\n union \r\n\r\n       select id  from book_booklist where  ';'+attend  like '%;" + (this.username ?? "").Replace("'", "''") + ";%' and process in (1,3,5) and datediff(day,getdate(), begintime)=0 \r\nand endtime>GETDATE() \r\n) C\r\n";
-			object obj = base.Session["c"];
-			if (obj == null)
+			object count = base.Session["c"];
+			if (count == null)
 			{
-				obj = int.Parse(DBHelper.Instance.ExeScalar(cmdText).ToString());
-				base.Session["c"] = obj;
+				count = int.Parse(DBHelper.Instance.ExeScalar(cmdText).ToString());
+				base.Session["c"] = count;
 			}
-			return obj;
+			return count;
 		}
 	}
 }

@@ -113,10 +113,10 @@ namespace Book.m
 				this.txt_title.Text = dataRow["intro"].ToString();
 				this.num = dataRow["numbers"].ToString();
 				this.txt_start.Text = DateTime.Parse(dataRow["bookdate"].ToString()).ToString("yyyy-MM-dd");
-				DateTime dateTime = DateTime.Parse(dataRow["begintime"].ToString());
-				this.ddl_start.Items.FindByText(dateTime.ToString("HH:mm")).Selected = true;
-				DateTime dateTime2 = DateTime.Parse(dataRow["endtime"].ToString());
-				this.ddl_end.Items.FindByText(dateTime2.ToString("HH:mm")).Selected = true;
+				DateTime start = DateTime.Parse(dataRow["begintime"].ToString());
+				this.ddl_start.Items.FindByText(start.ToString("HH:mm")).Selected = true;
+				DateTime end = DateTime.Parse(dataRow["endtime"].ToString());
+				this.ddl_end.Items.FindByText(end.ToString("HH:mm")).Selected = true;
 				try
 				{
 					foreach (KeyValuePair<string, string> keyValuePair in RoomHelper.GetAllRoom("room", areaId))
@@ -133,9 +133,9 @@ namespace Book.m
 				{
 					Dictionary<string, string> allRoom = RoomHelper.GetAllRoom("pc", areaId);
 					this.ddl_pc.Items.Add(new ListItem("==无需笔记本==", "0"));
-					foreach (KeyValuePair<string, string> keyValuePair2 in allRoom)
+					foreach (KeyValuePair<string, string> keyValuePair in allRoom)
 					{
-						this.ddl_pc.Items.Add(new ListItem(keyValuePair2.Key, keyValuePair2.Value));
+						this.ddl_pc.Items.Add(new ListItem(keyValuePair.Key, keyValuePair.Value));
 					}
 					this.ddl_pc.Items.FindByValue(dataRow["pcid"].ToString()).Selected = true;
 				}
@@ -147,9 +147,9 @@ namespace Book.m
 				{
 					Dictionary<string, string> allRoom = RoomHelper.GetAllRoom("projector", areaId);
 					this.ddl_projector.Items.Add(new ListItem("==无需投影仪==", "0"));
-					foreach (KeyValuePair<string, string> keyValuePair3 in allRoom)
+					foreach (KeyValuePair<string, string> keyValuePair in allRoom)
 					{
-						this.ddl_projector.Items.Add(new ListItem(keyValuePair3.Key, keyValuePair3.Value));
+						this.ddl_projector.Items.Add(new ListItem(keyValuePair.Key, keyValuePair.Value));
 					}
 					this.ddl_projector.Items.FindByValue(dataRow["projectorid"].ToString()).Selected = true;
 				}

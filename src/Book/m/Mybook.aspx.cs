@@ -66,17 +66,15 @@ namespace Book.m
 
 		public bool ShowYanChang(object _endtime)
 		{
-			DateTime dateTime = DateTime.Parse(_endtime.ToString());
-			DateTime dateTime2 = dateTime.AddMinutes(-20.0);
-			DateTime dateTime3 = dateTime.AddMinutes(20.0);
-			return dateTime2 < this.now && this.now < dateTime3;
+			DateTime end = DateTime.Parse(_endtime.ToString());
+			DateTime from = end.AddMinutes(-20.0);
+			DateTime to = end.AddMinutes(20.0);
+			return from < this.now && this.now < to;
 		}
 
 		public bool ShowEnd(object _endtime)
 		{
-			string value = _endtime.ToString();
-			DateTime d = DateTime.Parse(value);
-			return this.now < d;
+			return this.now < DateTime.Parse(_endtime.ToString());
 		}
 	}
 }

@@ -29,10 +29,9 @@ namespace Book.m
 			DateTime bookdateend = DateTime.Parse(base.Server.UrlDecode(base.Request["end"]));
 			string xname = base.Request["t"];
 			string aid = base.Request["aid"];
-			Dictionary<string, string> room = null;
-			room = RoomHelper.GetAllRoom(xname, aid);
-			string text = "";
-			string text2 = "";
+			Dictionary<string, string> room = RoomHelper.GetAllRoom(xname, aid);
+			string roomId = "";
+			string roomName = "";
 			System.Text.StringBuilder sb = new System.Text.StringBuilder();
 			sb.AppendLine("declare @start datetime");
 			sb.AppendLine("declare @end datetime");
@@ -45,34 +44,33 @@ namespace Book.m
 			foreach (KeyValuePair<string, string> kv in room)
 			{
                 //kv.Value 为房间的ID
-				text = kv.Value;
+				roomId = kv.Value;
                 //kv.Key为房间的名称
-				text2 = kv.Key;
+				roomName = kv.Key;
 				DataView dataView = new System.Data.DataView(table);
 				if (xname == "room")
 				{
-					dataView.RowFilter = "roomid='" + text + "'";
+					dataView.RowFilter = "roomid='" + roomId + "'";
 				}
 				if (xname == "pc")
 				{
-					dataView.RowFilter = "pcid='" + text + "'";
+					dataView.RowFilter = "pcid='" + roomId + "'";
 				}
 				if (xname == "projector")
 				{
-					dataView.RowFilter = "projectorid='" + text + "'";
+					dataView.RowFilter = "projectorid='" + roomId + "'";
 				}
 				DataTable table2 = dataView.ToTable();
 				if (MOService.ValidDateIsOk(bookdatestart, bookdateend, table2))
 				{
 					ajax_get_available_room.RoomInfo roomInfo = new ajax_get_available_room.RoomInfo();
-					roomInfo.roomname = text2;
-					roomInfo.roomid = text;
+					roomInfo.roomname = roomName;
+					roomInfo.roomid = roomId;
 					arrayList.Add(roomInfo);
 				}
 			}
 			JavaScriptSerializer javaScriptSerializer = new JavaScriptSerializer();
-			string str = javaScriptSerializer.Serialize(arrayList);
-			base.Response.Write(str);
+			base.Response.Write(javaScriptSerializer.Serialize(arrayList));
 		}
 	}
 }

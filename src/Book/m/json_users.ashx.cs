@@ -23,21 +23,21 @@ namespace Book.m
 		{
 			System.Text.StringBuilder stringBuilder = new System.Text.StringBuilder();
 			stringBuilder.Append("{\"data\":[");
-			string str = "";
-			int num = 1;
+			string item = "";
+			int index = 1;
 			int count = tb.Rows.Count;
 			foreach (System.Data.DataRow dataRow in tb.Rows)
 			{
-				if (num == count)
+				if (index == count)
 				{
-					str = "[\"" + ((dataRow["username"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["username"].ToString())) + "\",\"" + ((dataRow["displayname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["displayname"].ToString())) + "\",\"" + ((dataRow["deptname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["deptname"].ToString())) + "\"]";
+					item = "[\"" + ((dataRow["username"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["username"].ToString())) + "\",\"" + ((dataRow["displayname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["displayname"].ToString())) + "\",\"" + ((dataRow["deptname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["deptname"].ToString())) + "\"]";
 				}
 				else
 				{
-					str = "[\"" + ((dataRow["username"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["username"].ToString())) + "\",\"" + ((dataRow["displayname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["displayname"].ToString())) + "\",\"" + ((dataRow["deptname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["deptname"].ToString())) + "\"],";
+					item = "[\"" + ((dataRow["username"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["username"].ToString())) + "\",\"" + ((dataRow["displayname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["displayname"].ToString())) + "\",\"" + ((dataRow["deptname"] == null) ? null : HttpUtility.JavaScriptStringEncode(dataRow["deptname"].ToString())) + "\"],";
 				}
-				stringBuilder.Append(str);
-				num++;
+				stringBuilder.Append(item);
+				index++;
 			}
 			stringBuilder.Append("]}");
 			return stringBuilder.ToString();
