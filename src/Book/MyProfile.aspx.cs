@@ -45,9 +45,9 @@ namespace Book
 
                         // Role flags are stored as text; only the exact value "1" ticks the box,
                         // so anything else shows unchecked.
-                        cb_issec.Checked = (dr["issec"].ToString() == "1" ? true : false);
-                        cb_ismgr.Checked = (dr["ismgr"].ToString() == "1" ? true : false);
-                        cb_isstaff.Checked = (dr["isstaff"].ToString() == "1" ? true : false); 
+                        cb_issec.Checked = (dr["issec"].ToString() == "1");
+                        cb_ismgr.Checked = (dr["ismgr"].ToString() == "1");
+                        cb_isstaff.Checked = (dr["isstaff"].ToString() == "1"); 
 
                         // FindByValue returns null when the stored value matches no list item, so
                         // the exception is swallowed and the default item stays selected.
