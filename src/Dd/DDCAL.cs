@@ -78,13 +78,13 @@ namespace Dd
             sc.location = location;
 
             _timestamp _start = new _timestamp();
-            // Both platforms use _CalNS.Cal.GetTimeStamp, so a booking gets the same seconds in
+            // Both platforms use Qywx.QywxCal.GetTimeStamp, so a booking gets the same seconds in
             // each.
-            _start.timestamp = _CalNS.Cal.GetTimeStamp(begintime);
+            _start.timestamp = Qywx.QywxCal.GetTimeStamp(begintime);
             sc.start = _start;
 
             _timestamp _end = new _timestamp();
-            _end.timestamp = _CalNS.Cal.GetTimeStamp(endtime);
+            _end.timestamp = Qywx.QywxCal.GetTimeStamp(endtime);
             sc.end = _end;
 
             
@@ -142,11 +142,11 @@ namespace Dd
             sc.location = location;
 
             _timestamp _start = new _timestamp();
-            _start.timestamp = _CalNS.Cal.GetTimeStamp(begintime);
+            _start.timestamp = Qywx.QywxCal.GetTimeStamp(begintime);
             sc.start = _start;
 
             _timestamp _end = new _timestamp();
-            _end.timestamp = _CalNS.Cal.GetTimeStamp(endtime);
+            _end.timestamp = Qywx.QywxCal.GetTimeStamp(endtime);
             sc.end = _end;
 
             sc.summary = subject;

@@ -7,13 +7,13 @@ using System.Web.Configuration;
 using System.Security.Cryptography;
 using System.Web.Script.Serialization;
 
-namespace _CalNS
+namespace Qywx
 {
     /// <summary>
     /// Writes bookings into WeCom schedules. Every call fetches the app access token first and
     /// sends it in the query string.
     /// </summary>
-    public class Cal
+    public class QywxCal
     {
         //創建Cal
         public static string  CreateCal(DateTime begintime,DateTime endtime,string orgName,string attendList,string subject,string room)
