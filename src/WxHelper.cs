@@ -1,5 +1,5 @@
 using System.Web.Script.Serialization;
-using _MsgNS;
+using Qywx;
 
 /// <summary>
 /// WeCom text messages from the app.
@@ -11,10 +11,10 @@ public class WxHelper
     /// </summary>
     public static string SendNotice(string toUser, string content)
     {
-        _Msg msg = new _Msg();
+        QywxMsg msg = new QywxMsg();
         msg.touser = string.Join("|", toUser.Split(',', ';'));
         msg.agentid = int.Parse(QywxParam.GetKey("AgentId"));
-        msg.text = new _content();
+        msg.text = new QywxText();
         msg.text.content = content;
         string url = QywxParam.GetKey("Msg_URL").Replace("#", "&").Replace("{token}", QywxParam.GetAppAccessToken());
         return HttpUtility2.SendPostHttpRequest(url, "application/json", new JavaScriptSerializer().Serialize(msg));

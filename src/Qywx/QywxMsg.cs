@@ -1,17 +1,17 @@
 using System.Web;
 
 
-namespace _MsgNS
+namespace Qywx
 {
-    public class _Msg
+    public class QywxMsg
     {
         public string touser;
         public int agentid;
         public string msgtype = "text";
-        public _content text;
+        public QywxText text;
     }
 
-    public class _content
+    public class QywxText
     {
         public string content;
 
