@@ -88,14 +88,14 @@ namespace Dd
            
             
             {
-                _ddcontent c = new _ddcontent();
+                DdMarkdown c = new DdMarkdown();
                 c.title = msgTitle;
                 c.text = msgContent + m;
 
-                _ddmsg d = new _ddmsg();
+                DdMsg d = new DdMsg();
                 d.markdown = c;
 
-                _DdMsg msg = new _DdMsg();
+                DdNotice msg = new DdNotice();
                 // The configured agent id must be numeric, or int.Parse throws.
                 msg.agent_id = int.Parse(agentId);
                 msg.userid_list = newUsers;
@@ -114,20 +114,20 @@ namespace Dd
 
     }
 
-    public class _DdMsg
+    public class DdNotice
     {
         public string userid_list;
         public int agent_id;
-        public _ddmsg msg;
+        public DdMsg msg;
     }
 
-    public class _ddmsg
+    public class DdMsg
     {
-        public _ddcontent markdown;
+        public DdMarkdown markdown;
         public string msgtype = "markdown";
     }
 
-    public class _ddcontent
+    public class DdMarkdown
     {
         public string title;
         public string text;
