@@ -37,7 +37,7 @@ namespace Helpdesk.Install
             }
         }
 
-        protected void Button1_Click(object sender, EventArgs ee)
+        protected void Button1_Click(object sender, EventArgs e)
         {
             string applicationPath = base.Request.ApplicationPath;
             if (!applicationPath.EndsWith("/"))
@@ -45,7 +45,7 @@ namespace Helpdesk.Install
                 applicationPath = applicationPath + "/";
             }
             string path = "book.sql";
-            string str3 = " server=" + this.svr.Text + "; database=" + this.db.Text + "; uid=" + this.uid.Text + "; pwd=" + this.pwd.Text + ";";
+            string dbConn = " server=" + this.svr.Text + "; database=" + this.db.Text + "; uid=" + this.uid.Text + "; pwd=" + this.pwd.Text + ";";
             string conn = " server=" + this.svr.Text + "; database=master; uid=" + this.uid.Text + "; pwd=" + this.pwd.Text + ";";
             if (((this.svr.Text == "") || (this.uid.Text == "")) || (this.pwd.Text == ""))
             {
@@ -78,7 +78,7 @@ namespace Helpdesk.Install
                         using (StreamReader reader = new StreamReader(base.Server.MapPath("~/app_data/" + path)))
                         {
                             base.Response.Write("Connecting to SQL Server database...<BR>");
-                            connection = new SqlConnection(str3);
+                            connection = new SqlConnection(dbConn);
                             connection.Open();
                             while (!reader.EndOfStream)
                             {
@@ -86,15 +86,15 @@ namespace Helpdesk.Install
                                 SqlCommand command = connection.CreateCommand();
                                 while (!reader.EndOfStream)
                                 {
-                                    string str5 = reader.ReadLine();
-                                    if ((str5 != null) && str5.ToUpper().Trim().Equals("GO"))
+                                    string line = reader.ReadLine();
+                                    if ((line != null) && line.ToUpper().Trim().Equals("GO"))
                                     {
                                         break;
                                     }
-                                    builder.AppendLine(str5);
+                                    builder.AppendLine(line);
                                 }
                                 command.CommandText = builder.ToString();
-                                command.CommandTimeout = 0xbb8;
+                                command.CommandTimeout = 3000;
                                 command.ExecuteNonQuery();
                                 command.Dispose();
                             }
@@ -121,7 +121,7 @@ namespace Helpdesk.Install
                             }
                         }
                     }
-                    if (!WriteWebConfig(base.Server.MapPath("~/web.config"), str3, applicationPath))
+                    if (!WriteWebConfig(base.Server.MapPath("~/web.config"), dbConn, applicationPath))
                     {
                         Helper.Result(this, "系统无法修改web.config文件，请检查该文件。");
                         return;
@@ -157,7 +157,7 @@ namespace Helpdesk.Install
         {
             try
             {
-                bool flag = false;
+                bool found = false;
                 XmlDocument document = new XmlDocument();
                 document.Load(FileName);
                 foreach (XmlNode node in document["configuration"]["connectionStrings"].ChildNodes)
@@ -165,7 +165,7 @@ namespace Helpdesk.Install
                     if ((node.Name == "add") && (node.Attributes["name"].Value.ToLower() == "connectionstring"))
                     {
                         node.Attributes["connectionString"].Value = conn;
-                        flag = true;
+                        found = true;
                         break;
                     }
                 }
@@ -174,12 +174,12 @@ namespace Helpdesk.Install
                     if ((node2.Name == "add") && (node2.Attributes["key"].Value.ToLower() == "apppath"))
                     {
                         node2.Attributes["value"].Value = appname;
-                        flag = true;
+                        found = true;
                         break;
                     }
                 }
                 document.Save(FileName);
-                return flag;
+                return found;
             }
             catch (Exception)
             {
