@@ -30,18 +30,18 @@ namespace Helpdesk.Admin
             {
                 Directory.CreateDirectory(base.Server.MapPath("../dbback"));
             }
-            string str = "../dbback/" + DateTime.Now.ToString("yyyyMMddHHmmss") + ".bak";
+            string backupFile = "../dbback/" + DateTime.Now.ToString("yyyyMMddHHmmss") + ".bak";
             string database = new SqlConnection(Helper.GetCon()).Database;
-            DBHelper.Instance.ExeNonquery(" use " + database + "; backup database " + database + " to disk='" + base.Server.MapPath(str) + "'");
+            DBHelper.Instance.ExeNonquery(" use " + database + "; backup database " + database + " to disk='" + base.Server.MapPath(backupFile) + "'");
             Helper.Result(this, "操作成功,请保存数据库,请到服务器dbback文件夹下查看bak文件");
         }
 
         protected void btn_clear2_Click(object sender, EventArgs e)
         {
-            string str = " delete from book_booklist where begintime<'";
-            DateTime now = DateTime.Now;
-            now = now.AddYears(0 - int.Parse(this.txt_year.Text));
-            DBHelper.Instance.ExeNonquery(str + now.ToString() + "'    ");
+            string sql = " delete from book_booklist where begintime<'";
+            DateTime cutoff = DateTime.Now;
+            cutoff = cutoff.AddYears(-int.Parse(this.txt_year.Text));
+            DBHelper.Instance.ExeNonquery(sql + cutoff.ToString() + "'    ");
             Helper.Result(this, "操作成功");
         }
 
@@ -80,15 +80,15 @@ namespace Helpdesk.Admin
                         SqlCommand command = connection.CreateCommand();
                         while (!reader.EndOfStream)
                         {
-                            string str2 = reader.ReadLine();
-                            if ((str2 != null) && str2.ToUpper().Trim().Equals("GO"))
+                            string line = reader.ReadLine();
+                            if ((line != null) && line.ToUpper().Trim().Equals("GO"))
                             {
                                 break;
                             }
-                            builder.AppendLine(str2);
+                            builder.AppendLine(line);
                         }
                         command.CommandText = builder.ToString();
-                        command.CommandTimeout = 0xbb8;
+                        command.CommandTimeout = 3000;
                         command.ExecuteNonQuery();
                         command.Dispose();
                     }
@@ -118,20 +118,20 @@ namespace Helpdesk.Admin
 
         public string GetTable()
         {
-            string[] str = File.ReadAllText(base.Server.MapPath("~/app_data/keep_db.txt")).Split((char[]) null, StringSplitOptions.RemoveEmptyEntries);
-            string str2 = "";
+            string[] keepTables = File.ReadAllText(base.Server.MapPath("~/app_data/keep_db.txt")).Split((char[]) null, StringSplitOptions.RemoveEmptyEntries);
+            string sql = "";
             SqlDataReader reader = DBHelper.Instance.ExeDataReader(" select name from sysobjects where type='U' ");
-            string item = "";
+            string table = "";
             while (reader.Read())
             {
-                item = reader["name"].ToString().ToLower();
-                if (Array.IndexOf(str, item) < 0)
+                table = reader["name"].ToString().ToLower();
+                if (Array.IndexOf(keepTables, table) < 0)
                 {
-                    str2 = str2 + " truncate table " + item + " ; ";
+                    sql = sql + " truncate table " + table + " ; ";
                 }
             }
             reader.Close();
-            return str2;
+            return sql;
         }
 
         protected void Page_Load(object sender, EventArgs e)
