@@ -18,18 +18,18 @@ namespace Helpdesk
                 if (Helper.IsUseAd)
                 {
                     this.ph_ad.Visible = true;
-                  string[]   strArr3 = File.ReadAllLines(System.Web.HttpContext.Current.Server.MapPath("~/app_data/ad.xml"));
+                  string[]   lines = File.ReadAllLines(System.Web.HttpContext.Current.Server.MapPath("~/app_data/ad.xml"));
                   string adstring = "";
-                    for (int i1 = 0; i1 < strArr3.Length; i1++)
+                    for (int i = 0; i < lines.Length; i++)
                     {
                   
-                        string line = strArr3[i1];
+                        string line = lines[i];
                         if (line != "")
                         {
-                            string[] ee = line.Split(';');
-                            if (ee[1].Trim().ToLower()!="")
+                            string[] parts = line.Split(';');
+                            if (parts[1].Trim().ToLower()!="")
                             {
-                                adstring =   ee[1].Trim();
+                                adstring =   parts[1].Trim();
                                 ddl_area.Items.Add(adstring);
                             }
                         }
@@ -54,9 +54,9 @@ namespace Helpdesk
                     return;
                 }
 
-                int i = UsersHelper.LoginAd(ddl_area.SelectedItem.Value+"\\"+this.txt_username.Text);
+                int uid = UsersHelper.LoginAd(ddl_area.SelectedItem.Value+"\\"+this.txt_username.Text);
 
-                Response.Redirect(FormsAuthentication.GetRedirectUrl( i.ToString(), true));
+                Response.Redirect(FormsAuthentication.GetRedirectUrl( uid.ToString(), true));
 
              }
             else
@@ -69,10 +69,10 @@ namespace Helpdesk
 
         public void LoginForm()
         {
-            int rolename = UsersHelper.Login(this.txt_username.Text, this.txt_pwd.Text);
-            if (rolename > 0)
+            int uid = UsersHelper.Login(this.txt_username.Text, this.txt_pwd.Text);
+            if (uid > 0)
             {
-                Response.Redirect(FormsAuthentication.GetRedirectUrl(rolename.ToString(), true));
+                Response.Redirect(FormsAuthentication.GetRedirectUrl(uid.ToString(), true));
             }
             else
             {
