@@ -23,34 +23,34 @@ namespace Worklog {
 
             string uid = Request.QueryString["uid"];
             string code = Request.QueryString["code"];
-            string pwd2 = pwd.Text;
+            string newPwd = pwd.Text;
 
             // The count is kept per user on the server for a day, the life of a code, so a new
             // session does not start it again.
-            string c = "c" + int.Parse(uid);
-            if (Cache[c] != null)
+            string triesKey = "c" + int.Parse(uid);
+            if (Cache[triesKey] != null)
             {
 
-                int ccc = int.Parse(Cache[c].ToString());
+                int tries = int.Parse(Cache[triesKey].ToString());
                 
-                if (ccc > 5)
+                if (tries > 5)
                 {
                     Helper.Result(this,"你多次修改失败，系统暂停修改密码");
                     return;
                 }
-                ccc++;
-                Cache.Insert(c, ccc, null, DateTime.Now.AddDays(1), System.Web.Caching.Cache.NoSlidingExpiration);
+                tries++;
+                Cache.Insert(triesKey, tries, null, DateTime.Now.AddDays(1), System.Web.Caching.Cache.NoSlidingExpiration);
 
             }
             else
             {
-                Cache.Insert(c, 0, null, DateTime.Now.AddDays(1), System.Web.Caching.Cache.NoSlidingExpiration);
+                Cache.Insert(triesKey, 0, null, DateTime.Now.AddDays(1), System.Web.Caching.Cache.NoSlidingExpiration);
             }
             
             
             
 
-            if (UsersHelper.GetPwd(int.Parse(uid), code, pwd2))
+            if (UsersHelper.GetPwd(int.Parse(uid), code, newPwd))
             {
                 DBHelper.Instance.ExeNonquery("delete from users_getpwd where display=" + int.Parse(Request.QueryString["code"]).ToString()+" and uid="+int.Parse(Request.QueryString["uid"]).ToString());
                 Helper.Result(this, "修改成功", "login.aspx");
