@@ -70,21 +70,21 @@ namespace Zalvatro.Web.UserControls
         protected void gv_RowUpdating(object sender, GridViewUpdateEventArgs e)
         {
             int dataItemIndex = this.gv.Rows[e.RowIndex].DataItemIndex;
-            string strValue = "";
+            string newName = "";
             if (this.KeyRead)
             {
-                strValue = HttpUtility.HtmlDecode(this.gv.Rows[e.RowIndex].Cells[1].Text);
+                newName = HttpUtility.HtmlDecode(this.gv.Rows[e.RowIndex].Cells[1].Text);
             }
             else
             {
-                strValue = ((TextBox) this.gv.Rows[e.RowIndex].Cells[1].Controls[0]).Text;
+                newName = ((TextBox) this.gv.Rows[e.RowIndex].Cells[1].Controls[0]).Text;
             }
-            string text = ((TextBox) this.gv.Rows[e.RowIndex].Cells[2].Controls[0]).Text;
+            string newValue = ((TextBox) this.gv.Rows[e.RowIndex].Cells[2].Controls[0]).Text;
             this.gv.EditIndex = -1;
             this.BindGrid();
             DataSet dataSource = (DataSet) this.gv.DataSource;
-            dataSource.Tables[0].Rows[dataItemIndex][0] = strValue;
-            dataSource.Tables[0].Rows[dataItemIndex][1] = text;
+            dataSource.Tables[0].Rows[dataItemIndex][0] = newName;
+            dataSource.Tables[0].Rows[dataItemIndex][1] = newValue;
             dataSource.WriteXml(this.XmlPath);
             this.BindGrid();
         }
