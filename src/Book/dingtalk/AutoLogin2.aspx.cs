@@ -33,15 +33,15 @@ namespace Book.dingtalk
                 Response.Write("钉钉登录失败：" + Server.HtmlEncode(r.errmsg));
                 return;
             }
-            string UserName = Dd.DdParam.Get_Username_By_UnionID(r.user_info.unionid);
-            if (string.IsNullOrEmpty(UserName))
+            string userName = Dd.DdParam.Get_Username_By_UnionID(r.user_info.unionid);
+            if (string.IsNullOrEmpty(userName))
             {
                 Response.Write("钉钉登录失败：找不到用户");
                 return;
             }
 
             HttpCookie dingduser = new HttpCookie("ddusername");
-            dingduser.Value = Server.UrlEncode(Helper.SimpleEncryptStr(UserName));
+            dingduser.Value = Server.UrlEncode(Helper.SimpleEncryptStr(userName));
             dingduser.Expires = DateTime.Now.AddDays(7);
             dingduser.Path = AppHelper.GetAppPath();
             Response.Cookies.Add(dingduser);

@@ -21,11 +21,11 @@ namespace Book.dingtalk
             {
                 apppath = Helper.GetWebconfig("apppath");
             }
-            string UserName = "";
+            string userName = "";
             if (Request.Cookies["ddusername"] != null && !String.IsNullOrEmpty(Request.Cookies["ddusername"].Value))
             {
-                UserName = Helper.SimpleDecryptStr(Server.UrlDecode(Request.Cookies["ddusername"].Value));
-                DataTable dt = DBHelper.Instance.ExeDataSet(" select * from users_users where username='" + (UserName ?? "").Replace("'", "''") + "'").Tables[0];
+                userName = Helper.SimpleDecryptStr(Server.UrlDecode(Request.Cookies["ddusername"].Value));
+                DataTable dt = DBHelper.Instance.ExeDataSet(" select * from users_users where username='" + (userName ?? "").Replace("'", "''") + "'").Tables[0];
 
                 if (dt.Rows.Count > 0)
                 {
@@ -69,7 +69,7 @@ namespace Book.dingtalk
                 else
                 {
                     HttpCookie dingduser = new HttpCookie("ddusername");
-                    dingduser.Value = Server.UrlEncode(Helper.SimpleEncryptStr(UserName));
+                    dingduser.Value = Server.UrlEncode(Helper.SimpleEncryptStr(userName));
 
                     dingduser.Expires = DateTime.Now.AddDays(-7);
                     dingduser.Path = apppath;
