@@ -54,7 +54,6 @@ namespace Qywx
                     req = "{ \"schedule\":" + req + " }   ";
 
                 string ret = HttpUtility2.SendPostHttpRequest(url, req);
-                bool dd2=HttpContext.Current.IsDebuggingEnabled;
 
                 JavaScriptSerializer js2 = new JavaScriptSerializer();
                 result r = js2.Deserialize<result>(ret);
@@ -100,7 +99,6 @@ namespace Qywx
                 req = "{ \"schedule\":" + req + " }   ";
 
                 string ret = HttpUtility2.SendPostHttpRequest(url, req);
-                bool dd2 = HttpContext.Current.IsDebuggingEnabled;
 
                 JavaScriptSerializer js2 = new JavaScriptSerializer();
                 result r = js2.Deserialize<result>(ret);

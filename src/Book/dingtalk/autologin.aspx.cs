@@ -43,8 +43,6 @@ namespace Book.dingtalk
                     Session["MyRole"] = null;
 
 
-                    string UserTrueName = dr["displayname"].ToString();
-                    string deptname = dr["department"].ToString();
                     string roles = R.GetUserRolesString(dr["uid"].ToString());
 
                     HttpContext.Current.Response.Cookies["userinfo"]["userid"] = dr["uid"].ToString();
