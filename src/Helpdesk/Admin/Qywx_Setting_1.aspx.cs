@@ -20,9 +20,9 @@ namespace helpdesk.Admin
                 txt_appSecret.Text = Helper.ReadConfigValue(dt, "AppSecret").ToString();
                 txt_return_url.Text = Helper.ReadConfigValue(dt, "Auto_Login_URL").ToString();
                 lbl_return_url.Text = lbl_url2.Text = Helper.GetFullUrl("wx/AutoLogin_Qywx.aspx");
-                string tpUrl1 = HttpContext.Current.Request.Url.Host;
-                string tpUrl2 = HttpContext.Current.Request.Url.Host + ":" + HttpContext.Current.Request.Url.Port;
-                lbl_host.Text = HttpContext.Current.Request.Url.Port == 80 ? tpUrl1 : tpUrl2;
+                string host = HttpContext.Current.Request.Url.Host;
+                string hostAndPort = HttpContext.Current.Request.Url.Host + ":" + HttpContext.Current.Request.Url.Port;
+                lbl_host.Text = HttpContext.Current.Request.Url.Port == 80 ? host : hostAndPort;
                 lbl_host2.Text = lbl_host.Text;
 
             }
