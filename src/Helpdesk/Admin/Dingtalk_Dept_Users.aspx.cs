@@ -29,8 +29,8 @@ namespace helpdesk.Admin
             if (!string.IsNullOrEmpty(Request.QueryString["root"]))
             {
                 strwhere += " and oudept like '" + Request.QueryString["root"].Replace("'", "''") + "%'";
-                DataSet dsrole = DBHelper.Instance.ExeDataSet(strwhere);
-                ListView1.DataSource = dsrole;
+                DataSet dsdept = DBHelper.Instance.ExeDataSet(strwhere);
+                ListView1.DataSource = dsdept;
                 ListView1.DataBind();
             }
             else
