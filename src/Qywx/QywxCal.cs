@@ -7,13 +7,13 @@ using System.Web.Configuration;
 using System.Security.Cryptography;
 using System.Web.Script.Serialization;
 
-namespace _CalNS
+namespace Qywx
 {
     /// <summary>
     /// Writes bookings into WeCom schedules. Every call fetches the app access token first and
     /// sends it in the query string.
     /// </summary>
-    public class Cal
+    public class QywxCal
     {
         //創建Cal
         public static string  CreateCal(DateTime begintime,DateTime endtime,string orgName,string attendList,string subject,string room)
@@ -54,7 +54,6 @@ namespace _CalNS
                     req = "{ \"schedule\":" + req + " }   ";
 
                 string ret = HttpUtility2.SendPostHttpRequest(url, req);
-                bool dd2=HttpContext.Current.IsDebuggingEnabled;
 
                 JavaScriptSerializer js2 = new JavaScriptSerializer();
                 result r = js2.Deserialize<result>(ret);
@@ -100,7 +99,6 @@ namespace _CalNS
                 req = "{ \"schedule\":" + req + " }   ";
 
                 string ret = HttpUtility2.SendPostHttpRequest(url, req);
-                bool dd2 = HttpContext.Current.IsDebuggingEnabled;
 
                 JavaScriptSerializer js2 = new JavaScriptSerializer();
                 result r = js2.Deserialize<result>(ret);
