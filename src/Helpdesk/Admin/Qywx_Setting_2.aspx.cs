@@ -13,7 +13,7 @@ namespace helpdesk.Admin
         {
             if (!Page.IsPostBack)
             {
-                cb_wx_notice.Checked = Helper.GetWebconfig("is_qywx_notice").ToString() == "1" ? true : false;
+                cb_wx_notice.Checked = Helper.GetWebconfig("is_qywx_notice").ToString() == "1";
             }
         }
 
