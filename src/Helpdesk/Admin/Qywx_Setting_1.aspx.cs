@@ -32,7 +32,7 @@ namespace helpdesk.Admin
         {
             DataTable dt = Helper.ReadConfigXml("~/app_data/qywx_config.xml");
             string[] xmlkey = new string[] { "CorpID", "Secret", "AgentId", "AppSecret", "Auto_Login_URL" };
-            string[] xmlvalue = new string[] { txt_corpid.Text.Trim(), txt_secret.Text.Trim(), txt_agentId.Text.Trim(), txt_appSecret.Text.Trim(), txt_return_url.Text.Trim() }; ;
+            string[] xmlvalue = new string[] { txt_corpid.Text.Trim(), txt_secret.Text.Trim(), txt_agentId.Text.Trim(), txt_appSecret.Text.Trim(), txt_return_url.Text.Trim() };
             Helper.UpdateConfigValue("~/app_data/qywx_config.xml", dt, xmlkey, xmlvalue);
             QywxParam.DeleteToken();
             Helper.Result(this, "操作成功");
