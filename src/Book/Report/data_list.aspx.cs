@@ -24,7 +24,7 @@ namespace Book.Report
 
             lbl_yestoday.Text = yestoday.ToString("M/d") + "," + DtHelper.Week(yestoday);
             lbl_today.Text = dt.ToString("M/d") + "," + DtHelper.Week(dt);
-            lbl_tomorroy.Text = tomorroy.ToString("M/d") + "," + DtHelper.Week(tomorroy); ;
+            lbl_tomorroy.Text = tomorroy.ToString("M/d") + "," + DtHelper.Week(tomorroy);
             lbl_today2.Text = today2.ToString("M/d") + "," + DtHelper.Week(today2);
             lbl_today3.Text = today3.ToString("M/d") + "," + DtHelper.Week(today3);
 
